@@ -1,0 +1,7 @@
+#!/usr/bin/env bash
+# Builds the whole solution and runs the xunit tests under Mono (headless through xvfb-run).
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build ELSmobile.sln -c Release -nologo -v q
+runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Release/net48/ELStests.dll -noshadow -parallel none
