@@ -9,8 +9,6 @@ Imports Microsoft.Win32
 
 Partial Public Class dalbevio
 
-    Private Const BI_CMD_WRITE_IDG_PRODDATA = &H50
-    Private Const BI_CMD_READ_IDG_SW_VERSION = &H52
 
     Private Function TranslatePtgEvent(ByVal LesNr As Byte, ByVal PtgEvent As String) As String
 

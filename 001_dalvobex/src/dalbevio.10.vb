@@ -14,12 +14,6 @@ Partial Public Class dalbevio
 	Const TYP_STG_ACM1 As Integer = 50
 	Const TYP_ACM2_READER As Integer = 51
 	Const TYP_STG_ACM2 As Integer = 52
-	Const BI_CMD_SET_DOORSTATE As Integer = 25 '0x19
-	Const BI_CMD_SET_DOORSTATE_AC As Integer = 26 '0x1A  //BIOS beim ACM1 (Readervariante) f黵 Ausenalarm ( <> STG-IO-Master)
-	Const BI_CMD_READ_IDG_SW_VERSION As Integer = 82 '0x52  //liest die Versionsnummer der SteuereinheitIDG (9xCS Kommando)
-	Const BI_CMD_WRITE_MASTER_ID As Integer = 101 '0x65
-	Const BI_CMD_READ_MASTER_ID As Integer = 102 '0x66
-	Const BI_CMD_READ_RDR_VERSION As Integer = 113 '0x71
 
 	'Variablen f黵 PTG-Device-control 626
 

@@ -13,7 +13,6 @@ Imports skwsock4
 
 Partial Public Class dalbevio
 
-    Const TYP_ACM1_READER As Integer = &H31
 
     ''' <summary>
     ''' Sends each record of sendbuf to the device at sendbuf(0) as a poll followed by SOH-framed

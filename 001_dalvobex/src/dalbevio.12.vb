@@ -56,6 +56,69 @@ Partial Public Class dalbevio
 
     End Function
 
+    ''' <summary>
+    ''' Sends the hex text cmd2 closed by CR (THK-AES wrapped when TheklaAESIndex > 0) and reads the
+    ''' reply up to its CR, or its last AES block. Returns True with the reply, without the CR, in
+    ''' retinfo; otherwise False with ERR_WRONG_LENGTH (timeout), ERR_WRONG_CRC (no CR), -10 (AES)
+    ''' or a negative Get_CommData code.
+    ''' </summary>
+    Private Function Send_THK_Command(ByVal cmd1 As String, ByVal cmd2 As String, ByVal xwait As Integer, _
+                                      ByRef retcode As Integer, ByRef retinfo As String) As Boolean
+        Dim k As Integer
+        Dim sendstr As String = cmd2 & vbCr
+        Dim rebuffer As String = ""
+        Dim rexdata As String = ""
+        Dim complete As Boolean
+
+        retcode = 0
+        retinfo = ""
+        Clear_Comm()
+        If TheklaAESIndex > 0 Then sendstr = THK_Encode_1_15(sendstr)
+        Comm_Output = sendstr
+        Application.DoEvents()
+        xTimer(xwait, 1)
+        Do
+            If TheklaAESIndex > 0 Then
+                k = Get_CommData(rebuffer)
+            Else
+                k = Get_CommData(rexdata)
+            End If
+            If k < 0 Then
+                retinfo = rexdata & rebuffer
+                retcode = k
+                Return False
+            ElseIf k > 0 Then
+                If TheklaAESIndex > 0 Then
+                    If Not DecodeAES(rebuffer, complete, retcode, rexdata, retinfo) Then Return False
+                Else
+                    complete = rexdata.EndsWith(vbCr)
+                End If
+                If complete Then Exit Do
+                xTimer(xwait, 1)
+            Else
+                Application.DoEvents()
+            End If
+            If xTimer(0, 2) Then Exit Do
+        Loop
+        If Not complete Then
+            retinfo = HexAsciiStr(rexdata)
+            retcode = ERR_WRONG_LENGTH
+            Return False
+        End If
+        ' recvbuf keeps the reply for Get_RecvBufDebug, capped at 250 like the other senders.
+        recvbuf(0) = CByte(Math.Min(Len(rexdata), 250))
+        For k = 1 To recvbuf(0)
+            recvbuf(k) = CByte(Asc(Mid(rexdata, k, 1)))
+        Next k
+        If Not rexdata.EndsWith(vbCr) Then
+            retinfo = HexAsciiStr(rexdata)
+            retcode = ERR_WRONG_CRC
+            Return False
+        End If
+        retinfo = Left(rexdata, Len(rexdata) - 1)
+        Return True
+    End Function
+
 
     Private Function valHexStrB(ByVal v As String) As Byte
         ' An invalid or out-of-range hex string returns 0.

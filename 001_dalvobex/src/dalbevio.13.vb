@@ -3,11 +3,8 @@ Option Explicit On
 Partial Public Class dalbevio
 
 #Region "Constants and Declarations"
-    Private Const TYP_ACM3_DOM_ITT As Integer = &H3F         ' (63)
     Private Const TYP_THEKLA_F As Integer = &HCF
 
-    Private Const BI_CMD_SET_DOORSTATE As Integer = 25
-    Private Const BI_CMD_READ_STG_VERSION As Integer = 70
 
     Private Const WAIT_OK As Integer = 2000
 
@@ -15,8 +12,6 @@ Partial Public Class dalbevio
 
 #Region "helper functions"
     ' Strang Prüfsumme-16 nach M16C (16-Bit) für eine Bytefolge (Array) berechnen
-    Private Declare Function M16C_crc16 Lib "vbntsvc.dll" (ByVal bInput As Byte, _
-                                                           ByVal iCrc_buff As Short) As Short
 
     ''' <summary>
     ''' Builds a test frame in sendbuf: length, test-mode code, command, data length, data, checksum

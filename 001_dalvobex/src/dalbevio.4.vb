@@ -14,13 +14,10 @@ Partial Public Class dalbevio
 	Private Const TYP_SWITCHBOX As Integer = 18
 	Private Const TYP_READER_UNIT As Integer = 19
     Private Const TYP_BSL_PRO_20 As Integer = 32
-	Private Const TYP_PRO_F As Integer = 79
 	
 	Private Const BI_CMD_SET_DOORSTATE As Integer = &H19 'zylinder
 	Private Const BI_CMD_SET_DOORSTATE_AC As Integer = &H1A 'zylinder (addon floor)
 	Private Const BI_CMD_TESTMODE_STG_OFF As Integer = &H41
-	Private Const BI_CMD_READ_RDR_SW_VERSION As Integer = CInt(&H72)
-    Private Const BI_CMD_INITIALIZE_RDR As Integer = CInt(&H79)
 	
 	'Variables
 	

@@ -6,7 +6,15 @@ Imports System.Windows.Forms
 
 Partial Public Class dalbevio
 
-    Const BI_CMD_READ_STG_VERSION = &H46
+    ' Return codes of the BUT/KDS senders, on the library's own scale: -5 timeout or short
+    ' reply, -8 bad reply, 2 data refused, 20 reader must re-register the PC (Send_Data_Request
+    ' retries on -8/-5/2 and re-registers on 20), -1 command unknown, -4 done without data.
+    Private Const ERR_WRONG_LENGTH As Integer = -5
+    Private Const ERR_WRONG_CRC As Integer = -8
+    Private Const ERR_WRONG_DATA As Integer = 2
+    Private Const ERR_PC_ERROR As Integer = 20
+    Private Const ERR_NA As Integer = -1
+    Private Const ERR_KDS_DISABLE_PROG As Integer = -4
 
     ''' <summary>
     ''' Sends sendbuf as a checksummed frame and parses the reply into xdata. Returns True only when

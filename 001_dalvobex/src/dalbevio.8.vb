@@ -14,7 +14,6 @@ Partial Public Class dalbevio
 	Const TYP_ACM3_READER_3B As Integer = 59
 	Const TYP_PTG_ACM3C As Integer = 60
 	
-	Const BI_CMD_WRITE_IDG_PRODDATA As Integer = 80
 	
 	
 	

@@ -12,8 +12,21 @@ Partial Public Class dalbevio
     ''' <summary>
     ''' Sleep blocks the calling thread for the given number of milliseconds.
     ''' </summary>
-    Private Declare Sub DoWait Lib "kernel32" Alias "Sleep" (ByVal dwMilliseconds As Integer)
-    Private Declare Function M16C_crc16 Lib "vbntsvc.dll" (ByVal bInput As Byte, ByVal iCrc_buff As Short) As Short
+    Private Sub DoWait(ByVal dwMilliseconds As Integer)
+        Threading.Thread.Sleep(dwMilliseconds)
+    End Sub
+
+    ''' <summary>
+    ''' M16C CRC-16: CCITT polynomial, reflected (&amp;H8408), one byte per call. Callers start at 0
+    ''' and send the low byte first, so the data followed by its CRC gives 0.
+    ''' </summary>
+    Private Function M16C_crc16(ByVal bInput As Byte, ByVal iCrc_buff As Short) As Short
+        Dim crc As Integer = (iCrc_buff And &HFFFF) Xor bInput
+        For k As Integer = 1 To 8
+            crc = If((crc And 1) <> 0, (crc >> 1) Xor &H8408, crc >> 1)
+        Next
+        Return CShort(crc - If(crc > &H7FFF, &H10000, 0))
+    End Function
     Private ComObject As skwcomm4.xcomm 'Communications Control
     Private TcpObject As skwsock4.xsock
     Private IsTCP As Boolean

@@ -3,7 +3,7 @@ Option Explicit On
 Imports skwcomm4.GlobalSection
 Imports Microsoft.VisualBasic.Compatibility
 
-Partial Public Class domcom
+Partial Public Class dalbevio
     'increment a UINT16 where x is the number of increments
     Public Sub IncrLoHi(ByRef lo As Byte, ByRef hi As Byte, ByVal x As Integer)
         Dim ihi As Integer

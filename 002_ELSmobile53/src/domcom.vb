@@ -6,7 +6,7 @@ Imports STKCom4
 
 Module domcom
 	
-	Public dalvobex As Global.dalvobex.domcom
+	Public dalvobex As Global.dalvobex.dalbevio
 	
 	'ELS Commands
 	Public Const EVENT_NO_DATA As String = "<NODATA>"
@@ -290,7 +290,7 @@ Module domcom
 		Dim OBJ_FNAME As String = "dalvobex.dll"
 		On Error GoTo ERR_CONTROL
 		
-		dalvobex = New Global.dalvobex.domcom
+		dalvobex = New Global.dalvobex.dalbevio
 		
 		' The STK object is created on the first send, without parameters.
 		stkcom4 = Nothing
