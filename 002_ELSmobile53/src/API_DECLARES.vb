@@ -17,7 +17,11 @@ Module API_DECLARES
 	
 	Declare Unicode Function SystemParametersInfo Lib "user32"  Alias "SystemParametersInfoW"(ByVal uAction As Integer, ByVal uParam As Integer, ByVal lpvParam As String, ByVal fuWinIni As Integer) As Integer
 	
-	Declare Function GetTickCount Lib "kernel32"  Alias "GetTickCount"() As Integer
+	Function GetTickCount() As Integer ' kernel32's GetTickCount does not load under Mono
+		Return Environment.TickCount
+	End Function
+	
+	Declare Function SetForegroundWindow Lib "user32" (ByVal hWnd As Integer) As Integer
 	
 	Declare Function FormatMessage Lib "kernel32"  Alias "FormatMessageA"(ByVal dwFlags As Integer, ByVal lpSource As Integer, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByVal lpBuffer As String, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
 	

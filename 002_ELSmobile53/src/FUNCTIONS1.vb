@@ -261,7 +261,7 @@ L1:
         End Select
     End Function
 
-    Function MsgBox1(ByVal xText As String, ByVal xType As MsgBoxStyle, Optional ByVal xCaption As String = "") As MsgBoxResult
+    Function MsgBox1(ByVal xText As String, Optional ByVal xType As MsgBoxStyle = MsgBoxStyle.OkOnly, Optional ByVal xCaption As String = "") As MsgBoxResult
         DoEvents() ' 09-05-07
         If xCaption = "" Then
             MsgBox1 = MsgBox(xText, xType, AppTitle)

@@ -127,7 +127,7 @@ Partial Friend Class editDevicesF
                         myText1 = (myText1 & dllChr(chk))
                         ' Left-pads with zeros and keeps the last 8 hex digits, e.g. "1A2B" ->
                         ' "00001A2B" -> bytes 00 00 1A 2B. Longer input loses its leading digits.
-                        myText2 = Strings.Right(("00000000" & TXT_Rd1.Text), 8)
+                        myText2 = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd1.Text), 8)
                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 1, 2))))
                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 3, 2))))
                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 5, 2))))
@@ -135,13 +135,13 @@ Partial Friend Class editDevicesF
                         'rd2?
                         If Len(TXT_Rd2.Text) > 0 Then
                             'entry double?
-                            If Strings.Right(("00000000" & TXT_Rd2.Text), 8) = Strings.Right(("00000000" & TXT_Rd1.Text), 8) Then
+                            If Microsoft.VisualBasic.Right(("00000000" & TXT_Rd2.Text), 8) = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd1.Text), 8) Then
                                 ' Comparison uses the padded form, so "12" and "0012" count as the
                                 ' same. A duplicate drops this entry and Rd3 as well.
                                 MsgBox1(t(513), MsgBoxStyle.Exclamation, "[!]")
                             Else
                                 myText1 = (myText1 & dllChr(chk))
-                                myText2 = Strings.Right(("00000000" & TXT_Rd2.Text), 8)
+                                myText2 = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd2.Text), 8)
                                 myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 1, 2))))
                                 myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 3, 2))))
                                 myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 5, 2))))
@@ -149,13 +149,13 @@ Partial Friend Class editDevicesF
                                 'rd3?
                                 If Len(TXT_Rd3.Text) > 0 Then
                                     'entry double?
-                                    If Strings.Right(("00000000" & TXT_Rd3.Text), 8) = Strings.Right(("00000000" & TXT_Rd2.Text), 8) Or Strings.Right(("00000000" & TXT_Rd3.Text), 8) = Strings.Right(("00000000" & TXT_Rd1.Text), 8) Then
+                                    If Microsoft.VisualBasic.Right(("00000000" & TXT_Rd3.Text), 8) = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd2.Text), 8) Or Microsoft.VisualBasic.Right(("00000000" & TXT_Rd3.Text), 8) = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd1.Text), 8) Then
                                         ' Rd3 is checked against both earlier entries; a duplicate
                                         ' drops only Rd3.
                                         MsgBox1(t(513), MsgBoxStyle.Exclamation, "[!]")
                                     Else
                                         myText1 = (myText1 & dllChr(chk))
-                                        myText2 = Strings.Right(("00000000" & TXT_Rd3.Text), 8)
+                                        myText2 = Microsoft.VisualBasic.Right(("00000000" & TXT_Rd3.Text), 8)
                                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 1, 2))))
                                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 3, 2))))
                                         myText1 = (myText1 & dllChr(valHexStrD(Mid(myText2, 5, 2))))

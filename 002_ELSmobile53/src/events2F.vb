@@ -147,7 +147,7 @@ Public Class events2F
         If events2F_loaded Then Exit Sub
         devc = CStr(lv1.Tag)
         ' A device string starting with "4" adds a ninth column and decodes bytes 11..14.
-        IsProDevice = Strings.Left(devc, 1) = "4"  'mobile ?
+        IsProDevice = Microsoft.VisualBasic.Left(devc, 1) = "4"  'mobile ?
         device_typ = 14
         ' Settings are restored before the columns are added. FormClosing saves them again.
         LoadFormSettings(Me)

@@ -189,7 +189,7 @@ Partial Friend Class onebuttongoF
             Else
                 ' Firmware and date bytes are printed as hex. Firmware &H52 shows as "5.2", and a
                 ' day byte &H15 shows as "15".
-                lsPDA = Mid(Hex(lbFIRMWARE), 1, 1) & "." & Strings.Right(Hex(lbFIRMWARE), 1) & " - " & hex0(lbDAY, 2) & "." & hex0(lbMONTH, 2) & ".20" & hex0(lbYEARshort, 2)
+                lsPDA = Mid(Hex(lbFIRMWARE), 1, 1) & "." & Microsoft.VisualBasic.Right(Hex(lbFIRMWARE), 1) & " - " & hex0(lbDAY, 2) & "." & hex0(lbMONTH, 2) & ".20" & hex0(lbYEARshort, 2)
                 AppendText(t(51) & ": " & AddChr34(lsPDA) & vbNewLine)
             End If
 
@@ -693,7 +693,7 @@ Partial Friend Class onebuttongoF
                             ' "00500001A2B". Fixed width and uppercase hex keep string order equal
                             ' to numeric order. A negative code yields FFFF-prefixed digits and
                             ' sorts after the non-negative ones.
-                            sortTRD(counter) = Strings.Right("00" & Hex(lbSMS), 3) & Strings.Right("00000000" & Hex(DBaccessCODE), 8)
+                            sortTRD(counter) = Microsoft.VisualBasic.Right("00" & Hex(lbSMS), 3) & Microsoft.VisualBasic.Right("00000000" & Hex(DBaccessCODE), 8)
                             sortID(counter) = j
 
                             counter += 1

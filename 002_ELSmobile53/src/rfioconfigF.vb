@@ -274,7 +274,7 @@ Friend Class rfioconfigF
         SaveSetting(AppTitle, "Settings", "rfioconfigF_LastUsedDir", fpath)
         MousePointer = 13
         Pause(50)
-        ChDrive(Strings.Left(WorkingDir0, 2))
+        ChDrive(Microsoft.VisualBasic.Left(WorkingDir0, 2))
         ChDir(WorkingDir0)
         '
         ioDesc = ""
@@ -353,7 +353,7 @@ Bad_Data:
         SaveSetting(AppTitle, "Settings", "rfioconfigF_LastUsedDir", fpath)
         MousePointer = 11
         Pause(50)
-        ChDrive(Strings.Left(WorkingDir0, 2))
+        ChDrive(Microsoft.VisualBasic.Left(WorkingDir0, 2))
         ChDir(WorkingDir0)
         '
         ioCfg32Desc = BuildIOConfig16x2()

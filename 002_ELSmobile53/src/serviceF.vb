@@ -946,7 +946,7 @@ NEXT_STEP:
 			GoTo Get_out
 		End If
 		' Shows the first and last hex digit of the firmware byte, so &H31 shows as V3.1.
-		AddToList("Firmware-Version: V" & Mid(Hex(devfirmH), 1, 1) & "." & Strings.Right(Hex(devfirmH), 1) & " - " & _
+		AddToList("Firmware-Version: V" & Mid(Hex(devfirmH), 1, 1) & "." & Microsoft.VisualBasic.Right(Hex(devfirmH), 1) & " - " & _
 		hex0(fwDay, 2) & "." & _
 		hex0(fwMonth, 2) & ".20" & _
 		hex0(fwYear, 2))
@@ -1536,7 +1536,7 @@ Get_out:
 			MsgBox1(t(77), MsgBoxStyle.Exclamation, "[!]")
 			GoTo Get_out
 		End If
-		AddToList("Firmware-Version: V" & Mid(Hex(devfirmH), 1, 1) & "." & Strings.Right(Hex(devfirmH), 1) & " - " & _
+		AddToList("Firmware-Version: V" & Mid(Hex(devfirmH), 1, 1) & "." & Microsoft.VisualBasic.Right(Hex(devfirmH), 1) & " - " & _
 		hex0(fwDay, 2) & "." & _
 		hex0(fwMonth, 2) & ".20" & _
 		hex0(fwYear, 2))

@@ -34,7 +34,7 @@ Public Class trspstdF
         city = Me.lv1.Tag
         ' A code starting with "4", or exactly "20", "21" or "22", selects the Pro layout: 19-byte
         ' records with zone last, instead of 21 bytes with zone first.
-        IsProDevice = (Strings.Left(city, 1) = "4")
+        IsProDevice = (Microsoft.VisualBasic.Left(city, 1) = "4")
         Select Case city
             ' xvc     = xvc-Version von 22
             ' xvz     = xvz-Version von 21
