@@ -399,4 +399,27 @@ Module DLL_FUNCTIONS
 
     End Function
 
+    ' Buffer helpers for the DLL's string buffers, one char per byte (ChrW/AscW, not the ANSI Chr).
+    Function dllChr(ByVal b As Integer) As String
+        Return ChrW(b And &HFF)
+    End Function
+    ' The byte at char position pos (1-based); 0 past the end.
+    Function dllMID(ByVal s As String, ByVal pos As Integer) As Integer
+        If pos > Len(s) Then Return 0
+        Return AscW(Mid(s, pos, 1)) And &HFF
+    End Function
+    ' Byte i (0-based) of a buffer packed two bytes a char, low byte first; 0 past the end.
+    Function dllMIDB(ByVal s As String, ByVal i As Integer) As Long
+        If i \ 2 >= Len(s) Then Return 0
+        Return (AscW(s.Chars(i \ 2)) >> (8 * (i Mod 2))) And &HFF
+    End Function
+    Sub dllSetMID(ByRef s As String, ByVal pos As Integer, ByVal b As Integer)
+        If Len(s) < pos Then s = s & New String(ChrW(0), pos - Len(s))
+        Mid(s, pos, 1) = ChrW(b And &HFF)
+    End Sub
+    ' Byte n of v, n = 0 the least significant.
+    Function dllMIDInt(ByVal v As Integer, ByVal n As Integer) As Integer
+        Return (v >> (8 * n)) And &HFF
+    End Function
+
 End Module
