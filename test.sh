@@ -2,7 +2,7 @@
 # Builds the whole solution and runs the xunit tests under Mono (headless through xvfb-run).
 set -euo pipefail
 cd "$(dirname "$0")"
-dotnet build ELSmobile.sln -c Release -nologo -v q
+dotnet build ELSmobile.sln -c Release -nologo -v q -clp:ErrorsOnly
 runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 rc=0
 MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Release/net48/ELStests.dll -noshadow -parallel none -xml tests/bin/results.xml || rc=$?
