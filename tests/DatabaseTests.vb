@@ -1,32 +1,10 @@
-Imports System.Reflection
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Imports ELSdll
 Imports ELSmobile53
 
 ' The program's database jobs on an ELSmobile.db in a temporary WorkingDir (the current directory).
 Public Class DatabaseTests
-    Implements IDisposable
-
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "elsdb-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly oldDir As String = Environment.CurrentDirectory
-
-    Public Sub New()
-        DLL_CloseDatabase()
-        Directory.CreateDirectory(dir)
-        Environment.CurrentDirectory = dir
-        WorkingDir = dir & Path.DirectorySeparatorChar
-        If LG(1) = "" Then LoadTextFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ELSmobile.lng"), "EN")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DLL_CloseDatabase()
-        Environment.CurrentDirectory = oldDir
-        Directory.Delete(dir, True)
-    End Sub
-
-    Private Shared Sub Click(ByVal f As Form, ByVal handler As String)
-        f.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
-    End Sub
+    Inherits TempWorkingDir
 
     <Fact>
     Public Sub DemoDataPassesTheDatabaseCheck()

@@ -7,33 +7,7 @@ Imports ELSmobile53
 ' temporary WorkingDir. Default form instances are per thread; modal dialogs are driven from their
 ' Shown events.
 Public Class FormsTests
-    Implements IDisposable
-
-    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "elsforms-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly oldDir As String = Environment.CurrentDirectory
-
-    Private ReadOnly Property Forms As ELSmobile53.My.MyProject.MyForms
-        Get
-            Return ELSmobile53.My.MyProject.Forms
-        End Get
-    End Property
-
-    Public Sub New()
-        ' The texts the forms show, from the language file shipped beside the program.
-        Array.Clear(LG, 0, LG.Length)
-        Assert.True(LoadTextFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ELSmobile.lng"), "EN"))
-        DLL_CloseDatabase()
-        Directory.CreateDirectory(dir)
-        Environment.CurrentDirectory = dir
-        WorkingDir0 = dir
-        WorkingDir = dir & Path.DirectorySeparatorChar
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        DLL_CloseDatabase()
-        Environment.CurrentDirectory = oldDir
-        Directory.Delete(dir, True)
-    End Sub
+    Inherits TempWorkingDir
 
     <Fact>
     Public Sub StopButtonEndsSeekDevice()
