@@ -21,9 +21,9 @@ Module ELS_CONSTS_FCTS
         Public _13_BC_DOT_DATA As String
     End Structure
 
-    ' The first character of s, count times. Example: StringS("0", 4) = "0000".
+    ' The first character of s, count times (FUNCTIONS1.strS). Example: StringS("0", 4) = "0000".
     Function StringS(ByVal s As String, ByVal count As Integer) As String
-        Return New String(s(0), count)
+        Return strS(s, count)
     End Function
 
     ' Two upper-case hex digits per byte; dotted puts a "." between the bytes. Example: {&H1, &HAB}

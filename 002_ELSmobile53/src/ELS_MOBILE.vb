@@ -179,7 +179,7 @@ Module ELS_MOBILE
     End Function
 
     Function StringC(ByVal c As Char, ByVal n As Integer) As String
-        Return New String(c, n)
+        Return strS(c, n)
     End Function
 
     Function HStr2Byte(ByVal h As String) As Byte
