@@ -71,6 +71,7 @@ Partial Friend Class mainF
         READ_EVENTS = True
         onebuttongoF.LoadForm()
         onebuttongoF.ShowDialog()
+        onebuttongoF.Dispose() ' a fresh form next time: Mono raises Shown only once for a form closed in its Shown
     End Sub
 
     Private Sub btnDevices_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDevices.Click

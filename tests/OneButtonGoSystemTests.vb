@@ -1,0 +1,220 @@
+Imports System.Reflection
+Imports Microsoft.Win32
+Imports ELSdll
+Imports ELSmobile53
+
+' One-Button-Go, the system and service screens, the port settings and the radio link, through
+' their handlers on a fresh database. In DEMO mode the device jobs end at the licence check or at
+' "no stick": each test shows the message the job stops with and that nothing was written.
+Public Class OneButtonGoSystemTests
+    Inherits TempWorkingDir
+
+    ' Answers the message boxes and file dialogs that open while it runs, in turn (a file dialog's
+    ' OK clicks its Save/Open button), and keeps the boxes' texts. Beyond the answers given: OK.
+    ' A modal form still open after 10 s is cancelled, so a job that hangs fails instead.
+    Private Class Boxes
+        Implements IDisposable
+        Public ReadOnly Texts As New List(Of String)
+        Private ReadOnly answers As Queue(Of DialogResult)
+        Private ReadOnly done As New HashSet(Of Form)
+        Private WithEvents tm As New Timer With {.Interval = 50, .Enabled = True}
+        Private ticks As Integer
+        Private Const NP As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+
+        Public Sub New(ParamArray a() As DialogResult)
+            answers = New Queue(Of DialogResult)(a)
+        End Sub
+
+        Private Sub Tick(sender As Object, e As EventArgs) Handles tm.Tick
+            ticks += 1
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                Dim box = f.GetType().GetField("msgbox_text", NP), dlg = TryCast(f.GetType().GetField("owner", NP)?.GetValue(f), FileDialog)
+                If ticks > 200 AndAlso f.Modal Then f.DialogResult = DialogResult.Cancel
+                If (box Is Nothing AndAlso dlg Is Nothing) OrElse Not f.Visible OrElse Not done.Add(f) Then Continue For
+                Dim a = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
+                If box IsNot Nothing Then Texts.Add(CStr(box.GetValue(f)))
+                If dlg IsNot Nothing AndAlso a = DialogResult.OK Then
+                    CType(GetType(FileDialog).GetField("openSaveButton", NP).GetValue(dlg), Button).PerformClick()
+                Else
+                    f.DialogResult = a
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            tm.Dispose()
+        End Sub
+    End Class
+
+    ' A device on the to-do list.
+    Private Shared Sub NewDevice(ByVal typ As Byte, ByVal sn As Integer)
+        Dim idx = ELS_DBnewDevice(typ, sn)
+        ELS_DBsetELSdevice(idx, typ, sn, "Door" & Space(40), New String(dllChr(0), 20))
+        ELS_DBsetFlag(idx, 1)
+    End Sub
+
+    ' #22 (and #24's close): with other devices than ELS Pro the run asks first; Cancel ends it,
+    ' No goes to infrared, where DEMO mode stops it. Run twice, as the user may: each run starts.
+    <Fact>
+    Public Sub OneButtonGoByInfraredStopsAtLicenceCheck()
+        NewDevice(&H15, &H1234)
+        Dim m = Forms.mainF
+        m.Show()
+        Using b As New Boxes(DialogResult.Cancel, DialogResult.No)
+            m.btnOneButtonGo.PerformClick()
+            m.btnOneButtonGo.PerformClick()
+            Assert.Equal({t(126) & vbNewLine & t(127), t(126) & vbNewLine & t(127), t(70)}, b.Texts)
+        End Using
+        ' the device is still to be programmed
+        Assert.Equal({"15.00001234  Door"}, m.lstToDo.Items.Cast(Of String)())
+        m.Close()
+    End Sub
+
+    ' #23: only ELS Pro devices: no question, straight to the radio, which finds no stick.
+    <Fact>
+    Public Sub OneButtonGoByRadioStopsAtMissingStick()
+        NewDevice(&H47, &H1234)
+        Dim m = Forms.mainF
+        m.Show()
+        Using b As New Boxes()
+            m.btnOneButtonGo.PerformClick()
+            Assert.Equal({t(122)}, b.Texts)
+        End Using
+        Assert.Equal({"47.00001234  Door"}, m.lstToDo.Items.Cast(Of String)())
+        m.Close()
+    End Sub
+
+    ' #29-#31 and #25-#26: every device job of the system and service screens stops at the
+    ' licence check before any port is opened or report written.
+    <Fact>
+    Public Sub AuthorizeAndServiceReportStopAtLicenceCheck()
+        NewDevice(&H47, &H1234)
+        Dim s As New systemF, v As New serviceF
+        s.LoadForm()
+        v.LoadForm()
+        Using b As New Boxes()
+            Click(s, "btnAuthElsp_Click")
+            Click(s, "btnAuthProtector_Click")
+            Click(s, "btnAuthELSPro_Click")
+            Click(v, "btnServiceReport_Click")
+            Click(v, "btnServiceAuth_Click")
+            Dim demo = "ELSmobile in DEMO-Mode without valid license number.!"
+            Assert.Equal({t(70), t(70), demo, demo, demo}, b.Texts)
+        End Using
+        Assert.Empty(Directory.GetFiles(dir, "*.txt"))
+        s.Dispose()
+        v.Dispose()
+    End Sub
+
+    ' #27: the battery reset warning comes once; No clears the box again.
+    <Fact>
+    Public Sub BatteryResetWarnsOnce()
+        BatteryResetInfoDone = False
+        Dim v As New serviceF
+        v.LoadForm()
+        Using b As New Boxes(DialogResult.No)
+            v.chkResetBattery.Checked = True
+            Assert.False(v.chkResetBattery.Checked)
+            v.chkResetBattery.Checked = True
+            Assert.Single(b.Texts)
+        End Using
+        Assert.True(v.chkResetBattery.Checked)
+        v.Dispose()
+        BatteryResetInfoDone = False
+    End Sub
+
+    ' #37: the wipe needs two Yes; then the database is empty and the program ends.
+    <Fact>
+    Public Sub CleanPdaNeedsTwoYesThenEndsTheProgram()
+        NewDevice(&H15, &H1234)
+        Dim s = Forms.systemF
+        Using b As New Boxes(DialogResult.Yes, DialogResult.No)
+            Click(s, "btnCleanPda_Click")
+        End Using
+        Assert.Equal(1, DB_DeviceCount())
+        AddHandler s.Shown, Sub() s.BeginInvoke(New MethodInvoker(Sub() s.btnCleanPda.PerformClick()))
+        Dim m = Forms.mainF
+        m.Show()
+        Using b As New Boxes(DialogResult.Yes, DialogResult.Yes)
+            m.btnSystem.PerformClick()
+            Assert.Equal({t(143), t(511), t(20)}, b.Texts)
+        End Using
+        Assert.True(Unloading)
+        Assert.True(m.IsDisposed)
+        Assert.True(Forms.splashF.Visible)
+        Assert.Equal(0, DB_DeviceCount())
+        Unloading = False
+        s.Dispose()
+        Forms.splashF.Dispose()
+    End Sub
+
+    ' #38/#39: backup to a file, then restore it over a changed database.
+    <Fact>
+    Public Sub BackupThenRestore()
+        NewDevice(&H15, &H1234)
+        Dim s As New systemF
+        s.LoadForm()
+        Using b As New Boxes()
+            Click(s, "btnBackUp_Click")
+            Assert.Equal({t(20)}, b.Texts)
+        End Using
+        Assert.True(File.Exists(WorkingDir & "test.db"))
+        NewDevice(&H15, &H5678)
+        Assert.Equal(2, DB_DeviceCount())
+        Using b As New Boxes()
+            Click(s, "btnRestore_Click")
+        End Using
+        Assert.Equal(1, DB_DeviceCount())
+        Assert.Equal(DialogResult.OK, s.DialogResult)
+        Assert.True(Unloading)
+        Unloading = False
+        s.Dispose()
+        Forms.splashF.Dispose()
+    End Sub
+
+    ' #56: the port settings in the registry become the ports; a bad TLPORTADDR gives the default.
+    <Fact>
+    Public Sub PortSettingsFromRegistry()
+        Const KEY As String = "Software\ExampleVendor\ELSmobile"
+        Dim names = {"ACTISYS_COMPORT", "TLPORT", "TLPORTADDR", "PC_COMPORT", "PC_COMPORTADDR"}
+        Dim vals = {"COM3:", "COM5:", "35.0000ABCD", "IR", "COM4"}
+        Dim old = names.Select(Function(n) readReg(n)).ToArray()
+        Try
+            For i = 0 To 4
+                addReg(names(i), vals(i))
+            Next
+            regenerateComPortsINVISIBLE()
+            Assert.Equal({3, 5, &H35, &HABCD, 4}, {CInt(ActisysComPort), CInt(TLPort), CInt(TLPortType), TLPortID, PCcomPort})
+            Assert.True(PCINFRARED)
+            addReg("TLPORTADDR", "35-0000ABCD")
+            regenerateComPortsINVISIBLE()
+            Assert.Equal({53, -1}, {CInt(TLPortType), TLPortID})
+        Finally
+            Using k = Registry.CurrentUser.OpenSubKey(KEY, True)
+                For i = 0 To 4
+                    If old(i) = "" Then k.DeleteValue(names(i), False) Else k.SetValue(names(i), old(i))
+                Next
+            End Using
+            regenerateComPortsINVISIBLE()
+        End Try
+    End Sub
+
+    ' #59: the link is set up without DlgMF.dat; a radio send without stick ends in error 200,
+    ' a device type other than 47 in error 5, and the link is free again after each.
+    <Fact>
+    Public Sub RadioSendWithoutStick()
+        Assert.True(Create_DomCom())
+        DC_Initialize()
+        Dim ret As String = "x"
+        Using b As New Boxes()
+            Assert.False(Send_DomCom("47", "00001234", "Door", DC_CMD_GETVERSION, -1, ret))
+            Assert.False(Send_DomCom("15", "00001234", "Door", DC_CMD_GETVERSION, -1, ret))
+            Assert.Equal(2, b.Texts.Count)
+            Assert.StartsWith(using2S("Error # in #", 200, "domcom.Send_DomCom"), b.Texts(0))
+            Assert.Contains(t(122), b.Texts(0))
+            Assert.Contains("Unknown device type: 15.!", b.Texts(1))
+        End Using
+        Assert.Equal("", ret)
+        Assert.False(DC_Busy)
+    End Sub
+End Class
