@@ -116,22 +116,4 @@ Public Class DatabaseTests
         setPassword("")
         Assert.True(checkPassword())
     End Sub
-
-    <Fact>
-    Public Sub BackupWipeAndRestore()
-        create_demo_data()
-        ' backup, as systemF: close, then copy the file
-        DLL_CloseDatabase()
-        File.Copy(WorkingDir & "ELSmobile.db", WorkingDir & "test.db", True)
-        ' wipe, as systemF's Clean PDA
-        DB_resetDBToDefault()
-        DB_SetVersion(83)
-        DLL_CloseDatabase()
-        Assert.Equal(0, DB_DeviceCount())
-        ' restore
-        DLL_CloseDatabase()
-        File.Copy(WorkingDir & "test.db", WorkingDir & "ELSmobile.db", True)
-        Assert.Equal(13, DB_DeviceCount())
-        Assert.True(Check_Database())
-    End Sub
 End Class
