@@ -342,17 +342,15 @@ Partial Friend Class editDevicesF
         ' keeps its display string and item data.
         LST_Access.Visible = False
         LST_NoAccess.Visible = False
-        i = 0
-        ' Items are moved by a while loop that only advances the index on unselected items,
-        ' because RemoveAt shifts the following items down one place; a For loop would skip the
-        ' item right after each one moved.
-        While i < LST_NoAccess.Items.Count
+        i = LST_NoAccess.Items.Count - 1
+        ' Items are moved from the last one up, because RemoveAt leaves the items before it in
+        ' place; Mono's ListBox also leaves the selection marks unshifted after a RemoveAt.
+        While i >= 0
             If LST_NoAccess.GetSelected(i) = True Then
                 LST_Access.Items.Add(New VB6.ListBoxItem(VB6.GetItemString(LST_NoAccess, i), VB6.GetItemData(LST_NoAccess, i)))
                 LST_NoAccess.Items.RemoveAt(i)
-            Else
-                i = i + 1
             End If
+            i = i - 1
         End While
         LST_Access.Visible = True
         LST_NoAccess.Visible = True
@@ -368,16 +366,14 @@ Partial Friend Class editDevicesF
         MousePointer = 11
         LST_Access.Visible = False
         LST_NoAccess.Visible = False
-        i = 0
-        ' Same index rule as in BUT_Add_Click: the index stays put after RemoveAt so the item that
-        ' slid into this slot is still checked.
-        While i < LST_Access.Items.Count
+        i = LST_Access.Items.Count - 1
+        ' Same order as in BUT_Add_Click, from the last item up.
+        While i >= 0
             If LST_Access.GetSelected(i) = True Then
                 LST_NoAccess.Items.Add(New VB6.ListBoxItem(VB6.GetItemString(LST_Access, i), VB6.GetItemData(LST_Access, i)))
                 LST_Access.Items.RemoveAt(i)
-            Else
-                i = i + 1
             End If
+            i = i - 1
         End While
         LST_Access.Visible = True
         LST_NoAccess.Visible = True
