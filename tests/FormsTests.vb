@@ -1,5 +1,4 @@
 Imports System.Linq
-Imports System.Reflection
 Imports ELSdll
 Imports ELSmobile53
 
@@ -37,7 +36,7 @@ Public Class FormsTests
         tf.Show()
         tf.show_Transponders()
         tf.lvTransponders.Items(0).Selected = True
-        tf.GetType().GetMethod("lvTransponders_DoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tf, {tf.lvTransponders, EventArgs.Empty})
+        Click(tf, "lvTransponders_DoubleClick", sender:=tf.lvTransponders)
 
         Dim sur = New String(dllChr(0), 21), first = sur, sid = sur, art As Byte, num As Integer
         ELS_DBgetTransponder(id, art, num, sur, first, sid)
@@ -64,8 +63,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub ToDoListShowsDeviceMarkedInDevicesF()
-        Dim idx = ELS_DBnewDevice(&H15, &H1234)
-        ELS_DBsetELSdevice(idx, &H15, &H1234, "Door" & Space(40), New String(dllChr(0), 20))
+        NewDevice(&H15, &H1234, "Door")
         Dim d = Forms.devicesF
         ' Menu code 6 flags the selected device for programming; the tick runs it, then Back.
         AddHandler d.Shown, Sub()

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Microsoft.Win32
 Imports ELSdll
 Imports ELSmobile53
@@ -9,55 +8,16 @@ Imports ELSmobile53
 Public Class OneButtonGoSystemTests
     Inherits TempWorkingDir
 
-    ' Answers the message boxes and file dialogs that open while it runs, in turn (a file dialog's
-    ' OK clicks its Save/Open button), and keeps the boxes' texts. Beyond the answers given: OK.
-    ' A modal form still open after 10 s is cancelled, so a job that hangs fails instead.
-    Private Class Boxes
-        Implements IDisposable
-        Public ReadOnly Texts As New List(Of String)
-        Private ReadOnly answers As Queue(Of DialogResult)
-        Private ReadOnly done As New HashSet(Of Form)
-        Private WithEvents tm As New Timer With {.Interval = 50, .Enabled = True}
-        Private ticks As Integer
-        Private Const NP As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-
-        Public Sub New(ParamArray a() As DialogResult)
-            answers = New Queue(Of DialogResult)(a)
-        End Sub
-
-        Private Sub Tick(sender As Object, e As EventArgs) Handles tm.Tick
-            ticks += 1
-            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                Dim box = f.GetType().GetField("msgbox_text", NP), dlg = TryCast(f.GetType().GetField("owner", NP)?.GetValue(f), FileDialog)
-                If ticks > 200 AndAlso f.Modal Then f.DialogResult = DialogResult.Cancel
-                If (box Is Nothing AndAlso dlg Is Nothing) OrElse Not f.Visible OrElse Not done.Add(f) Then Continue For
-                Dim a = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
-                If box IsNot Nothing Then Texts.Add(CStr(box.GetValue(f)))
-                If dlg IsNot Nothing AndAlso a = DialogResult.OK Then
-                    CType(GetType(FileDialog).GetField("openSaveButton", NP).GetValue(dlg), Button).PerformClick()
-                Else
-                    f.DialogResult = a
-                End If
-            Next
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            tm.Dispose()
-        End Sub
-    End Class
-
     ' A device on the to-do list.
-    Private Shared Sub NewDevice(ByVal typ As Byte, ByVal sn As Integer)
-        Dim idx = ELS_DBnewDevice(typ, sn)
-        ELS_DBsetELSdevice(idx, typ, sn, "Door" & Space(40), New String(dllChr(0), 20))
-        ELS_DBsetFlag(idx, 1)
+    Private Shared Sub ToDo(ByVal typ As Byte, ByVal sn As Integer)
+        ELS_DBsetFlag(NewDevice(typ, sn, "Door"), 1)
     End Sub
 
     ' #22 (and #24's close): with other devices than ELS Pro the run asks first; Cancel ends it,
     ' No goes to infrared, where DEMO mode stops it. Run twice, as the user may: each run starts.
     <Fact>
     Public Sub OneButtonGoByInfraredStopsAtLicenceCheck()
-        NewDevice(&H15, &H1234)
+        ToDo(&H15, &H1234)
         Dim m = Forms.mainF
         m.Show()
         Using b As New Boxes(DialogResult.Cancel, DialogResult.No)
@@ -73,7 +33,7 @@ Public Class OneButtonGoSystemTests
     ' #23: only ELS Pro devices: no question, straight to the radio, which finds no stick.
     <Fact>
     Public Sub OneButtonGoByRadioStopsAtMissingStick()
-        NewDevice(&H47, &H1234)
+        ToDo(&H47, &H1234)
         Dim m = Forms.mainF
         m.Show()
         Using b As New Boxes()
@@ -88,7 +48,7 @@ Public Class OneButtonGoSystemTests
     ' licence check before any port is opened or report written.
     <Fact>
     Public Sub AuthorizeAndServiceReportStopAtLicenceCheck()
-        NewDevice(&H47, &H1234)
+        ToDo(&H47, &H1234)
         Dim s As New systemF, v As New serviceF
         s.LoadForm()
         v.LoadForm()
@@ -126,7 +86,7 @@ Public Class OneButtonGoSystemTests
     ' #37: the wipe needs two Yes; then the database is empty and the program ends.
     <Fact>
     Public Sub CleanPdaNeedsTwoYesThenEndsTheProgram()
-        NewDevice(&H15, &H1234)
+        ToDo(&H15, &H1234)
         Dim s = Forms.systemF
         Using b As New Boxes(DialogResult.Yes, DialogResult.No)
             Click(s, "btnCleanPda_Click")
@@ -144,14 +104,12 @@ Public Class OneButtonGoSystemTests
         Assert.True(Forms.splashF.Visible)
         Assert.Equal(0, DB_DeviceCount())
         Unloading = False
-        s.Dispose()
-        Forms.splashF.Dispose()
     End Sub
 
     ' #38/#39: backup to a file, then restore it over a changed database.
     <Fact>
     Public Sub BackupThenRestore()
-        NewDevice(&H15, &H1234)
+        ToDo(&H15, &H1234)
         Dim s As New systemF
         s.LoadForm()
         Using b As New Boxes()
@@ -159,7 +117,7 @@ Public Class OneButtonGoSystemTests
             Assert.Equal({t(20)}, b.Texts)
         End Using
         Assert.True(File.Exists(WorkingDir & "test.db"))
-        NewDevice(&H15, &H5678)
+        ToDo(&H15, &H5678)
         Assert.Equal(2, DB_DeviceCount())
         Using b As New Boxes()
             Click(s, "btnRestore_Click")
@@ -169,7 +127,6 @@ Public Class OneButtonGoSystemTests
         Assert.True(Unloading)
         Unloading = False
         s.Dispose()
-        Forms.splashF.Dispose()
     End Sub
 
     ' #56: the port settings in the registry become the ports; a bad TLPORTADDR gives the default.

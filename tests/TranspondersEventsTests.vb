@@ -1,68 +1,18 @@
 Imports System.Linq
-Imports System.Reflection
 Imports ELSdll
 Imports ELSmobile53
 
 ' The jobs of transpondersF (key list) and events1F (stored events) through their handlers, on a
-' fresh database in a temporary WorkingDir. Message boxes and the save dialog are answered by a
-' timer that runs inside their modal loops.
+' fresh database in a temporary WorkingDir. Message boxes and the save dialog are answered by
+' 'answerer'.
 Public Class TranspondersEventsTests
     Inherits TempWorkingDir
-    Implements IDisposable
 
-    Private Const Priv As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-    Private ReadOnly boxes As New List(Of String)
-    Private ReadOnly answerer As New Timer With {.Interval = 50}
-    Private replies() As DialogResult = {DialogResult.OK}
-    Private saveAs As String = ""
+    Private ReadOnly answerer As New Boxes()
 
-    Public Sub New()
-        NewForms()
-        AddHandler answerer.Tick, AddressOf AnswerDialogs
-        answerer.Start()
-    End Sub
-
-    Private Sub StopAnswering() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         answerer.Dispose()
-        NewForms()
         MyBase.Dispose()
-    End Sub
-
-    ' Drops the default instances (with any handlers a test added), so each test gets new ones.
-    Private Shared Sub NewForms()
-        Forms.mainF = Nothing
-        Forms.transpondersF = Nothing
-        Forms.edittranspondersF = Nothing
-        Forms.events1F = Nothing
-    End Sub
-
-    ' Answers each message box with the next of replies (the last one repeats) and keeps its text;
-    ' a save dialog gets the file name saveAs ("" cancels).
-    Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If Not f.Visible OrElse f.DialogResult <> DialogResult.None Then Continue For
-            If f.GetType().Name = "MessageBoxForm" Then
-                boxes.Add(CStr(f.GetType().GetField("msgbox_text", Priv).GetValue(f)))
-                f.DialogResult = replies(Math.Min(boxes.Count, replies.Length) - 1)
-            ElseIf f.GetType().Name = "DialogForm" Then
-                Dim dlg = f.GetType().GetField("owner", Priv).GetValue(f)
-                CType(GetType(FileDialog).GetField("fileNameComboBox", Priv).GetValue(dlg), ComboBox).Text = saveAs
-                CType(GetType(FileDialog).GetField(If(saveAs = "", "cancelButton", "openSaveButton"), Priv).GetValue(dlg), Button).PerformClick()
-            End If
-        Next
-    End Sub
-
-    ' Runs a form's private handler with the given event arguments.
-    Private Shared Sub Raise(ByVal f As Form, ByVal handler As String, ByVal e As EventArgs)
-        f.GetType().GetMethod(handler, Priv).Invoke(f, {Nothing, e})
-    End Sub
-
-    ' Lets a menu timer tick run its action.
-    Private Shared Sub WaitFor(ByVal tm As Timer)
-        Dim t0 = Now
-        Do While tm.Enabled AndAlso (Now - t0).TotalSeconds < 10
-            Application.DoEvents()
-        Loop
     End Sub
 
     Private Shared Function NewKey(ByVal typ As Byte, ByVal num As Integer, ByVal sur As String, ByVal first As String, ByVal fn As Byte) As Integer
@@ -99,14 +49,14 @@ Public Class TranspondersEventsTests
         tf.Show()
         tf.lvTransponders.Items(0).Selected = True
         Dim opening As New System.ComponentModel.CancelEventArgs
-        Raise(tf, "cmsTransponder_Opening", opening)
+        Click(tf, "cmsTransponder_Opening", opening)
         Assert.False(opening.Cancel)
         Assert.Equal("00.00001234", tf.cmsTransponder.Items(0).Text)
-        Raise(tf, "cmsTransponder_ItemClicked", New ToolStripItemClickedEventArgs(tf.cmsTransponder.Items(3)))
+        Click(tf, "cmsTransponder_ItemClicked", New ToolStripItemClickedEventArgs(tf.cmsTransponder.Items(3)))
         WaitFor(tf.TIM_MenuAction)
-        Assert.Equal(1, boxes.Count)
+        Assert.Equal(1, answerer.Texts.Count)
         Assert.Equal(t(14) & ": 00.00001234" & vbCrLf & t(224) & ": " & t(168) & vbCrLf & t(40) & ": " & t(161) & vbCrLf & _
-                     t(225) & ": " & t(228) & vbCrLf & t(163) & ": " & vbCrLf & t(41) & " 01.01.2010 00:00" & vbCrLf & t(42) & " 31.12.2020 23:50", boxes(0))
+                     t(225) & ": " & t(228) & vbCrLf & t(163) & ": " & vbCrLf & t(41) & " 01.01.2010 00:00" & vbCrLf & t(42) & " 31.12.2020 23:50", answerer.Texts(0))
         tf.Close()
     End Sub
 
@@ -117,13 +67,13 @@ Public Class TranspondersEventsTests
         Dim tf = Forms.transpondersF
         tf.Show()
         tf.lvTransponders.Items(1).Selected = True
-        replies = {DialogResult.No}
-        Raise(tf, "lvTransponders_KeyDown", New KeyEventArgs(Keys.Delete))
+        answerer.Answers.Enqueue(DialogResult.No)
+        answerer.Answers.Enqueue(DialogResult.Yes)
+        Click(tf, "lvTransponders_KeyDown", New KeyEventArgs(Keys.Delete))
         Assert.Equal(2, tf.lvTransponders.Items.Count)
         Assert.Equal(id, ELS_DBfindTransponderID(1, 2))
-        replies = {DialogResult.Yes}
-        Raise(tf, "lvTransponders_KeyDown", New KeyEventArgs(Keys.Delete))
-        Assert.StartsWith("01.00000002" & vbCrLf & vbCrLf, boxes(1))
+        Click(tf, "lvTransponders_KeyDown", New KeyEventArgs(Keys.Delete))
+        Assert.StartsWith("01.00000002" & vbCrLf & vbCrLf, answerer.Texts(1))
         Assert.Equal(3000, ELS_DBfindTransponderID(1, 2))
         ' rebuilt: the key left selects the one before it
         Assert.Equal({"01.00000001"}, tf.lvTransponders.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
@@ -137,7 +87,7 @@ Public Class TranspondersEventsTests
         Dim tf = Forms.transpondersF
         tf.Show()
         tf.BUT_AddTransponder.PerformClick()
-        Assert.Equal({"ELSmobile in DEMO-Mode without valid license number.!"}, boxes)
+        Assert.Equal({"ELSmobile in DEMO-Mode without valid license number.!"}, answerer.Texts)
         Assert.Equal(0, tf.lvTransponders.Items.Count)
         Assert.Equal(0, ELS_DBgetTransponder(0, 0, 0, "", "", ""))
         tf.Close()
@@ -146,7 +96,7 @@ Public Class TranspondersEventsTests
 
     ' Add_Transponder_Wizard, which the reader job hands the key it read (desk reader of type 50).
     Private Shared Function Wizard(ByVal tf As transpondersF, ByVal typ As Byte, ByVal num As Integer, ByVal page1 As Integer, ByVal page2 As Integer) As Boolean
-        Return tf.GetType().GetMethod("Add_Transponder_Wizard", Priv).Invoke(tf, {typ, num, CByte(50), page1, page2, "", "", CByte(0), CByte(0)})
+        Return tf.GetType().GetMethod("Add_Transponder_Wizard", NP).Invoke(tf, {typ, num, CByte(50), page1, page2, "", "", CByte(0), CByte(0)})
     End Function
 
     <Fact>
@@ -158,12 +108,13 @@ Public Class TranspondersEventsTests
                                  edited = ed.lblID.Text & "|" & ed.TXT_Surname.Text
                                  ed.btnBack.PerformClick()
                              End Sub
-        replies = {DialogResult.Yes, DialogResult.No}
+        answerer.Answers.Enqueue(DialogResult.Yes)
+        answerer.Answers.Enqueue(DialogResult.No)
         ' HITAG1 16 kBit key; page 2 "2B120345" is its serial 122HR0345
         Assert.True(Wizard(tf, 1, &H4D2, &H4010005, &H2B120345))
         Assert.Equal(t(14) & ": 01.000004D2|122HR0345", edited)
         Assert.True(Wizard(tf, 1, &H4D2, &H4010005, &H2B120345))
-        Assert.Equal({t(232), t(233)}, boxes)
+        Assert.Equal({t(232), t(233)}, answerer.Texts)
         Assert.Equal(1, tf.lvTransponders.Items.Count)
         Dim it = tf.lvTransponders.Items(0)
         Assert.Equal("01.000004D2", it.Text)
@@ -180,23 +131,9 @@ Public Class TranspondersEventsTests
         Assert.False(Wizard(tf, 1, 9, &H8FFFF06, 0))
         ' 5 + &HFA + &H0A = &H109: low byte 9 marks an AccessManager card
         Assert.False(Wizard(tf, 1, 9, &H5FA0A09, 0))
-        Assert.Equal({t(113), t(234)}, boxes)
+        Assert.Equal({t(113), t(234)}, answerer.Texts)
         Assert.Equal(3000, ELS_DBfindTransponderID(1, 9))
         tf.Close()
-    End Sub
-
-    ' One stored event: code, the stamp 15.06.2021 13:45:30, transponder byte and number.
-    Private Shared Function Evt(ByVal code As Byte, ByVal trx As Byte, ByVal uid As Integer) As String
-        Return dllChr(code) & dllChr(&H7B) & dllChr(&H2A) & dllChr(&HDB) & dllChr(&H5E) & dllChr(trx) & _
-            dllChr((uid >> 24) And 255) & dllChr((uid >> 16) And 255) & dllChr((uid >> 8) And 255) & dllChr(uid And 255)
-    End Function
-
-    ' Stores the events as one block, packed as events1F's reads hand them to the database.
-    Private Shared Sub StoreEvents(ByVal typ As Byte, ByVal sn As Integer, ByVal ParamArray recs() As String)
-        Dim x1 As String = New String(dllChr(0), 100)
-        Mid$(x1, 1) = String.Concat(recs)
-        ELS_DBwriteProtectorEvents(typ, sn, 0, ByteArrayToUnicodeString(StringToByteArray(x1)), 10 * recs.Length)
-        ELS_DBwriteProtectorEvents(0, 0, 0, vbNullChar, 0)
     End Sub
 
     Private Shared Function EventRows(ByVal f As events1F) As String()
@@ -205,8 +142,7 @@ Public Class TranspondersEventsTests
 
     <Fact>
     Public Sub EventsListDevicesByTypeAndShowTheClickedOne()
-        Dim idx = ELS_DBnewDevice(73, &H1234)
-        ELS_DBsetELSdevice(idx, 73, &H1234, "Front door" & Space(40), New String(dllChr(0), 20))
+        NewDevice(73, &H1234, "Front door")
         StoreEvents(73, &H1234, Evt(100, 1, 7), Evt(5, 255, 0))
         StoreEvents(33, &H99, Evt(5, 255, 0))
         Dim ef = Forms.events1F
@@ -214,7 +150,7 @@ Public Class TranspondersEventsTests
         AddHandler ef.Shown, Sub()
                                  tree = ef.tvDevices.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text & ": " & String.Join(",", n.Nodes.Cast(Of TreeNode)().Select(Function(c) c.Text))).ToArray()
                                  ef.tvDevices.SelectedNode = ef.tvDevices.Nodes(1).Nodes(0)
-                                 Raise(ef, "DeviceTree_NodeMouseClick", New TreeNodeMouseClickEventArgs(ef.tvDevices.SelectedNode, MouseButtons.Left, 1, 0, 0))
+                                 Click(ef, "DeviceTree_NodeMouseClick", New TreeNodeMouseClickEventArgs(ef.tvDevices.SelectedNode, MouseButtons.Left, 1, 0, 0))
                              End Sub
         AddHandler ef.TimerMenuAction.Tick, Sub()
                                                 rows = EventRows(ef)
@@ -243,12 +179,12 @@ Public Class TranspondersEventsTests
         StoreEvents(33, &H99, Evt(5, 255, 0))
         StoreEvents(73, &H1234, Evt(5, 255, 0))
         Dim ef = EventsWindow(1)
-        replies = {DialogResult.No}
-        Raise(ef, "DeviceTree_KeyDown", New KeyEventArgs(Keys.Delete))
+        answerer.Answers.Enqueue(DialogResult.No)
+        answerer.Answers.Enqueue(DialogResult.Yes)
+        Click(ef, "DeviceTree_KeyDown", New KeyEventArgs(Keys.Delete))
         Assert.Equal(2, ef.tvDevices.Nodes.Count)
-        replies = {DialogResult.Yes}
-        Raise(ef, "DeviceTree_KeyDown", New KeyEventArgs(Keys.Delete))
-        Assert.Equal("49.00001234 (49.00001234)" & vbNewLine & t(69), boxes(1))
+        Click(ef, "DeviceTree_KeyDown", New KeyEventArgs(Keys.Delete))
+        Assert.Equal("49.00001234 (49.00001234)" & vbNewLine & t(69), answerer.Texts(1))
         Assert.Equal({"21 - " & t(611)}, ef.tvDevices.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
         Assert.Equal(0, ELS_getEvents(73, &H1234, 0, New String(dllChr(0), 100)))
         Assert.Equal(1, ELS_getEvents(33, &H99, 0, New String(dllChr(0), 100)))
@@ -260,14 +196,14 @@ Public Class TranspondersEventsTests
         StoreEvents(33, &H99, Evt(5, 1, &H7), Evt(198, 255, 2))
         Dim ef = EventsWindow(0)
         ef.show_Evt(33, &H99, "")
-        saveAs = Path.Combine(dir, "ev.csv")
-        Raise(ef, "cmsEvents_ItemClicked", New ToolStripItemClickedEventArgs(ef.cmsEvents.Items(0)))
+        answerer.FileName = Path.Combine(dir, "ev.csv")
+        Click(ef, "cmsEvents_ItemClicked", New ToolStripItemClickedEventArgs(ef.cmsEvents.Items(0)))
         WaitFor(ef.TimerMenuAction)
         Dim d = ef.lvEventList.Items(0).SubItems(1).Text
         Assert.Equal({t(15) & ": 21.00000099", t(12) & ": 21.00000099", "", _
                       """" & t(601) & """;""" & t(600) & """;""" & t(602) & """;""" & t(14) & """;""" & t(603) & """;""" & t(604) & """", _
                       """0001"";""" & d & """;"""";""'01.00000007"";""" & t(249) & """;""""", _
-                      """0002"";""" & d & """;"""";""'"";""" & t(442) & """;""<->"""}, File.ReadAllLines(saveAs))
+                      """0002"";""" & d & """;"""";""'"";""" & t(442) & """;""<->"""}, File.ReadAllLines(answerer.FileName))
         ef.Close()
     End Sub
 
@@ -276,7 +212,7 @@ Public Class TranspondersEventsTests
         Dim ef = Forms.events1F
         ef.Show()
         ef.btnReadInEventsNow.PerformClick()
-        Assert.Equal({"ELSmobile in DEMO-Mode without valid license number.!"}, boxes)
+        Assert.Equal({"ELSmobile in DEMO-Mode without valid license number.!"}, answerer.Texts)
         Assert.Equal(0, ELS_getEventsDeviceList(0, New String(dllChr(0), 50)))
         Assert.True(ef.btnReadInEventsNow.Enabled AndAlso ef.btnBack.Enabled)
         ef.Close()
