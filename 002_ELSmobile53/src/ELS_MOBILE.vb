@@ -106,7 +106,7 @@ Module ELS_MOBILE
 
     ' Milliseconds, never negative.
     Function Get_TickCount() As Integer
-        Return Environment.TickCount And &H3FFFFFFF
+        Return GetTickCount() And &H3FFFFFFF
     End Function
 
     ''' <summary>
