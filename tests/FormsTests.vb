@@ -40,9 +40,9 @@ Public Class FormsTests
 
         Dim sur = New String(dllChr(0), 21), first = sur, sid = sur, art As Byte, num As Integer
         ELS_DBgetTransponder(id, art, num, sur, first, sid)
-        Assert.StartsWith("Neumann" & dllChr(0), sur)
+        Assert.StartsWith("Neumann ", sur)
         ' OK came back, so the list was reloaded with the new name.
-        Assert.StartsWith("Neumann", tf.lvTransponders.Items(0).SubItems(1).Text)
+        Assert.Equal("Neumann, Peter", tf.lvTransponders.Items(0).SubItems(1).Text)
         tf.Close()
     End Sub
 

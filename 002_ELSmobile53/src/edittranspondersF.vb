@@ -89,7 +89,7 @@ Partial Friend Class edittranspondersF
         If cbFunction.SelectedIndex >= 0 Then dllSetMID(SID, 11, FnValues(cbFunction.SelectedIndex))
         If cbMode.Enabled AndAlso cbMode.SelectedIndex >= 0 Then dllSetMID(SID, 12, ModeValues(cbMode.SelectedIndex))
 
-        ELS_DBsetTransponder(recID, trdArt, trdNum, RTrim(TXT_Surname.Text) & New String(dllChr(0), 20), RTrim(TXT_Firstname.Text) & New String(dllChr(0), 20), SID)
+        ELS_DBsetTransponder(recID, trdArt, trdNum, RTrim(TXT_Surname.Text) & Space(20), RTrim(TXT_Firstname.Text) & Space(20), SID)
         dataSaved = True
         SavedInThisSession = True
         BUT_Save.Enabled = False
