@@ -261,10 +261,10 @@ Partial Friend Class editDevicesF
         Select Case tmpDevType
             Case 21 'SPS 2000
                 If TZlevel1 > 0 Then
-                    ' Values of 999 or more are ignored. The value is stored x10 as high/low
+                    ' Values above 999 are ignored. The value is stored x10 as high/low
                     ' bytes, e.g. 150 -> 1500 = &H05DC -> TZ11 = 5, TZ21 = 220.
                     chk = valI(TXT_TimeParameter1.Text) 'time par 1
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         chk = chk * 10
                         TZ11 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ21 = CInt2Byte(chk)
@@ -274,7 +274,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel2 > 0 Then
                     chk = valI(TXT_TimeParameter2.Text) 'Zeitparameter 2
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         chk = chk * 10
                         TZ12 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ22 = CInt2Byte(chk)
@@ -283,7 +283,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel3 > 0 Then
                     chk = valI(TXT_TimeParameter3.Text) 'Zeitparameter 3
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         chk = chk * 10
                         TZ13 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ23 = CInt2Byte(chk)
@@ -292,7 +292,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel4 > 0 Then
                     chk = valI(TXT_TimeParameter4.Text) 'Zeitparameter 4
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         chk = chk * 10
                         TZ14 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ24 = CInt2Byte(chk)
@@ -312,7 +312,7 @@ Partial Friend Class editDevicesF
             Case 50, 52, 54 'CAT-REV
                 If TZlevel1 > 0 Then
                     chk = valI(TXT_TimeParameter1.Text) 'time par 1
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         ' Only level 2 scales, e.g. level 1 with 150 -> TZ11 = 0, TZ21 = 150;
                         ' level 2 with 150 -> 1500.
                         If TZlevel1 = 2 Then chk = chk * 10
@@ -323,7 +323,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel2 > 0 Then
                     chk = valI(TXT_TimeParameter2.Text) 'Zeitparameter 2
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         If TZlevel2 = 2 Then chk = chk * 10
                         TZ12 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ22 = CInt2Byte(chk)
@@ -332,7 +332,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel3 > 0 Then
                     chk = valI(TXT_TimeParameter3.Text) 'Zeitparameter 3
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         If TZlevel3 = 2 Then chk = chk * 10
                         TZ13 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ23 = CInt2Byte(chk)
@@ -341,7 +341,7 @@ Partial Friend Class editDevicesF
                 End If
                 If TZlevel4 > 0 Then
                     chk = valI(TXT_TimeParameter4.Text) 'Zeitparameter 4
-                    If chk < 999 Then
+                    If chk <= 999 Then
                         If TZlevel4 = 2 Then chk = chk * 10
                         TZ14 = CInt2Byte((chk And &HFF00) \ 256)
                         TZ24 = CInt2Byte(chk)
