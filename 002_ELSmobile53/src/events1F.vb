@@ -87,6 +87,7 @@ Friend Class events1F
         TXT_DeviceName.Text = ""
         lastDeviceName = "dfgfdgdfgd"
         lvEventList.Items.Clear()
+        tvDevices.SelectedNode = Nothing
         tvDevices.Nodes.Clear()
         FormShown = False
 
@@ -1668,6 +1669,7 @@ EVTTXT:
         lastDeviceName = "dfgfdgdfgd"
         lvEventList.Items.Clear()
 
+        tvDevices.SelectedNode = Nothing
         tvDevices.Nodes.Clear()
 
         ' Lists are read by index 0 to 19, and the first empty list ends the scan.
