@@ -34,6 +34,7 @@ Namespace skwsock4
                     client = New TcpClient()
                     client.Connect(host, port)
                 ElseIf client IsNot Nothing Then
+                    client.Client.Close()   ' the socket itself, so a linger of 0 resets the link
                     client.Close()
                     client = Nothing
                 End If

@@ -47,6 +47,9 @@ Public Class DalvobexTests
         Return s.Select(Function(c) CByte(AscW(c))).ToArray()
     End Function
 
+    ' Set by Serve when the link ended in a reset rather than a normal close.
+    Private Shared sawReset As Boolean
+
     ' A device on a loopback port: after each chunk it gets every byte not yet answered and
     ' returns its reply (Nothing while the request is incomplete, an empty array for none). A
     ' reset link or a stopped listener ends it.
@@ -63,6 +66,7 @@ Public Class DalvobexTests
                 Loop
             End Using
         Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is SocketException
+            sawReset = True
         End Try
     End Sub
 
@@ -70,6 +74,7 @@ Public Class DalvobexTests
     Private Shared Function Run(ByVal device As Func(Of Byte(), Byte()), ByVal job As Func(Of dalbevio, Integer)) As Integer
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
+        sawReset = False
         Dim dev As Task = Task.Run(Sub() Serve(listener, device))
         Dim sock As New skwsock4.xsock("127.0.0.1", CType(listener.LocalEndpoint, IPEndPoint).Port)
         Dim dal As New dalbevio()
@@ -372,6 +377,7 @@ Public Class DalvobexTests
                                                                         End Function))
         Assert.Equal("55C11EE383030102", info)
         Assert.Equal("[RST] OK", reset)
+        Assert.True(sawReset)
     End Sub
 
     <Fact>
