@@ -268,13 +268,12 @@ Friend Class rfioconfigF
         End With
         If r <> DialogResult.OK Then Exit Sub
         ' With RestoreDirectory False the dialog leaves the current directory at the chosen
-        ' folder, so CurDir is remembered as the last-used folder. The next two lines switch back
+        ' folder, so CurDir is remembered as the last-used folder. The ChDir below switches back
         ' to WorkingDir0.
         fpath = CurDir()
         SaveSetting(AppTitle, "Settings", "rfioconfigF_LastUsedDir", fpath)
         MousePointer = 13
         Pause(50)
-        ChDrive(Microsoft.VisualBasic.Left(WorkingDir0, 2))
         ChDir(WorkingDir0)
         '
         ioDesc = ""
@@ -353,7 +352,6 @@ Bad_Data:
         SaveSetting(AppTitle, "Settings", "rfioconfigF_LastUsedDir", fpath)
         MousePointer = 11
         Pause(50)
-        ChDrive(Microsoft.VisualBasic.Left(WorkingDir0, 2))
         ChDir(WorkingDir0)
         '
         ioCfg32Desc = BuildIOConfig16x2()
