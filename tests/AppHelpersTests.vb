@@ -16,8 +16,15 @@ Public Class AppHelpersTests
         Dim d As String = TempDir(), cwd As String = Environment.CurrentDirectory
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(ELS_MOBILE).Assembly.Location), "ELSmobile.lng"), Path.Combine(d, "ELSmobile.lng"))
         DLL_CloseDatabase()
+        FUNCTIONS1.addReg("SOUND", "TRUE")
+        FUNCTIONS1.addReg("DEBUGMODE", "yes")
 
         Assert.True(ELS_MOBILE.StartUp(d))
+        FUNCTIONS1.addReg("SOUND", "")
+
+        ' on only when the registry value is "TRUE"
+        Assert.Equal({True, False}, {ELS_MOBILE.SOUND, ELS_MOBILE.DO_DEBUGMODE})
+        ELS_MOBILE.SOUND = False
 
         Assert.Equal(d & Path.DirectorySeparatorChar, ELS_MOBILE.WorkingDir)
         Assert.NotEqual("str" & LANGUAGEFILE.txtMon, FUNCTIONS1.t(LANGUAGEFILE.txtMon))

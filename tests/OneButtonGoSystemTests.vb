@@ -1,4 +1,5 @@
 Imports Microsoft.Win32
+Imports System.Reflection
 Imports ELSdll
 Imports ELSmobile53
 
@@ -30,16 +31,24 @@ Public Class OneButtonGoSystemTests
         m.Close()
     End Sub
 
-    ' #23: only ELS Pro devices: no question, straight to the radio, which finds no stick.
+    ' #23: only ELS Pro devices: no question, straight to the radio, which finds no stick. With
+    ' sound on, its start and stop sounds from the data folder play.
     <Fact>
     Public Sub OneButtonGoByRadioStopsAtMissingStick()
         ToDo(&H47, &H1234)
+        For Each w In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.wav")
+            File.Copy(w, WorkingDir & Path.GetFileName(w))
+        Next
         Dim m = Forms.mainF
         m.Show()
+        SOUND = True
         Using b As New Boxes()
             m.btnOneButtonGo.PerformClick()
             Assert.Equal({t(122)}, b.Texts)
         End Using
+        SOUND = False
+        Dim player = GetType(API_DECLARES).GetField("Player", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Assert.Equal(WorkingDir & "OBGstop.wav", CType(player, Media.SoundPlayer).SoundLocation)
         Assert.Equal({"47.00001234  Door"}, m.lstToDo.Items.Cast(Of String)())
         m.Close()
     End Sub
@@ -157,12 +166,14 @@ Public Class OneButtonGoSystemTests
     End Sub
 
     ' #59: the link is set up without DlgMF.dat; a radio send without stick ends in error 200,
-    ' a device type other than 47 in error 5, and the link is free again after each.
+    ' a device type other than 47 in error 5, and the link is free again after each. In debug
+    ' mode the command sent shows in the debug window.
     <Fact>
     Public Sub RadioSendWithoutStick()
         Assert.True(Create_DomCom())
         DC_Initialize()
         Dim ret As String = "x"
+        DO_DEBUGMODE = True
         Using b As New Boxes()
             Assert.False(Send_DomCom("47", "00001234", "Door", DC_CMD_GETVERSION, -1, ret))
             Assert.False(Send_DomCom("15", "00001234", "Door", DC_CMD_GETVERSION, -1, ret))
@@ -171,6 +182,9 @@ Public Class OneButtonGoSystemTests
             Assert.Contains(t(122), b.Texts(0))
             Assert.Contains("Unknown device type: 15.!", b.Texts(1))
         End Using
+        DO_DEBUGMODE = False
+        Dim lv = Forms.debugvlistF.lvDebug
+        Assert.Equal({StringS("-", 150), "Command: Q .........."}, Enumerable.Range(0, lv.VirtualListSize).Select(Function(i) lv.Items(i).SubItems(1).Text))
         Assert.Equal("", ret)
         Assert.False(DC_Busy)
     End Sub

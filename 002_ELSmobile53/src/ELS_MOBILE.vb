@@ -65,6 +65,8 @@ Module ELS_MOBILE
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ExampleVendor\ELSmobile").Close()
         Dim lang As String = readReg("LANGUAGE")
         If lang = "" Then lang = "EN"
+        DO_DEBUGMODE = (readReg("DEBUGMODE") = "TRUE")
+        SOUND = (readReg("SOUND") = "TRUE")
         Array.Clear(LG, 0, LG.Length)
         If Not LoadTextFile(WorkingDir & "ELSmobile.lng", lang) Then Return False
         LG_GR = (lang = "GR")
