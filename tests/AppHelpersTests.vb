@@ -16,6 +16,7 @@ Public Class AppHelpersTests
         Dim d As String = TempDir(), cwd As String = Environment.CurrentDirectory
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(ELS_MOBILE).Assembly.Location), "ELSmobile.lng"), Path.Combine(d, "ELSmobile.lng"))
         DLL_CloseDatabase()
+        Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\ExampleVendor\ELSmobile").Close()
         FUNCTIONS1.addReg("SOUND", "TRUE")
         FUNCTIONS1.addReg("DEBUGMODE", "yes")
 

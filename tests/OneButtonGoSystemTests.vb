@@ -145,6 +145,7 @@ Public Class OneButtonGoSystemTests
         Dim names = {"ACTISYS_COMPORT", "TLPORT", "TLPORTADDR", "PC_COMPORT", "PC_COMPORTADDR"}
         Dim vals = {"COM3:", "COM5:", "35.0000ABCD", "IR", "COM4"}
         Dim old = names.Select(Function(n) readReg(n)).ToArray()
+        Registry.CurrentUser.CreateSubKey(KEY).Close()
         Try
             For i = 0 To 4
                 addReg(names(i), vals(i))
