@@ -29,6 +29,8 @@ Partial Public Class dalbevio
 
         TslLen = Len(PtgEvent)
         Op = Mid(PtgEvent, 1, 1)
+        ' Text comparison cannot tell "t" from "T", so the lowercase product-table op gets its own key.
+        If String.CompareOrdinal(Op, "t") = 0 Then Op = "tp"
 
         ' Option Compare Text makes these string matches case-insensitive, so "a" to "f" also
         ' enter the first branch.
@@ -187,7 +189,7 @@ Partial Public Class dalbevio
                         bTslNachricht(1) = &HF6                'Unbekanntes Kommando
                 End Select
 
-            Case "t"
+            Case "tp"
                 If TslLen <> 13 Then
                     Return CreateUndefEvent()
                 End If
