@@ -418,10 +418,8 @@ Partial Public Class dalbevio
 				ixretinfo = retinfo
 				retinfo = TranslatePtgEvent(currentidx, ixretinfo)
 			Case Else
-				' Low commands other than Q end here with False and retcode -4 although they were
-				' sent.
-				retcode = -4
-				Exit Function
+				' Low commands other than Q need no further handling of the reply once sent.
+				retcode = 0
 		End Select
 
 		SendToPTG = True
