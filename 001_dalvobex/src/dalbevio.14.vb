@@ -619,7 +619,7 @@ Partial Public Class dalbevio
                     ' CByte requires block Mod 256 to lie between 0 and 255.
                     sendbuf(TYP_ISDN_TA) = CByte(block Mod 256) ' 0 - alle Byte auf 0 setzen und bzw 255     255(FF) nur Chip ID löschen 0xFF
                 Case Chr(204)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 9 + MOD16(Eprom_dLen + 4)
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
