@@ -558,16 +558,16 @@ Partial Public Class dalbevio
                                 bz3 = 255
                                 bz4 = 255
                             End If
-                            ' Packs one interval into three bytes. Byte one holds the low two bits
-                            ' of the from-minute in bits 3-2 and bits 5-4 of the from-hour in bits
+                            ' Packs one interval into three bytes. Byte one holds the low six bits
+                            ' of the from-minute in bits 7-2 and bits 5-4 of the from-hour in bits
                             ' 1-0. Byte two holds the low nibble of the from-hour in its high
                             ' nibble and bits 4-1 of the to-hour in its low nibble. Byte three
                             ' holds bit 0 of the to-hour in bit 7 and the to-minute in bits 6-0.
-                            ' Only 6 bits of the from-hour, 2 of the from-minute, 5 of the to-hour
+                            ' Only 6 bits of the from-hour, 6 of the from-minute, 5 of the to-hour
                             ' and 7 of the to-minute reach the frame, and higher bits are dropped
                             ' without notice. Example: 8, 1 to 17, 30 packs to 4, 136, 158, and
-                            ' the 255 filler of an empty interval packs to 15, 255, 255.
-                            sendbuf(index) = CByte((bz2 And &H3) * 4 + (bz1 And &H30) \ 16)
+                            ' the 255 filler of an empty interval packs to 255, 255, 255.
+                            sendbuf(index) = CByte((bz2 And &H3F) * 4 + (bz1 And &H30) \ 16)
                             index = index + 1
                             sendbuf(index) = CByte((bz3 And &H1E) \ 2 + (bz1 And &HF) * 16)
                             index = index + 1
@@ -589,7 +589,7 @@ Partial Public Class dalbevio
                                 bz4 = 255
                             End If
                             ' Same packing as the weekday rows.
-                            sendbuf(index) = CByte((bz2 And &H3) * 4 + (bz1 And &H30) \ 16)
+                            sendbuf(index) = CByte((bz2 And &H3F) * 4 + (bz1 And &H30) \ 16)
                             index = index + 1
                             sendbuf(index) = CByte((bz3 And &H1E) \ 2 + (bz1 And &HF) * 16)
                             index = index + 1
@@ -659,8 +659,8 @@ Partial Public Class dalbevio
                                     bz4 = 255
                                 End If
                                 ' Same three-byte packing as the ACM3 branch; an empty interval
-                                ' goes out as 15, 255, 255.
-                                sendbuf(index) = CByte((bz2 And &H3) * 4 + (bz1 And &H30) \ 16)
+                                ' goes out as 255, 255, 255.
+                                sendbuf(index) = CByte((bz2 And &H3F) * 4 + (bz1 And &H30) \ 16)
                                 index = index + 1
                                 sendbuf(index) = CByte((bz3 And &H1E) \ 2 + (bz1 And &HF) * 16)
                                 index = index + 1
