@@ -251,7 +251,9 @@ Partial Public Class dalbevio
 eh:
         ie = Err.Number
         em = Err.Description
-        Resume Next
+        retinfo = ie & ": " & em
+        Modem_Send = False
+        Exit Function
     End Function
 
     Private Function Modem_Connect(DeviceTyp As Byte, ByRef retinfo As String) As Integer
