@@ -527,7 +527,7 @@ endloop1:
         ' Here the reply is cut to the expected length and checked instead of being reported as a
         ' timeout.
         If ProtSent AndAlso IsAcmDevice AndAlso UseIRDongle AndAlso Not IsTCP Then
-            If recb01 > 12 AndAlso len2send >= 12 Then
+            If recb01 > 12 AndAlso len2send >= 12 AndAlso recb01 > len2send Then
                 cmd = "Zuviele Zeichen über IR empfangen."
                 cmd &= "!" & Chr(13) & Chr(10)
                 cmd &= "Die Auswertung wird fortgesetzt mit dem erwarteten Datenanteil."
