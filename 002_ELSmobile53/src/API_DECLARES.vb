@@ -82,8 +82,10 @@ Module API_DECLARES
             Player.SoundLocation = Name
             If PlayLoop Then
                 Player.PlayLooping()
-            Else
+            ElseIf Async Then
                 Player.Play()
+            Else
+                Player.PlaySync()
             End If
  
         Catch ex As Exception
@@ -98,7 +100,7 @@ Module API_DECLARES
         ' Player exists only after PlaySoundFile has run with SOUND on.
         If SOUND = False Then Exit Sub
 
-        Player.Stop()
+        If Player IsNot Nothing Then Player.Stop()
         Pause(200)
     End Sub
 
