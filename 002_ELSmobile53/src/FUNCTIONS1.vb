@@ -168,7 +168,7 @@ Module FUNCTIONS1
         End If
 L0:
         On Error Resume Next
-        Return CInt(erg And &HFFFFFFFFL) ' hier wird bei überlauf > MAXINT ein Fehler erzeugt
+        Return CInt(erg) ' hier wird bei überlauf > MAXINT ein Fehler erzeugt
 L1:
         If v = "" Then
             Resume L0
@@ -732,8 +732,8 @@ L1:
 
     ''' <summary>
     ''' Writes the same 5/4/6/5/6/6 bit layout back into four bytes. Only the low bits of each field
-    ''' are kept, so out-of-range values wrap silently. Only the low 6 bits of xjahr are written,
-    ''' while the reader adds 2000 back.
+    ''' are kept, so out-of-range values wrap silently. xjahr is written as the low 6 bits of its
+    ''' offset from 2000, which the reader adds back.
     ''' </summary>
     Public Sub ReConvert_OEM_ACM_PRO_DateTime(ByRef buffer As Byte(), ByVal idx As Integer, ByVal xtag As Integer, _
                                                 ByVal xmonat As Integer, ByVal xjahr As Integer, ByVal xstunde As Integer, _
@@ -744,7 +744,7 @@ L1:
         Dim total As String = IntToBitString(xtag, 5)
         Dim s As String = IntToBitString(xmonat, 4)
         total = total & s
-        s = IntToBitString(xjahr, 6)
+        s = IntToBitString(xjahr - 2000, 6)
         total = total & s
         s = IntToBitString(xstunde, 5)
         total = total & s
