@@ -166,13 +166,13 @@ Public Class debugvlistF
                 Dim sb As New Text.StringBuilder()
                 Dim i As Integer
                 For i = start To ende
-                    If itmX(i).Selected Then
+                    If lvDebug.SelectedIndices.Contains((i - ptr + MaxItems) Mod MaxItems) Then
                         sb.AppendLine(itmX(i).Text & vbTab & itmX(i).SubItems(1).Text)
                     End If
                 Next
                 If cnt > MaxItems Then
                     For i = start2 To ende2
-                        If itmX(i).Selected Then
+                        If lvDebug.SelectedIndices.Contains((i - ptr + MaxItems) Mod MaxItems) Then
                             sb.AppendLine(itmX(i).Text & vbTab & itmX(i).SubItems(1).Text)
                         End If
                     Next
@@ -259,7 +259,11 @@ Public Class debugvlistF
     Private Sub debugvlistF_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         ' Clearing the flag lets the next instance run the full initialisation in Load.
         debugvlistF_loaded = False
-        'bei unload werden Timers nicht disposed !! ist ja nur ein hide 
+        'Timer ist nicht in components, daher hier stoppen und freigeben
+        If stopTimer1 IsNot Nothing Then
+            stopTimer1.Stop()
+            stopTimer1.Dispose()
+        End If
     End Sub
     ''' <summary>
     ''' The new capacity is only saved here. itmX is sized in Load, so the change takes effect after
