@@ -617,11 +617,11 @@ Do_Exit:
                 ' lvSelectDevice and btnAddDevice47.
                 LCtv.Tag = hex0(DeviceTyp, 2) & hex0(DeviceNumber, 8)
                 If currentDevID = -1 AndAlso foundFlag = False AndAlso LCtv.Name = currentName Then
-                    trgIdx = DeviceID
+                    trgIdx = LCtv.Index
                     foundFlag = True
                 End If
                 If foundFlag = False AndAlso DeviceID = currentDevID Then
-                    trgIdx = DeviceID
+                    trgIdx = LCtv.Index
                     foundFlag = True
                 End If
             End If
@@ -1376,9 +1376,6 @@ Do_Exit:
         End If
         '
         If doRead Then
-            ' The relations are dropped before the reconnect, so a failed reconnect leaves an
-            ' existing device with none.
-            If Not userDefined Then ELS_DBdelLocDev(devIdx)
 
             ' The link is opened again, and the device found must be the same type and number,
             ' otherwise the import is aborted.
@@ -1401,6 +1398,8 @@ Do_Exit:
                 Exit Sub
             End If
             '
+            ' The relations are dropped only after the reconnect found the same device.
+            If Not userDefined Then ELS_DBdelLocDev(devIdx)
             addAuth = 0
             auth_rc = 1
             trpIdx = 0
@@ -1584,7 +1583,6 @@ Do_Exit:
         End If
         '
         If doRead Then
-            If Not userDefined Then ELS_DBdelLocDev(devIdx)
 
             If Not seek_Device(ctrl_Type, ctrl_Number, True) Then
                 Call statusF.PowerOff()
@@ -1605,6 +1603,7 @@ Do_Exit:
                 Exit Sub
             End If
             '
+            If Not userDefined Then ELS_DBdelLocDev(devIdx)
             addAuth = 0
             auth_rc = 1
             trpIdx = 0
