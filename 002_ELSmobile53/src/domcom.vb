@@ -884,7 +884,7 @@ ErrControl:
 			' A nonzero status byte clears the radio timestamp, so the next send normally
 			' broadcasts again instead of reusing the sync word.
 			LastRFTickCount4 = 0
-			Send_STKCom4 = 2 'Busy
+			Send_STKCom4 = 1 'Busy
 			Exit Function
 		End If
 		' RecvBuf(2) is the reply payload length. Zero means the device only acknowledged, and the
