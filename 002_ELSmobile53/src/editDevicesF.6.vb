@@ -91,15 +91,15 @@ Partial Friend Class editDevicesF
                     If dllMID(myText1, 1) = 1 Or dllMID(myText1, 1) = 2 Then
                         plugElsForce = True
                     End If
-                ' crd counts consecutive non-empty radius boxes; Rd2 and Rd3 are ignored when an
-                ' earlier box is empty.
+                ' crd counts consecutive non-empty, non-duplicate radius boxes; Rd2 and Rd3 are
+                ' ignored when an earlier box is empty or duplicated.
                 Case 50, 52, 54  'SPS
                     'build new radius list
                     If Len(TXT_Rd1.Text) > 0 Then
                         crd = crd + 1
-                        If Len(TXT_Rd2.Text) > 0 Then
+                        If Len(TXT_Rd2.Text) > 0 AndAlso Microsoft.VisualBasic.Right(("00000000" & TXT_Rd2.Text), 8) <> Microsoft.VisualBasic.Right(("00000000" & TXT_Rd1.Text), 8) Then
                             crd = crd + 1
-                            If Len(TXT_Rd3.Text) > 0 Then
+                            If Len(TXT_Rd3.Text) > 0 AndAlso Microsoft.VisualBasic.Right(("00000000" & TXT_Rd3.Text), 8) <> Microsoft.VisualBasic.Right(("00000000" & TXT_Rd2.Text), 8) AndAlso Microsoft.VisualBasic.Right(("00000000" & TXT_Rd3.Text), 8) <> Microsoft.VisualBasic.Right(("00000000" & TXT_Rd1.Text), 8) Then
                                 crd = crd + 1
                             End If
                         End If
