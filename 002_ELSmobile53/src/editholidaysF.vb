@@ -23,11 +23,12 @@ Partial Friend Class editholidaysF
 		If DateTimePicker1.Value.Year > 2099 Or DateTimePicker1.Value.Year < 2000 Then
 			MsgBox1(t(56), MsgBoxStyle.Critical, "[!]")
 			'Year out of Range
+			Exit Sub
 		Else
 			ELS_DBwriteHol(holidayNum, SDAY, SMONTH, 20, SYEAR)
 		End If
 		
-		' The dialog closes with OK even after the out-of-range message.
+		' The dialog closes with OK once the holiday is written.
 		DialogResult = System.Windows.Forms.DialogResult.OK
 	End Sub
 	
