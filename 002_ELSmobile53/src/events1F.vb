@@ -592,9 +592,9 @@ CleanUp:
                                 End If
 
                         End Select
+                        dllSetMID(HEXStr, 20, btrLvl)
+                        ELS_DBsetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr)
                     End If
-                    dllSetMID(HEXStr, 20, btrLvl)
-                    ELS_DBsetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr)
                 End If
                 ' Up to 200 blocks are read, and 0.005 per block spreads them over the bar.
                 For EvtBlockNo = 0 To 199
@@ -651,9 +651,9 @@ CleanUp:
                                 End If
 
                         End Select
+                        dllSetMID(HEXStr, 20, btrLvl)
+                        ELS_DBsetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr)
                     End If
-                    dllSetMID(HEXStr, 20, btrLvl)
-                    ELS_DBsetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr)
                 End If
                 For EvtBlockNo = 0 To 199
 
@@ -1056,6 +1056,7 @@ CleanUp:
                                             'No transponder info found at all
                                             lvItem.SubItems.Add(hex0(trx, 2) & "." & hex0(uid, 8))
                                             lv = New System.Windows.Forms.ListViewItem("->" & hex0(trx, 2) & "." & hex0(uid, 8))
+                                            lv.SubItems.AddRange(New String() {"", "", "", "", ""})
                                             lvEventList.Items.Add(lv)
 
                                         End If
@@ -2181,6 +2182,7 @@ EVTTXT:
             x1 = t(516) & vbNewLine & vbNewLine & FNAME & vbNewLine
             x1 = x1 + t(616) & ": " & Err.Number & " - " & ex.Message
             Call MsgBox1(x1, MsgBoxStyle.Critical, "")
+            If ff > 0 Then FileClose(ff)
 
         End Try
 
