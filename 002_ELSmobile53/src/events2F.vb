@@ -190,7 +190,8 @@ Public Class events2F
             txt_str = str0(T, 2) & "." & str0(M, 2) & "." & Y
             txt_str2 = str0(I1, 2) & ":" & str0(M1, 2) & ":" & str0(S1, 2)
             tr_no_str = hex0(ereignis(6), 2)
-            ' FF is shown as it stands, and ReverseFlag is left unchanged.
+            ReverseFlag = 0
+            ' FF is shown as it stands, and ReverseFlag stays 0.
             If tr_no_str <> "FF" Then
                 ' Bits 5..0 give the type and bits 7..6 give the flag (0..3), e.g. &HC5 gives type
                 ' "05" and flag 3.
