@@ -121,6 +121,8 @@ NORMAL_USB_GO:
                     bEr = Not Go_For_Protector_Or_Guardian(False)
 
                 Case Else
+                    cleanup_Communication()
+                    StopPlayingSound()
                     Return False
             End Select
 
@@ -142,7 +144,6 @@ NORMAL_USB_GO:
 
         cleanup_Communication()
 
-        AppendText(vbNewLine & t(92))
         If bEr = True Then
             StopPlayingSound()
             PlaySoundFile(WorkingDir & "OBGstop.wav", False, True)
@@ -154,6 +155,7 @@ NORMAL_USB_GO:
             End If
         Else
             StopPlayingSound()
+            AppendText(vbNewLine & t(92))
             PlaySoundFile(WorkingDir & "OBGsuccess.wav", False, True)
         End If
 
