@@ -784,7 +784,7 @@ neuw:
                     thing = "OBG: error reading block " & a & " of " & strProtector & " [0162]"
                     PDA_log(thing)
                     AppendText(t(45) & vbNewLine)
-                    ELS_DBwriteEvents(0, 0, 0, 0, 0)
+                    ELS_DBwriteProtectorEvents(0, 0, 0, 0, 0)
                     Exit Function
                 Else
                     ELS_DBwriteProtectorEvents(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, a, Mid(bf, 1, 100), aqErr)
