@@ -73,7 +73,7 @@ Partial Friend Class onebuttongoF
         '
         Me.btnStop.BackColor = System.Drawing.Color.Red
         Me.btnStop.Cursor = System.Windows.Forms.Cursors.Default
-        Me.btnStop.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnStop.DialogResult = System.Windows.Forms.DialogResult.None
         Me.btnStop.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.btnStop.ForeColor = System.Drawing.Color.Black
         Me.btnStop.Location = New System.Drawing.Point(137, 8)
