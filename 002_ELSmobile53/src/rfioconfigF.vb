@@ -368,6 +368,7 @@ Exit_Here:
 
         Exit Sub
 Error_Handler:
+        If file_id <> 0 Then FileClose(file_id)
         Display_ErrMsg(Err, Name, "SaveIOConfig", "", False)
         Resume Exit_Here
     End Sub
