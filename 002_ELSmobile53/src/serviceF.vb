@@ -748,7 +748,7 @@ ende:
 		Else
 			If ELS4PDA_SERVICE Then
 				Select Case elspower
-					Case 1
+					Case 0
 						AddToList("Low-Power-Mode: " & t(191))
 					Case 2
 						AddToList("Low-Power-Mode: " & t(190))
@@ -1298,7 +1298,7 @@ NEXT_STEP:
 		Else
 			If ELS4PDA_SERVICE Then
 				Select Case elspower
-					Case 1
+					Case 0
 						AddToList("Low-Power-Mode: " & t(191))
 					Case 2
 						AddToList("Low-Power-Mode: " & t(190))
