@@ -311,6 +311,24 @@ Public Class DalvobexTests
     End Sub
 
     <Fact>
+    Public Sub Dom_TimeZoneProgramPacksEachIntervalIntoThreeBytes()
+        Dim info As String = "", sent() As Byte = Nothing, dev = DomDevice(20, True)
+        Assert.Equal(-4, Run(Function(r)
+                                Dim a() As Byte = dev(r)
+                                If a IsNot Nothing AndAlso sent Is Nothing Then sent = r
+                                Return a
+                            End Function, Function(d)
+                                              Dim z(7, 3, 4) As Byte
+                                              z(1, 1, 1) = 8 : z(1, 1, 2) = 30 : z(1, 1, 3) = 17 : z(1, 1, 4) = 30
+                                              d.ZZoneCount = 1
+                                              d.Set_ZZoneBuf7(0, 0, z)
+                                              Return Send(d, 20, "L", info, True)
+                                          End Function))
+        ' zone 0, then 08:30 to 17:30 as 30 << 2 + 0, 8 << 4 + 17 >> 1, 128 + 30; an empty interval is all 255
+        Assert.Equal(New Byte() {0, 120, 136, 158, 255, 255, 255}, sent.Skip(8).Take(7).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub But_ReadsSerialNumberPacketByPacket()
         Dim codes As New List(Of Byte()), info As String = ""
         Assert.Equal(0, Run(BiDevice(codes), Function(d) Send(d, 22, "N", info)))
@@ -364,6 +382,11 @@ Public Class DalvobexTests
         Assert.Equal(0, Run(PtgDevice("I3C02123000"), Function(d) Send(d, 24, "V", info)))
         Assert.Equal(New Byte() {&HE9, 1, 3, 20, 1, 12, 30, 255, 255, 255}, Bytes(info))
         Assert.Equal(-8, Run(PtgDevice("I3C02123000", 1), Function(d) Send(d, 24, "V", info)))
+        ' setting the clock is a low command too: sent and acknowledged, it succeeds
+        Assert.Equal(0, Run(PtgDevice("I3C02123000"), Function(d) Send(d, 24, "D", info)))
+        ' a lower-case "t" is a product-table event (sub-op 1 unknown: F7), not a Thekla one (F0)
+        Assert.Equal(0, Run(PtgDevice("t3C0212300100"), Function(d) Send(d, 24, "V", info)))
+        Assert.Equal(&HF7, AscW(info(0)))
     End Sub
 
     <Fact>

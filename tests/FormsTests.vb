@@ -48,15 +48,23 @@ Public Class FormsTests
 
     <Fact>
     Public Sub HolidayListOpensEditorAndShowsSavedDate()
-        Dim ed = Forms.editholidaysF
+        Dim ed = Forms.editholidaysF, afterOutOfRange As DialogResult = DialogResult.OK
         AddHandler ed.Shown, Sub()
+                                 ' a year past 2099 is refused and the dialog stays open for another date
+                                 ed.DateTimePicker1.Value = New Date(2100, 1, 1)
+                                 ed.BUT_Set.PerformClick()
+                                 afterOutOfRange = ed.DialogResult
                                  ed.DateTimePicker1.Value = New Date(2031, 5, 17)
                                  ed.BUT_Set.PerformClick()
                              End Sub
         Dim m = Forms.mainF
         m.Show()
         m.lstHolidays.SelectedIndex = 4
-        m.btnHolidays.PerformClick()
+        Using answerer As New Boxes()
+            m.btnHolidays.PerformClick()
+            Assert.Equal({t(56)}, answerer.Texts)
+        End Using
+        Assert.Equal(DialogResult.None, afterOutOfRange)
         Assert.Equal("5: 17.05.2031", m.lstHolidays.Items(4))
         m.Close()
     End Sub
