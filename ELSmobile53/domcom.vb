@@ -81,7 +81,7 @@ Module domcom
 		
 		Dim LineX As String
 		Dim Elem() As String = New String() {"", "", ""}
-		Dim xCnt As Integer
+		Dim RowIdx As Integer
 		
 		Dim FN As Integer
 		Try
@@ -97,14 +97,14 @@ Module domcom
                 Elem = Split(LineX, vbTab, 3, CompareMethod.Text)
                 If Elem.Length = 3 Then
                     '====
-                    Dim KnxCode As String = Elem(0)
-                    xCnt = valHexStrI(Right(Elem(1), 2))
+                    Dim CmdCode As String = Elem(0)
+                    RowIdx = valHexStrI(Right(Elem(1), 2))
                     Dim DescX As String = Elem(2)
                     ' A later line with the same row overwrites the earlier one.
-                    DlgMF(xCnt, 0) = KnxCode
-                    DlgMF(xCnt, 1) = Elem(1)
+                    DlgMF(RowIdx, 0) = CmdCode
+                    DlgMF(RowIdx, 1) = Elem(1)
                     If DescX = "" Then DescX = "<No command description available>"
-                    DlgMF(xCnt, 2) = DescX
+                    DlgMF(RowIdx, 2) = DescX
                 Else
                     ' Lines with fewer than three fields are skipped.
                     Beep()
@@ -337,13 +337,13 @@ CreateEnd:
 		End If
 		
 		
-		Dim BuildSend As String = Build_SendDeviceDesc(DeviceTyp, DeviceSNr, DeviceDesc)
-		BuildSend = BuildSend & MSG_BoxTimeout
+		Dim MsgText As String = Build_SendDeviceDesc(DeviceTyp, DeviceSNr, DeviceDesc)
+		MsgText = MsgText & MSG_BoxTimeout
 		
 		If LG_GR Then
-			MsgBox1(BuildSend, vbExclamation, "ELS-KOMMUNIKATION")
+			MsgBox1(MsgText, vbExclamation, "ELS-KOMMUNIKATION")
 		Else
-			MsgBox1(BuildSend, vbExclamation, "ELS-COMMUNICATION")
+			MsgBox1(MsgText, vbExclamation, "ELS-COMMUNICATION")
 		End If
 		
 	End Sub
@@ -402,7 +402,7 @@ ErrControl:
 	Public Function Send_DomComX(ByVal DeviceTyp As String, ByVal DeviceSNr As String, ByVal DeviceDesc As String, ByVal cmd2 As String, ByVal BlockNr As Integer, ByRef retinfo As String) As Boolean
 		'===============================
 		Dim xReturn As String
-		Dim ServiceKeyX As String
+		Dim ErrTextX As String
 		Dim Api342Mode As Boolean
 		
 		Dim ret As Integer
@@ -436,7 +436,7 @@ ErrControl:
 		Dim AuswertRetry1 As Integer
 		Dim AuswertRetry2 As Integer
 		
-		Dim Retval As Boolean
+		Dim HadAuswertFehler As Boolean
 		
 		' Only device type "47" is accepted, so Api342Mode is always True past this point. Any
 		' other type raises error 5, which Send_DomCom catches and reports.
@@ -444,8 +444,8 @@ ErrControl:
 			Case "47"
 				Api342Mode = True
 			Case Else
-				ServiceKeyX = using1S("Unknown device type: #.!", DeviceTyp)
-				Err.Raise(5, , ServiceKeyX)
+				ErrTextX = using1S("Unknown device type: #.!", DeviceTyp)
+				Err.Raise(5, , ErrTextX)
 		End Select
 		dalvobex.THK_AESCount = 0
 		
@@ -464,10 +464,10 @@ ErrControl:
 				End If
 			End If
 			
-			Dim LngNr As Byte
+			Dim DevTypB As Byte
 			Dim xDeviceSNr As Integer
 			
-			LngNr = valHexStrB(DeviceTyp)
+			DevTypB = valHexStrB(DeviceTyp)
 			xDeviceSNr = valHexStrI(DeviceSNr)
 			
 			If Api342Mode Then
@@ -491,17 +491,17 @@ ErrControl:
 					' command uses the session key stored by ELSPro_Login, so login must come
 					' first.
 					Case DC_CMD_GETSERIALNO, DC_CMD_PRO_GETAESKEY, DC_CMD_PRO_SENDAUTHENT, DC_CMD_PRO_GETDOMPRODDATA, DC_CMD_PRO_GETDOMPRODDATA_SC
-						Dim stkc As New AES128
-						stkcom4.AESKey32 = StringToHex2x(stkc.ProKey(False), CBool(0))
+						Dim aes As New AES128
+						stkcom4.AESKey32 = StringToHex2x(aes.ProKey(False), CBool(0))
 						If cmd2 = DC_CMD_PRO_GETDOMPRODDATA OrElse cmd2 = DC_CMD_PRO_GETDOMPRODDATA_SC Then
 							dalvobex.PRO_SetAESKeyBuf32(stkcom4.AESKey32, CBool(0))
 						End If
-						stkc = Nothing
+						aes = Nothing
 					Case Else
 						stkcom4.AESKey32 = PRO_AESKey32
 						dalvobex.PRO_SetAESKeyBuf32(PRO_AESKey32, CBool(0))
 				End Select
-				ret = Send_STKCom4(LngNr, xDeviceSNr, bCmd, cmd2, BlockNr, TimeOutX, xReturn)
+				ret = Send_STKCom4(DevTypB, xDeviceSNr, bCmd, cmd2, BlockNr, TimeOutX, xReturn)
 				LastDCReturnCode = ret
 				'==============
 			Else
@@ -512,7 +512,7 @@ ErrControl:
 				Dim AllowDisplayLcd As Boolean = False
 				Dim DomMsgBoxEnabled As Boolean = False
 				Dim ExtraMode2 As Boolean = False
-				ret = dalvobex.Send_Command(LngNr, xDeviceSNr, cmd, BlockNr, TimeoutRetryLimit, TimeOutX, ReceiveRetry2, CheckReceivedDom2, DoMsg2, AllowDisplayLcd, DomMsgBoxEnabled, ExtraMode2, xReturn)
+				ret = dalvobex.Send_Command(DevTypB, xDeviceSNr, cmd, BlockNr, TimeoutRetryLimit, TimeOutX, ReceiveRetry2, CheckReceivedDom2, DoMsg2, AllowDisplayLcd, DomMsgBoxEnabled, ExtraMode2, xReturn)
 			End If
 			
 			If DO_DEBUGMODE Then
@@ -557,7 +557,7 @@ ErrControl:
 						AuswertRetry1 = AuswertRetry1 + 1
 						If AuswertRetry1 <= 3 Then
 							Pause(400)
-							Retval = True
+							HadAuswertFehler = True
 							'Try again
 						Else
 							retinfo = t(123)
@@ -592,9 +592,9 @@ ErrControl:
 								retinfo = EVENT_NO_DATA
 								Return CBool(0)
 							Case Else
-								' Retval records an earlier interpretation error on this command,
+								' HadAuswertFehler records an earlier interpretation error on this command,
 								' so the final timeout text can mention it.
-								If Retval Then
+								If HadAuswertFehler Then
 									If LG_GR Then
 										retinfo = "Zeitüberschreitung (Daten-Kommunikation) mit Auswertefehler.!"
 									Else
@@ -620,7 +620,7 @@ ErrControl:
 					'1 count for each return
 					AuswertRetry2 = AuswertRetry2 + 1
 					If AuswertRetry2 <= 3 Then
-						Retval = True
+						HadAuswertFehler = True
 						'Try again
 					Else
 						If LG_GR Then
@@ -650,7 +650,7 @@ ErrControl:
 							End If
 						End If
 						If TimeoutRetry2 > 3 Then
-							If Retval Then
+							If HadAuswertFehler Then
 								If LG_GR Then
 									retinfo = "Zeitüberschreitung auf Datenabfrage mit Auswertefehler.!"
 								Else
@@ -733,9 +733,9 @@ ErrControl:
 		
 		Dim SendBuf(SendBufSiz - 1) As Byte
 		Dim RecvBuf(RecvBufSiz - 1) As Byte
-		Dim Reserve1 As Byte
-		Dim Reserve2 As Integer
-		Dim DomCom2 As Integer
+		Dim RfSeqNr As Byte
+		Dim WaitMs As Integer
+		Dim AesSeqNr As Integer
 		Dim ret As String
 		Dim xerr As UInteger
 		Dim rcnt As Integer
@@ -787,9 +787,9 @@ ErrControl:
 		' for later sends inside the 2500 ms window. xWrite is cleared at the end, so
 		' SendCmdPacket always receives False.
 		If xWrite Then
-			Dim PassWord As String = StringS("0", 24)
+			Dim SessionId As String = StringS("0", 24)
 			
-			If Handle_DeviceBroadcast4(dTyp, dSNr, PassWord, True) = False Then
+			If Handle_DeviceBroadcast4(dTyp, dSNr, SessionId, True) = False Then
 				Return -999
 			End If
 			SyncWord1 = xBroadcastData._12_SYNCWORD
@@ -807,15 +807,15 @@ ErrControl:
 		LastRFTickCount4 = Get_TickCount()
 		
 		
-		Call dalvobex.Build_PRO_RFCommand(dTypB, dSNrI, bCmd, BlockNr, SyncWord1, SendBuf, Reserve1, DomCom2, Reserve2)
+		Call dalvobex.Build_PRO_RFCommand(dTypB, dSNrI, bCmd, BlockNr, SyncWord1, SendBuf, RfSeqNr, AesSeqNr, WaitMs)
 		' The command builder may ask for a longer timeout than the caller's 1000 ms. The timeout
 		' is only ever raised, never lowered.
-		If Reserve2 > timeout2 Then timeout2 = Reserve2
+		If WaitMs > timeout2 Then timeout2 = WaitMs
 		
 		' SendBuf(0) holds the length of the bytes after it, so one is added. SendBuf(0)=12 sends
 		' 13 bytes.
 		rcnt = CInt(SendBuf(0)) + 1
-		If stkcom4.SendCmdPacket(CByte(&HFF), SendBuf, rcnt, xerr, RecvBuf, CUInt(timeout2), xWrite, Reserve1, DomCom2) = True Then
+		If stkcom4.SendCmdPacket(CByte(&HFF), SendBuf, rcnt, xerr, RecvBuf, CUInt(timeout2), xWrite, RfSeqNr, AesSeqNr) = True Then
 			LastRFTickCount4 = Get_TickCount()
 		Else
 			ret = Hex(xerr)
@@ -856,16 +856,16 @@ ErrControl:
 							Case "2000D0", "2000E0", "3000FF"
 								'STK_ERROR_PHY_ACK_TIMEOUT 20000A00+Toggle Bit (LSB)+Byte2 -> Toggle Bit Fehler
 								'STK_ERROR_WRONG_PHY_ACK_DATA_RECEIVED 30001000+Toggle Bit (LSB)+Byte2 -> Toggle Bit Fehler
-								Dim DishErr As String = ret
+								Dim OrigErr As String = ret
 								Mid(ret, 7, 2) = "XX"
-								aErr = using2S("ErrorCode: # # received.!", DishErr, STKCom_Error(ret))
+								aErr = using2S("ErrorCode: # # received.!", OrigErr, STKCom_Error(ret))
 								DisplayDebug2(aErr, Color.Red, True)
 								Pause(400)
 								Return -5
 							Case "300010"
-								Dim DishErr As String = ret
+								Dim OrigErr As String = ret
 								Mid(ret, 7, 2) = "XX"
-								aErr = using2S("ErrorCode: # # received.!", DishErr, STKCom_Error(ret))
+								aErr = using2S("ErrorCode: # # received.!", OrigErr, STKCom_Error(ret))
 								DisplayDebug2(aErr, Color.Red, True)
 								Pause(400)
 								Return -5
