@@ -39,8 +39,8 @@ Module REGISTRY1
             Return True
 
         Catch eX As Exception
-            Dim GOUTEXTT As String = USINGX.using2S("Error: Registry.CreateSubKey(#, #)", sKeyName, sNewSubKeyName) + vbCrLf + eX.Message
-            FUNCTIONS1.MsgBox1(GOUTEXTT, vbExclamation, "")
+            Dim ErrText As String = USINGX.using2S("Error: Registry.CreateSubKey(#, #)", sKeyName, sNewSubKeyName) + vbCrLf + eX.Message
+            FUNCTIONS1.MsgBox1(ErrText, vbExclamation, "")
         End Try
         Return False
     End Function
@@ -79,8 +79,8 @@ Module REGISTRY1
             Return True
 
         Catch eX As Exception
-            Dim GOUTEXTT As String = USINGX.using2S("Error: Registry.SetValue(#, #)", sValueName, vValueSetting) + vbCrLf + eX.Message
-            FUNCTIONS1.MsgBox1(GOUTEXTT, vbExclamation, "")
+            Dim ErrText As String = USINGX.using2S("Error: Registry.SetValue(#, #)", sValueName, vValueSetting) + vbCrLf + eX.Message
+            FUNCTIONS1.MsgBox1(ErrText, vbExclamation, "")
         End Try
         Return False
     End Function
@@ -113,8 +113,8 @@ Module REGISTRY1
             Return True
 
         Catch eX As Exception
-            Dim GOUTEXTT As String = USINGX.using1S("Error: Registry.GetValue(#)", sValueName) + vbCrLf + eX.Message
-            FUNCTIONS1.MsgBox1(GOUTEXTT, vbExclamation, "")
+            Dim ErrText As String = USINGX.using1S("Error: Registry.GetValue(#)", sValueName) + vbCrLf + eX.Message
+            FUNCTIONS1.MsgBox1(ErrText, vbExclamation, "")
         End Try
         Return False
     End Function
