@@ -25,7 +25,7 @@ Module DLL_FUNCTIONS
         Dim m As String
         Dim dkey As String
         Dim iELS As Integer
-        Dim dummy As Integer
+        Dim devID As Integer
         Dim tID As Integer
 
         ' Runs only when none of the device slots 0 to 199 is occupied, so an existing database is
@@ -85,57 +85,57 @@ Module DLL_FUNCTIONS
         ' CInt(Rnd() * 1000) adds 0 to 1000, so serials never decrease but two devices can get the
         ' same one. For example, Rnd = 0.4567 adds 457, giving -267255351 on the first step.
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(21, iELS)
+        devID = ELS_DBnewDevice(21, iELS)
         ' Names are padded with 40 spaces, and Check_Database reads back the first 40 characters.
-        ELS_DBsetELSdevice(dummy, 21, iELS, "ELS-P" & Space(40), dkey)
+        ELS_DBsetELSdevice(devID, 21, iELS, "ELS-P" & Space(40), dkey)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(50, iELS)
-        ELS_DBsetELSdevice(dummy, 50, iELS, "ELS AccessManager 32" & Space(40), dkey34)
+        devID = ELS_DBnewDevice(50, iELS)
+        ELS_DBsetELSdevice(devID, 50, iELS, "ELS AccessManager 32" & Space(40), dkey34)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(52, iELS)
-        ELS_DBsetELSdevice(dummy, 52, iELS, "ELS AccessManager 34" & Space(40), dkey36)
+        devID = ELS_DBnewDevice(52, iELS)
+        ELS_DBsetELSdevice(devID, 52, iELS, "ELS AccessManager 34" & Space(40), dkey36)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(54, iELS)
-        ELS_DBsetELSdevice(dummy, 54, iELS, "ELS AccessManager 36" & Space(40), dkey38)
+        devID = ELS_DBnewDevice(54, iELS)
+        ELS_DBsetELSdevice(devID, 54, iELS, "ELS AccessManager 36" & Space(40), dkey38)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(64, iELS)
-        ELS_DBsetELSdevice(dummy, 64, iELS, T(523) & Space(40), dkeyP_BDE)
+        devID = ELS_DBnewDevice(64, iELS)
+        ELS_DBsetELSdevice(devID, 64, iELS, T(523) & Space(40), dkeyP_BDE)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(65, iELS)
-        ELS_DBsetELSdevice(dummy, 65, iELS, T(524) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(65, iELS)
+        ELS_DBsetELSdevice(devID, 65, iELS, T(524) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(71, iELS)
-        ELS_DBsetELSdevice(dummy, 71, iELS, "ELS Pro" & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(71, iELS)
+        ELS_DBsetELSdevice(devID, 71, iELS, "ELS Pro" & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(73, iELS)
-        ELS_DBsetELSdevice(dummy, 73, iELS, T(539) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(73, iELS)
+        ELS_DBsetELSdevice(devID, 73, iELS, T(539) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(75, iELS)
-        ELS_DBsetELSdevice(dummy, 75, iELS, T(540) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(75, iELS)
+        ELS_DBsetELSdevice(devID, 75, iELS, T(540) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(77, iELS)
-        ELS_DBsetELSdevice(dummy, 77, iELS, T(541) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(77, iELS)
+        ELS_DBsetELSdevice(devID, 77, iELS, T(541) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(79, iELS)
-        ELS_DBsetELSdevice(dummy, 79, iELS, T(542) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(79, iELS)
+        ELS_DBsetELSdevice(devID, 79, iELS, T(542) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(33, iELS)
-        ELS_DBsetELSdevice(dummy, 33, iELS, T(611) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(33, iELS)
+        ELS_DBsetELSdevice(devID, 33, iELS, T(611) & Space(40), dkeyP)
 
         iELS = iELS + CInt(Rnd() * 1000)
-        dummy = ELS_DBnewDevice(34, iELS)
-        ELS_DBsetELSdevice(dummy, 34, iELS, T(612) & Space(40), dkeyP)
+        devID = ELS_DBnewDevice(34, iELS)
+        ELS_DBsetELSdevice(devID, 34, iELS, T(612) & Space(40), dkeyP)
 
         If LG_GR Then
             m = "Demo-Transponder werden erzeugt ..."
@@ -196,7 +196,7 @@ Module DLL_FUNCTIONS
     ''' gets exactly one prompt.
     ''' </summary>
     Function checkPassword() As Boolean
-        Dim cvs As String
+        Dim pwInput As String
         Dim pw As String
         checkPassword = False
 
@@ -209,11 +209,11 @@ Module DLL_FUNCTIONS
         If DB_CheckPassword(pw) > 0 Then
             checkPassword = True
         Else
-            cvs = InputBox(T(236), "[!]")
+            pwInput = InputBox(T(236), "[!]")
             ' A cancelled InputBox gives an empty string, so this repeats the probe that already
             ' failed and returns False.
-            cvs = cvs + New String(dllChr(0), 8)
-            If DB_CheckPassword(cvs) > 0 Then
+            pwInput = pwInput + New String(dllChr(0), 8)
+            If DB_CheckPassword(pwInput) > 0 Then
                 checkPassword = True
             End If
         End If
