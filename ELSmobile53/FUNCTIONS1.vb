@@ -31,7 +31,7 @@ Module FUNCTIONS1
     End Function
 
     Function ELSPro_Exists(ByRef OtherExists As Boolean) As Boolean ' E4100
-        Dim fabnr As String
+        Dim devName As String
         Dim i As Integer, ELSI As Integer, b1 As Byte
         Dim cntELSW As Integer = 0
         Dim cntOther As Integer = 0
@@ -39,9 +39,9 @@ Module FUNCTIONS1
         ' Fresh buffers each pass, so nothing from the previous slot carries over. Only slots
         ' where the call returns 1 are counted.
         For i = 0 To 199
-            fabnr = New String(dllChr(0), 41)
-            Dim typ As String = New String(dllChr(0), 21)
-            If ELS_DBgetELSdevice(i, b1, ELSI, fabnr, typ) = 1 Then
+            devName = New String(dllChr(0), 41)
+            Dim dkey As String = New String(dllChr(0), 21)
+            If ELS_DBgetELSdevice(i, b1, ELSI, devName, dkey) = 1 Then
                 Select Case b1
                     Case Asc("G")
                         cntELSW += 1   ' ELSW
@@ -246,15 +246,15 @@ L1:
     End Sub
 
     Private Function PauseTimer(ByVal msec As Integer, ByVal mode As Integer) As Boolean
-        Dim elapsed As Integer
+        Dim tickNow As Integer
         Select Case mode
             Case TIMER_START : PauseTime = GetTickCount : FinishTime = msec
             Case TIMER_DONE
-                elapsed = GetTickCount ' wird nach 49d tage 10 h überlaufen
+                tickNow = GetTickCount ' wird nach 49d tage 10 h überlaufen
                 ' A GetTickCount wraparound since the start also ends the wait. PauseTime and
                 ' FinishTime are module-level, so a Pause reached again through DoEvents
                 ' overwrites the outer wait.
-                If PauseTime > elapsed OrElse elapsed - PauseTime >= FinishTime Then ' Überlauf (ca. 1 sec zu früh) oder abgelaufen
+                If PauseTime > tickNow OrElse tickNow - PauseTime >= FinishTime Then ' Überlauf (ca. 1 sec zu früh) oder abgelaufen
                     FinishTime = 0 ' finished
                     PauseTimer = True
                 End If
@@ -550,7 +550,7 @@ L1:
         Dim x As Integer
         Dim retStr As String
         Dim b1 As Byte
-        Dim internetSupport As String
+        Dim portAddr As String
 
         ACTIVESYNC = False
         PCINFRARED = False
@@ -559,7 +559,7 @@ L1:
         ActisysComPort = 1
 
         retStr = readReg("ACTISYS_COMPORT")
-        internetSupport = readReg("TLPORT")
+        portAddr = readReg("TLPORT")
 
         ActisysComPort = 1
         TLPort = 1
@@ -572,7 +572,7 @@ L1:
             End If
 
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            If (internetSupport = "COM" & b1 & ":") Then ' find the last active port
+            If (portAddr = "COM" & b1 & ":") Then ' find the last active port
                 TLPort = b1
             End If
         Next
@@ -599,17 +599,17 @@ L1:
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         PCcomPort = 1
         retStr = readReg("PC_COMPORT")
-        internetSupport = readReg("PC_COMPORTADDR")
+        portAddr = readReg("PC_COMPORTADDR")
 
         ' After the For loop b1 is 17. So when PC_COMPORTADDR is not "COMn", the range checks
         ' below fail and PCcomPort stays 1.
         If retStr <> "NET (TCP/IP)" Then
-            If Left(internetSupport, 3) = "COM" Then
+            If Left(portAddr, 3) = "COM" Then
                 Try
-                    internetSupport = Right(internetSupport, internetSupport.Length - 3)
+                    portAddr = Right(portAddr, portAddr.Length - 3)
                     ' "COM0" or values above 16 fail the range check later. Non-numbers and values
                     ' above 255 land in the Catch and give 1.
-                    b1 = CByte(internetSupport)
+                    b1 = CByte(portAddr)
                 Catch ex As Exception
                     b1 = 1
                 End Try
@@ -622,7 +622,7 @@ L1:
             ACTIVESYNC = True
             domComDll_setACTIVESYNC(1) ' sonst geht der Direktanschluss nicht! 06-02-16
             PCcomPort = 1
-            HOSTADDR = internetSupport
+            HOSTADDR = portAddr
             domComDll_setHOSTADDR(HOSTADDR)
         ElseIf (retStr = "IR") Then       ' IR-Adapter (Actisys)
             PCINFRARED = True
