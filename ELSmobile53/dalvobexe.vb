@@ -197,15 +197,15 @@ Public Function Get_DateTimeS_1970(ByVal SecondsSince1970 As Double) As String
 End Function
 Private Function Set_DateTimeL_1970(ByVal dt As Date) As Long 'DateTime:= Local date/time; returns seconds since 01.01.1970 (UTC);
     Dim DT_1970 As Date = #1/1/1970#
-    Dim late As Long = DateDiff(DateInterval.Second, DT_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-    If (late < 0) Then Return (0) 'return 0 if date < 1970
-    Return (late)
+    Dim secs As Long = DateDiff(DateInterval.Second, DT_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+    If (secs < 0) Then Return (0) 'return 0 if date < 1970
+    Return (secs)
 End Function
 Public Function Set_DateTimeI_1970(ByVal dt As Date) As Integer 'DateTime:= Local date/time; returns seconds since 01.01.1970 (UTC);
     Dim DT_1970 As Date = #1/1/1970#
-    Dim late As Long = DateDiff(DateInterval.Second, DT_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-    If (late < 0) Then Return (0) 'return 0 if date < 1970
-    Dim i As Integer = CType(late And &HFFFFFFFF, Integer)
+    Dim secs As Long = DateDiff(DateInterval.Second, DT_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+    If (secs < 0) Then Return (0) 'return 0 if date < 1970
+    Dim i As Integer = CType(secs And &HFFFFFFFF, Integer)
     Return (i)
 End Function
 ''' <summary>
