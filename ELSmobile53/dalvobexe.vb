@@ -205,8 +205,7 @@ Public Function Set_DateTimeI_1970(ByVal dt As Date) As Integer 'DateTime:= Loca
     Dim DT_1970 As Date = #1/1/1970#
     Dim secs As Long = DateDiff(DateInterval.Second, DT_1970, dt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
     If (secs < 0) Then Return (0) 'return 0 if date < 1970
-    Dim i As Integer = CType(secs And &HFFFFFFFF, Integer)
-    Return (i)
+    Return CType(secs And &HFFFFFFFF, Integer)
 End Function
 ''' <summary>
 ''' Reads 2 * dLen hex chars from str and writes dLen bytes starting at tBuf(idx).
@@ -214,7 +213,7 @@ End Function
 Private Sub Insert_HexAscii(ByVal idx As Integer, ByVal dLen As Integer, ByVal str As String, ByRef tBuf() As Byte)
     Dim idx2 As Integer = 1
     For i As Integer = 1 To dLen
-        tBuf(idx) = CType(valHexStrB(Mid(str, idx2, 2)), Byte)
+        tBuf(idx) = valHexStrB(Mid(str, idx2, 2))
         idx = idx + 1
         idx2 = idx2 + 2
     Next i
@@ -275,17 +274,16 @@ Private Function UnpackPacket_RF(ByVal DeviceTyp As Byte, ByVal DeviceSNr As Int
     SrcRoute(0) = SourceTyp
     Insert_DeviceSNr(SourceSNr, 1, SrcRoute)
     Dim seconds_since_1970 As Long = Set_DateTimeL_1970(DateTime.UtcNow)
-    Dim rLen As Integer = CInt(recvbufX(0))  'VB6 -> byt auto add one
+    Dim rLen As Integer = recvbufX(0)  'VB6 -> byt auto add one
     ' The output capacity is 250 bytes, so indices 1-250 are cleared before the native call writes
     ' from recvbuf(1).
     Dim d As Integer = recvbuf.Length - 6
     Array.Clear(recvbuf, 1, d)
-    nrets = DIALOGS_unpackPacket3(recvbuf(1), d, recvbufX(1), rLen + 0, pkt_data(0), seconds_since_1970, nrets, SrcRoute(0))
+    nrets = DIALOGS_unpackPacket3(recvbuf(1), d, recvbufX(1), rLen, pkt_data(0), seconds_since_1970, nrets, SrcRoute(0))
     Return (nrets)
 End Function
 Public Function Unpack_PacketData(ByVal DeviceTyp As Byte, ByVal DeviceSNr As Integer, ByVal pktData As String, ByRef bCmd As Byte, ByRef bStat As Byte, ByRef retinfo As String) As Integer
     If _DLL_Mode <> 1 Then Err.Raise(5)
-    Dim vRet As Integer
     Dim sCmd As Byte
     ' An odd trailing hex char is ignored, and d must fit in the length byte recvbufX(0).
     Dim d As Integer = Len(pktData) \ 2
@@ -307,7 +305,6 @@ Public Function Unpack_PacketData(ByVal DeviceTyp As Byte, ByVal DeviceSNr As In
     For i As Integer = start To nrets
         retinfo = retinfo & hex0(recvbuf(i), 2)
     Next i
-    vRet = 0
-    Unpack_PacketData = vRet
+    Return 0
 End Function
 End Module
