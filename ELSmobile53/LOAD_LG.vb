@@ -17,9 +17,9 @@ Module LOAD_LG
 	''' occurs once and none is higher; otherwise it shows one message and returns False.
 	''' </summary>
 	Function LoadTextFile(ByVal f As String, ByVal LgExt As String) As Boolean
-		Dim t As Integer
+		Dim maxNr As Integer
 		Dim st As String
-		Dim i As Boolean
+		Dim inSection As Boolean
 		Dim n As Integer
 		Dim an As String
 		Dim vn As Integer
@@ -35,10 +35,10 @@ Module LOAD_LG
 		
 		Do While Not EOF(vn)
 			an = LineInput(vn)
-			If Not i Then
+			If Not inSection Then
 				' Option Compare Text makes this header match ignore case. Lines before the header
 				' are skipped.
-				i = (an = SectionHeader)
+				inSection = (an = SectionHeader)
 			Else 
 				If Left(LTrim(an), 1) = "[" Then
 					Exit Do
@@ -48,7 +48,7 @@ Module LOAD_LG
 				' 5. Any other line is ignored.
 				If Mid(an, 5, 1) = dllChr(61) Then
 					n = Val(Mid(an, 1, 4))
-					' Numbers outside 1..MAX_SZ are not stored, but they still raise t below,
+					' Numbers outside 1..MAX_SZ are not stored, but they still raise maxNr below,
 					' which then fails the count check.
 					If n > 0 And n <= MAX_SZ Then
 						' An entry that is already filled counts as a duplicate, even one left
@@ -71,8 +71,8 @@ Module LOAD_LG
 						End If
 					End If
 					
-					If n > t Then
-						t = n
+					If n > maxNr Then
+						maxNr = n
 					End If
 				End If
 			End If
@@ -80,14 +80,14 @@ Module LOAD_LG
 		
 		FileClose(vn)
 		
-		' t is the highest number seen, not a count. A missing section gives 0.
-		If t <> MAX_SZ Then
+		' maxNr is the highest number seen, not a count. A missing section gives 0.
+		If maxNr <> MAX_SZ Then
 			st = f & vbCrLf
 			If LgExt = "GR" Then
-				st = st & using2S("hat # Textzeilen in Sektion: #.", t, SectionHeader) & vbCrLf & vbCrLf
+				st = st & using2S("hat # Textzeilen in Sektion: #.", maxNr, SectionHeader) & vbCrLf & vbCrLf
 				st = st & using1I("Erwartet wurden aber # Textzeilen !", MAX_SZ)
 			Else
-				st = st & using2S("Section: # contains # text lines.", SectionHeader, t) & vbCrLf & vbCrLf
+				st = st & using2S("Section: # contains # text lines.", SectionHeader, maxNr) & vbCrLf & vbCrLf
 				st = st & using1I("Expected text lines: #.!", MAX_SZ)
 			End If
 			MsgBox1(st, MsgBoxStyle.Exclamation, "")
