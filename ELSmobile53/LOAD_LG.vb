@@ -10,7 +10,7 @@ Imports System
 ''' </summary>
 Module LOAD_LG
 	Private Const MAX_SZ As Integer = 628
-	Public LG(628) As String
+	Public LG(MAX_SZ) As String
 	
 	''' <summary>
 	''' Reads the section "[LgExt]" of file f into LG. Returns True only if each number 1..MAX_SZ
