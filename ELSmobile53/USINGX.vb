@@ -8,11 +8,7 @@ Module USINGX
 	''' The Short is widened to Integer and passed on.
 	''' </summary>
 	Function using1I16(ByVal u As String, ByVal p1 As Short) As String
-		Dim value As Integer
-		
-		value = p1
-		
-		using1I16 = using1I(u, value)
+		using1I16 = using1I(u, p1)
 	End Function
 	
 	''' <summary>
@@ -49,7 +45,7 @@ Module USINGX
 			' text is not overwritten. Example: "Item # ok" with 123 becomes "Item   # ok", then
 			' "Item 123 ok".
 			ts = Mid(u, 1, ep - 1) & Space(e2) & Mid(u, ep)
-            cdst = CInt(xsrc)
+            cdst = xsrc
 		End If
 		
 		' The "@" pattern right-aligns, so 5 in "###" becomes "  5".
@@ -87,7 +83,7 @@ Module USINGX
 		If xsrc > cdst Then
 			e2 = xsrc - cdst
 			ts = Mid(u, 1, ep - 1) & Space(e2) & Mid(u, ep)
-            cdst = CInt(xsrc)
+            cdst = xsrc
 		End If
 		
 		Mid(ts, ep, cdst) = p1
@@ -99,13 +95,7 @@ Module USINGX
 	''' Both Shorts are widened to Integer and passed on.
 	''' </summary>
 	Function using2I16(ByVal u As String, ByVal p1 As Short, ByVal p2 As Short) As String
-		Dim value1 As Integer
-		Dim value2 As Integer
-		
-		value1 = p1
-		value2 = p2
-		
-		using2I16 = using2I(u, value1, value2)
+		using2I16 = using2I(u, p1, p2)
 	End Function
 	
 	Function using2I(ByVal u As String, ByVal p1 As Integer, ByVal p2 As Integer) As String
@@ -138,7 +128,7 @@ Module USINGX
 			' spaces were inserted ahead of it.
 			da = da + e2
 			ts = Mid(u, 1, ep - 1) & Space(e2) & Mid(u, ep)
-            cdst = CInt(xsrc)
+            cdst = xsrc
 		End If
 		
 		Mid(ts, ep, cdst) = VB6.Format(p1, strS("@", cdst))
@@ -158,7 +148,7 @@ Module USINGX
 			If xsrc1 > cdst1 Then
 				e2 = xsrc1 - cdst1
 				ts = Mid(ts, 1, ep1 - 1) & Space(e2) & Mid(ts, ep1)
-                cdst1 = CInt(xsrc1)
+                cdst1 = xsrc1
 			End If
 			
 			Mid(ts, ep1, cdst1) = VB6.Format(p2, strS("@", cdst1))
