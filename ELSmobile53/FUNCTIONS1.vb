@@ -85,12 +85,10 @@ Module FUNCTIONS1
     ''' </summary>
     Function CIntUInt32(ByVal i As Integer) As UInt32
         '                                                                      ' ausgelagert x4 04-05-18
-        Dim x As Int64
         If i >= 0 Then
             Return i
         Else
-            x = 4294967296L + i
-            Return x
+            Return 4294967296L + i
         End If
 
 
@@ -110,17 +108,13 @@ Module FUNCTIONS1
 
     ' Long ab DWORD
     Function valH8DLoHi_Int(ByVal v As String) As Double ' nur max 8 Stellen
-        Dim x As Integer = valH8ILoHi(v)
-        Dim ret As Double = x
-        Return ret
+        Return valH8ILoHi(v)
     End Function
 
 
     ' Long ab DWORD
     Function valH8DLoHi_UInt(ByVal v As String) As Double ' nur max 8 Stellen
-        Dim x As Int64 = valH8LLoHi(v)
-        Dim ret As Double = x And &HFFFFFFFF
-        Return ret
+        Return valH8LLoHi(v) And &HFFFFFFFF
     End Function
 
     ''' <summary>
@@ -146,8 +140,7 @@ Module FUNCTIONS1
         For i = 7 To 1 Step -2
             v = v + Mid(retinfo, i, 2)
         Next
-        Dim x As Integer = valHexStrI(v)
-        Return x
+        Return valHexStrI(v)
     End Function
 
     ''' <summary>
@@ -156,8 +149,7 @@ Module FUNCTIONS1
     ''' it was computed, 0 if the first parse failed.
     ''' </summary>
     Function valH8ILoHi(ByVal v As String) As Integer
-        Dim x As Integer = valHexStrI(v)
-        v = hex0LoHi(x, 8)
+        v = hex0LoHi(valHexStrI(v), 8)
         Dim erg As Int64
         Dim s As String
         On Error GoTo L1
@@ -177,8 +169,7 @@ L1:
         Resume L0
     End Function
     Function valH8LLoHi(ByVal v As String) As Int64
-        Dim x As Int64 = valHexStrL(v)
-        v = hex0LLoHi(x, 8)
+        v = hex0LLoHi(valHexStrL(v), 8)
         Dim erg As Int64
         Dim s As String
         On Error GoTo L1
@@ -381,9 +372,7 @@ L1:
     End Function
 
     Public Function addReg(ByRef Schluessel As String, ByRef wert As String) As Boolean
-        Dim resultz As Boolean
-        resultz = SetUserKeyString("Software\ExampleVendor\ELSmobile", Schluessel, wert)
-        Return resultz
+        Return SetUserKeyString("Software\ExampleVendor\ELSmobile", Schluessel, wert)
     End Function
 
     ''' <summary>
@@ -666,14 +655,12 @@ L1:
             fn = Msg & "." & Ext
             If FileExists(fn, False) = False Then Return fn
         Next
-        Msg = FileName & "-xx" & "." & Ext
-        Return Msg
+        Return FileName & "-xx" & "." & Ext
     End Function
 
 
     Function ExtractFileName(ByVal FileName As String) As String
-        Dim d As New FileInfo(FileName)
-        Return d.Name
+        Return New FileInfo(FileName).Name
     End Function
 
 
