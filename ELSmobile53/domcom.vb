@@ -237,7 +237,7 @@ Module domcom
 		Dim xReturn As String
 		Dim RetInfo As String
 		
-		ELS_Cmd = "N"
+		ELS_Cmd = DC_CMD_GETSERIALNO
 		xReturn = ""
 		GotNoAnswer = False
 		dalvobex.Set_AnlagenDevice(CByte(3), PDA_SERIAL_NR) 'IMPORTANT: for also ACM devices !
@@ -555,7 +555,7 @@ ErrControl:
 				Case -8
 					If Api342Mode = False Then
 						AuswertRetry1 = AuswertRetry1 + 1
-						If AuswertRetry1 <= 3 Then
+						If AuswertRetry1 <= MAX_AUSWERT1_RETRY Then
 							Pause(400)
 							HadAuswertFehler = True
 							'Try again
@@ -579,7 +579,7 @@ ErrControl:
 					' Each -5 waits 400 ms here on top of the 400 ms in Send_STKCom4. The fourth
 					' -5 for this command ends the retries.
 					TimeoutRetry = TimeoutRetry + 1
-					If TimeoutRetry <= 3 Then
+					If TimeoutRetry <= MAX_TIMEOUT1_RETRY Then
 						Pause(400)
 						'Try again
 					Else
@@ -587,7 +587,7 @@ ErrControl:
 							' For SendAuthent and GetSerialNo a timeout returns EVENT_NO_DATA
 							' without a message box. ELSPro_Login and ELSPro_Authenticate turn
 							' that into GotNoAnswer.
-							Case DC_CMD_PRO_SENDAUTHENT, "N"
+							Case DC_CMD_PRO_SENDAUTHENT, DC_CMD_GETSERIALNO
 							
 								retinfo = EVENT_NO_DATA
 								Return CBool(0)
@@ -619,7 +619,7 @@ ErrControl:
 					'Received answer with interpretion error
 					'1 count for each return
 					AuswertRetry2 = AuswertRetry2 + 1
-					If AuswertRetry2 <= 3 Then
+					If AuswertRetry2 <= MAX_AUSWERT2_RETRY Then
 						HadAuswertFehler = True
 						'Try again
 					Else
@@ -638,18 +638,18 @@ ErrControl:
 				Case -2
 					'1 count for each failed return
 					TimeoutRetry2 = TimeoutRetry2 + 1
-					If TimeoutRetry2 <= 3 Then
+					If TimeoutRetry2 <= MAX_TIMEOUT2_RETRY Then
 						'Try again
 					Else
 						' A "[0]" reply on the fourth timeout resets the counter, at most three
 						' times. That allows up to 16 attempts in all (4 + 3 × 4).
 						If xReturn = "[0]" Then
 							ExtraTimeoutRetry = ExtraTimeoutRetry + 1
-							If ExtraTimeoutRetry <= 3 Then
+							If ExtraTimeoutRetry <= MAX_TIMEOUT2x_RETRY Then
 								TimeoutRetry2 = 0
 							End If
 						End If
-						If TimeoutRetry2 > 3 Then
+						If TimeoutRetry2 > MAX_TIMEOUT2_RETRY Then
 							If HadAuswertFehler Then
 								If LG_GR Then
 									retinfo = "Zeitüberschreitung auf Datenabfrage mit Auswertefehler.!"
