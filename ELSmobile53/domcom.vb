@@ -814,7 +814,7 @@ ErrControl:
 		
 		' SendBuf(0) holds the length of the bytes after it, so one is added. SendBuf(0)=12 sends
 		' 13 bytes.
-		rcnt = CInt(SendBuf(0)) + 1
+		rcnt = SendBuf(0) + 1
 		If stkcom4.SendCmdPacket(CByte(&HFF), SendBuf, rcnt, xerr, RecvBuf, CUInt(timeout2), xWrite, RfSeqNr, AesSeqNr) = True Then
 			LastRFTickCount4 = Get_TickCount()
 		Else
