@@ -10,10 +10,10 @@ Partial Friend Class editDevicesF
     ''' </summary>
     Private Sub BUT_Save_Click(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles BUT_Save.Click
         Dim NetworkConfig As Byte
-        Dim oldRadius As Integer
+        Dim SerLo As Integer
         Dim myDescr As String
         Dim tmpDevType As Byte
-        Dim plugElsForce As Boolean
+        Dim strictDbMode As Boolean
 
         SavedInThisSession = True
         'Apply changes to DB (only those REALLY needed!!)
@@ -22,7 +22,7 @@ Partial Friend Class editDevicesF
         Dim SpS As Byte 'special function
         Dim OTZ1 As Byte 'override1
         Dim OTZ2 As Byte 'override2
-        Dim myTransponder As String = New String(dllChr(0), 21)
+        Dim trName2 As String = New String(dllChr(0), 21)
         Dim myText As String
         Dim myText1 As String
         Dim myText2 As String
@@ -32,7 +32,7 @@ Partial Friend Class editDevicesF
         Dim t2 As Integer
         Dim chk As Integer
         Dim crd As Integer
-        Dim myDeviceNumber As String = New String(dllChr(0), 21)
+        Dim trName1 As String = New String(dllChr(0), 21)
         myText1 = New String(dllChr(0), 21)
         myText = New String(dllChr(0), 41)
         Dim cnt_add As Integer 'count new transponders
@@ -50,7 +50,7 @@ Partial Friend Class editDevicesF
 
         ' If the device can't be read, tmpDevType stays 0. No type-specific step or capacity
         ' warning below then runs, but the SPS config and the access list are still written.
-        If ELS_DBgetELSdevice(ID2edit, tmpDevType, oldRadius, myText, myText1) = 1 Then
+        If ELS_DBgetELSdevice(ID2edit, tmpDevType, SerLo, myText, myText1) = 1 Then
             myDescr = RTrim(TXT_Description.Text)
             ' Trailing spaces are trimmed, then 41 NULs are appended, so the stored name is always
             ' at least 41 characters even when the box is empty.
@@ -89,7 +89,7 @@ Partial Friend Class editDevicesF
                     End If
                     ' Network config 1 or 2 enables the 300-transponder warning at the end.
                     If dllMID(myText1, 1) = 1 Or dllMID(myText1, 1) = 2 Then
-                        plugElsForce = True
+                        strictDbMode = True
                     End If
                 ' crd counts consecutive non-empty, non-duplicate radius boxes; Rd2 and Rd3 are
                 ' ignored when an earlier box is empty or duplicated.
@@ -209,18 +209,18 @@ Partial Friend Class editDevicesF
                         ELS_DBsetELSdevice2(ID2edit, myELSdevice2data(0))
                     End If
                     If dllMID(myText1, 1) = 1 Or dllMID(myText1, 1) = 2 Then
-                        plugElsForce = True
+                        strictDbMode = True
                     End If
             End Select
-            ' oldRadius is written back exactly as read.
-            ELS_DBsetELSdevice(ID2edit, tmpDevType, oldRadius, myDescr, myText1)
+            ' SerLo is written back exactly as read.
+            ELS_DBsetELSdevice(ID2edit, tmpDevType, SerLo, myDescr, myText1)
             PDA_log("DEV-CONF: device gets new name: " + Mid(TXT_Description.Text, 1, 40) + " [0103]")
         End If
         ' Taken from the record just written. For type 54, byte 1 is now a radius marker or 255,
         ' but NetworkConfig is only tested for types 21, 50 and 52. It must be read before myText1
         ' is reused as a buffer below.
         NetworkConfig = dllMID(myText1, 1)
-        Dim myRadiusList As Byte
+        Dim spsNr As Byte
         Dim TransponderType As Byte
         Dim TZ11 As Byte
         Dim TZ21 As Byte
@@ -237,27 +237,27 @@ Partial Friend Class editDevicesF
         Dim TZlevel5 As Byte
         Dim tzFront As Byte 'timezone front reader
         Dim tzFront2 As Byte
-        Dim trRadius As Integer
+        Dim trNumber As Integer
 
         Dim spsDescrString As String = New String(dllChr(0), 32)
 
         ' Loads the current values, so any parameter rejected or disabled below is written back
         ' unchanged.
-        ELS_readSPSconfig(ID2edit, myRadiusList, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, _
+        ELS_readSPSconfig(ID2edit, spsNr, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, _
                           TZ11, TZ21, TZ12, TZ22, TZ13, TZ23, TZ14, TZ24, tzFront, tzFront2)
 
         If (tmpDevType = 21) Or (tmpDevType = 50) Or (tmpDevType = 52) Or (tmpDevType = 54) Then
-            myRadiusList = 0
+            spsNr = 0
             Try
                 ' A parse failure shows the message and leaves config number 0.
-                myRadiusList = valB(TXT_SpsConfigNum.Text)
+                spsNr = valB(TXT_SpsConfigNum.Text)
             Catch ex As Exception
                 MsgBox1(ex.Message, MsgBoxStyle.Exclamation, "")
             End Try
         End If
         ' The TZlevel1-5 values passed here decide which parameters are accepted: 0 skips a
         ' parameter, and for CAT types 2 means the input is scaled by 10.
-        ELS_getSPSinfo(myRadiusList, spsDescrString, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, spsDescrString, spsDescrString, spsDescrString, spsDescrString)
+        ELS_getSPSinfo(spsNr, spsDescrString, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, spsDescrString, spsDescrString, spsDescrString, spsDescrString)
         Select Case tmpDevType
             Case 21 'SPS 2000
                 If TZlevel1 > 0 Then
@@ -359,18 +359,18 @@ Partial Friend Class editDevicesF
                 End If
         End Select
         ' Written for every device type, even when nothing above changed.
-        ELS_writeSPSconfig(ID2edit, myRadiusList, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, _
+        ELS_writeSPSconfig(ID2edit, spsNr, TZlevel1, TZlevel2, TZlevel3, TZlevel4, TZlevel5, _
                             TZ11, TZ21, TZ12, TZ22, TZ13, TZ23, TZ14, TZ24, tzFront, tzFront2)
 
-        Dim transponderz As Byte
+        Dim locTZ As Byte
 
         ' A transponder that already has a LOC record is counted as unchanged and not rewritten.
         ' Only new ones get a record with value 32. IDs not found in the transponder table are
         ' skipped.
         For i = 0 To LST_Access.Items.Count - 1
             TransponderID = VB6.GetItemData(LST_Access, i)
-            If ELS_DBgetTransponder(TransponderID, TransponderType, trRadius, myDeviceNumber, myTransponder, myText1) = 1 Then
-                If ELS_DBreadLOC(ID2edit, TransponderID, transponderz, t1, t2, chk) = 1 Then
+            If ELS_DBgetTransponder(TransponderID, TransponderType, trNumber, trName1, trName2, myText1) = 1 Then
+                If ELS_DBreadLOC(ID2edit, TransponderID, locTZ, t1, t2, chk) = 1 Then
                     cnt_stay = cnt_stay + 1
                 Else
                     ELS_DBwriteLOC(ID2edit, TransponderID, 32, 0, 0, 0)
@@ -382,7 +382,7 @@ Partial Friend Class editDevicesF
         ' never had a record for this device.
         For i = 0 To LST_NoAccess.Items.Count - 1
             TransponderID = VB6.GetItemData(LST_NoAccess, i)
-            If ELS_DBgetTransponder(TransponderID, TransponderType, trRadius, myDeviceNumber, myTransponder, myText1) = 1 Then
+            If ELS_DBgetTransponder(TransponderID, TransponderType, trNumber, trName1, trName2, myText1) = 1 Then
                 ELS_DBwriteLOC(ID2edit, TransponderID, 255, 0, 0, 0)
                 cnt_del = cnt_del + 1
             End If
@@ -403,7 +403,7 @@ Partial Friend Class editDevicesF
 
             Case 33, 34 'weekday, delta 30
                 ' The 300 limit applies only when network config was 1 or 2.
-                If plugElsForce = True And LST_Access.Items.Count > 300 Then
+                If strictDbMode = True And LST_Access.Items.Count > 300 Then
                     MsgBox1(t(525) & ": " & t(527) & "/" & t(528) & vbNewLine & t(216), MsgBoxStyle.Exclamation, "[!]") 'ELS, BTX, W-BTX in access list more than 300 transponders
                 End If
 
@@ -426,7 +426,7 @@ Partial Friend Class editDevicesF
                 End If
 
             Case 65, 71, 73, 75, 77, 79 'CHAP, LOGIN
-                If plugElsForce = True And LST_Access.Items.Count > 300 Then
+                If strictDbMode = True And LST_Access.Items.Count > 300 Then
                     MsgBox1(t(525) & ": " & t(527) & "/" & t(528) & vbNewLine & t(216), MsgBoxStyle.Exclamation, "[!]") 'CHAP, W-CHAP, FO-CHAP, WL-CHAP in access list more than 300 transponders
                 End If
         End Select
