@@ -3,12 +3,12 @@ Partial Friend Class editDevicesF
 	
 	
 	Private Sub show_dev()
-		Dim qq As Byte
-		Dim SerLo, SpecialFunc As _
+		Dim rdMarker As Byte
+		Dim SerLo, ReaderCnt As _
             Integer
 		
-		Dim ID_Byte, TRD_lng(9) As Byte
-		Dim i_long As Integer
+		Dim ID_Byte, cfgBitz(9) As Byte
+		Dim hwVersion As Integer
 		
         ' Reads below go up to character 40 of Description and character 17 of Extended. Asc and
         ' AscW raise an error on the empty string Mid returns past the end, so these lengths must
@@ -21,8 +21,8 @@ Partial Friend Class editDevicesF
             Exit Sub
         End If
 		' Only element 0 of the array is read.
-		Call ELS_DBgetELSdevice2(ID2edit, TRD_lng(0))
-        i_long = TRD_lng(0)
+		Call ELS_DBgetELSdevice2(ID2edit, cfgBitz(0))
+        hwVersion = cfgBitz(0)
 
 		TXT_SerialNumber.Text = hex0(ID_Byte, 2) & "." & hex0(SerLo, 8)
         TXT_SerialNumber.Tag = TXT_SerialNumber.Text
@@ -61,30 +61,30 @@ Partial Friend Class editDevicesF
                 BUT_ExtReader.Visible = True
                 Select Case ID_Byte
                     Case 50
-                        ' The prefix is qq written in hex (49 = &H31, 51 = &H33, 53 = &H35),
+                        ' The prefix is rdMarker written in hex (49 = &H31, 51 = &H33, 53 = &H35),
                         ' matching the ID.serial form used in TXT_SerialNumber.
                         LAB_Rd1.Text = "31."
                         LAB_Rd2.Text = "31."
                         LAB_Rd3.Text = "31."
-                        qq = 49
+                        rdMarker = 49
                         TXT_Extended.Text = ""
                     Case 52
                         LAB_Rd1.Text = "33."
                         LAB_Rd2.Text = "33."
                         LAB_Rd3.Text = "33."
-                        qq = 51
+                        rdMarker = 51
                         TXT_Extended.Text = ""
                     Case 54
                         LAB_Rd1.Text = "35."
                         LAB_Rd2.Text = "35."
                         LAB_Rd3.Text = "35."
-                        qq = 53
+                        rdMarker = 53
                         TXT_Extended.Text = ""
                 End Select
                 ' For types 50 and 52 this character counts the external readers. Each reader then
-                ' takes five characters: a marker that must equal qq, followed by four serial
+                ' takes five characters: a marker that must equal rdMarker, followed by four serial
                 ' bytes (characters 3-7, 8-12 and 13-17). Type 54 does not use this count.
-                SpecialFunc = Asc(Mid(Extended, 2, 1))
+                ReaderCnt = Asc(Mid(Extended, 2, 1))
                 If ID_Byte = 54 Then
                     ' Type 54 uses a different layout with no count. Characters 1, 6 and 11 are
                     ' markers, each followed by four serial bytes, and a marker of 255 ends the
@@ -111,14 +111,14 @@ Partial Friend Class editDevicesF
                         TXT_Rd3.Text = ""
                     End If
                 Else
-                    ' A reader is shown only when the count covers it and its marker matches qq.
+                    ' A reader is shown only when the count covers it and its marker matches rdMarker.
                     ' The first reader that fails stops the chain, so the later fields are cleared
                     ' even if their data exists.
-                    If (SpecialFunc > 0) And (AscW(Mid(Extended, 3, 1)) = qq) Then
+                    If (ReaderCnt > 0) And (AscW(Mid(Extended, 3, 1)) = rdMarker) Then
                         TXT_Rd1.Text = Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 4, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 5, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 6, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 7, 1))), 2)
-                        If (SpecialFunc > 1) And (AscW(Mid(Extended, 8, 1)) = qq) Then
+                        If (ReaderCnt > 1) And (AscW(Mid(Extended, 8, 1)) = rdMarker) Then
                             TXT_Rd2.Text = Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 9, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 10, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 11, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 12, 1))), 2)
-                            If (SpecialFunc > 2) And (AscW(Mid(Extended, 13, 1)) = qq) Then
+                            If (ReaderCnt > 2) And (AscW(Mid(Extended, 13, 1)) = rdMarker) Then
                                 TXT_Rd3.Text = Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 14, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 15, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 16, 1))), 2) & Microsoft.VisualBasic.Right("00" & Hex(AscW(Mid(Extended, 17, 1))), 2)
                             Else
                                 TXT_Rd3.Text = ""
@@ -210,7 +210,7 @@ Partial Friend Class editDevicesF
 			Case 33, 34
                 ' Options 3 and 4 are offered for types 33 and 34 only when the first byte from
                 ' ELS_DBgetELSdevice2 is at least 51. Type 71 always gets them.
-                If i_long >= 51 Then
+                If hwVersion >= 51 Then
                     cbSpecialFunction.Items.Add(New Compatibility.VB6.ListBoxItem(t(623) & " 1", 3))
                     cbSpecialFunction.Items.Add(New Compatibility.VB6.ListBoxItem(t(623) & " 2", 4))
                 End If
@@ -226,7 +226,7 @@ Partial Friend Class editDevicesF
 	
 	Private Sub show_trd()
 		Dim TRD_Id, z As Integer
-		Dim xi As Byte
+		Dim locTZ As Byte
 		Dim LOC_Data1, LOC_Data2, LOC_Data3 As Byte
 		Dim TRD_Bytes As Byte
 		Dim SerLo_TRD As Integer
@@ -258,11 +258,11 @@ Partial Friend Class editDevicesF
                 ' Transponders whose type does not fit the device appear in neither list.
                 z = Check_If_Device_And_Transponder_Go_Together(ID_Byte_ELS, TRD_Bytes)
                 If z > 0 Then
-                    ' A result of 1 means access. xi is shown in brackets, and the item data is
+                    ' A result of 1 means access. locTZ is shown in brackets, and the item data is
                     ' TRD_Id, so a selection maps back to the transponder slot.
-                    If ELS_DBreadLOC(ID2edit, TRD_Id, xi, LOC_Data1, LOC_Data2, LOC_Data3) = 1 Then
+                    If ELS_DBreadLOC(ID2edit, TRD_Id, locTZ, LOC_Data1, LOC_Data2, LOC_Data3) = 1 Then
                         'TRD has access
-                        LST_Access.Items.Add(New Compatibility.VB6.ListBoxItem(RTrim(Mid(Description_trd, 1, 20)) & " " & RTrim(Mid(Description1_trd, 1, 20)) & " [" & CStr(xi) & "]", TRD_Id))
+                        LST_Access.Items.Add(New Compatibility.VB6.ListBoxItem(RTrim(Mid(Description_trd, 1, 20)) & " " & RTrim(Mid(Description1_trd, 1, 20)) & " [" & CStr(locTZ) & "]", TRD_Id))
                     Else
                         'TRD has no access
                         LST_NoAccess.Items.Add(New Compatibility.VB6.ListBoxItem(RTrim(Mid(Description_trd, 1, 20)) & " " & Mid(Description1_trd, 1, 20), TRD_Id))
@@ -280,18 +280,18 @@ Partial Friend Class editDevicesF
 	End Sub
 	
 	Public Sub set_devID2edit(ByVal ID As Byte)
-		Dim dataExtended As Boolean
+		Dim needToSave As Boolean
 		
 		ID2edit = ID
 		
 		' Order matters: show_dev, then show_sps, then show_trd, each for the same ID2edit.
 		Call show_dev()
-		Call show_sps(0, dataExtended)
+		Call show_sps(0, needToSave)
 		Call show_trd()
 		
-		' dataSaved is the inverse of dataExtended as it stands after show_sps, and Save stays
+		' dataSaved is the inverse of needToSave as it stands after show_sps, and Save stays
 		' disabled until something is edited.
-		dataSaved = Not dataExtended
+		dataSaved = Not needToSave
 		BUT_Save.Enabled = False
 	End Sub
 End Class
