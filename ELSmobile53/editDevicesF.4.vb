@@ -17,7 +17,7 @@ Partial Friend Class editDevicesF
 		Dim myELStype As Byte
 		Dim prodInfo As String
 		Dim bitz, AktMode As Byte
-		Dim isVCO90 As Boolean
+		Dim isElsPro As Boolean
 		
 		Dim bitZ0_7, bitZ8_15 As Integer
 		Dim new2ndPin As Boolean
@@ -53,7 +53,7 @@ Partial Friend Class editDevicesF
 		If ELS_DBgetELSdevice(ID2edit, myELStype, SerialNumber, prodInfo, tempS) <> 0 Then
 			Select Case myELStype
 				Case 71
-					isVCO90 = True
+					isElsPro = True
 					Me.chkBattSaveMode.Visible = False
 				Case Else
 					Me.chkBattSaveMode.Visible = True

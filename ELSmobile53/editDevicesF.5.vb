@@ -13,8 +13,8 @@ Partial Friend Class editDevicesF
         ' Reads below go up to character 40 of Description and character 17 of Extended. Asc and
         ' AscW raise an error on the empty string Mid returns past the end, so these lengths must
         ' not shrink.
-        Dim Description As String = New String(CChar(dllChr(0)), 41)
-        Dim Extended As String = New String(CChar(dllChr(0)), 21)
+        Dim Description As String = New String(dllChr(0), 41)
+        Dim Extended As String = New String(dllChr(0), 21)
 
         ' Any result other than 1 leaves every control with the values from the previous device.
         If ELS_DBgetELSdevice(ID2edit, ID_Byte, SerLo, Description, Extended) <> 1 Then
@@ -225,16 +225,16 @@ Partial Friend Class editDevicesF
 	End Sub
 	
 	Private Sub show_trd()
-		Dim TRD_Id, z As Integer
+		Dim TRD_Id As Integer
 		Dim locTZ As Byte
 		Dim LOC_Data1, LOC_Data2, LOC_Data3 As Byte
 		Dim TRD_Bytes As Byte
 		Dim SerLo_TRD As Integer
-        Dim Description_trd As String = New String(CChar(dllChr(0)), 21)
-        Dim Description1_trd As String = New String(CChar(dllChr(0)), 21)
-        Dim Rd3_trd As String = New String(CChar(dllChr(0)), 21)
-        Dim Rd1_trd As String = New String(CChar(dllChr(0)), 21)
-        Dim Description_ELS As String = New String(CChar(dllChr(0)), 41)
+        Dim Description_trd As String = New String(dllChr(0), 21)
+        Dim Description1_trd As String = New String(dllChr(0), 21)
+        Dim Rd3_trd As String = New String(dllChr(0), 21)
+        Dim Rd1_trd As String = New String(dllChr(0), 21)
+        Dim Description_ELS As String = New String(dllChr(0), 41)
 		
 		Dim ID_Byte_ELS As Byte
 		Dim SerLo_ELS As Integer
@@ -256,8 +256,7 @@ Partial Friend Class editDevicesF
 		Do While TRD_Id <= 2999 '0 to 2999
             If ELS_DBgetTransponder(TRD_Id, TRD_Bytes, SerLo_TRD, Description_trd, Description1_trd, Rd3_trd) = 1 Then   'read transponder description
                 ' Transponders whose type does not fit the device appear in neither list.
-                z = Check_If_Device_And_Transponder_Go_Together(ID_Byte_ELS, TRD_Bytes)
-                If z > 0 Then
+                If Check_If_Device_And_Transponder_Go_Together(ID_Byte_ELS, TRD_Bytes) > 0 Then
                     ' A result of 1 means access. locTZ is shown in brackets, and the item data is
                     ' TRD_Id, so a selection maps back to the transponder slot.
                     If ELS_DBreadLOC(ID2edit, TRD_Id, locTZ, LOC_Data1, LOC_Data2, LOC_Data3) = 1 Then
