@@ -8,12 +8,12 @@ Partial Friend Class editDevicesF
 	
 	'Detailinfos zur markierten LOC-DB-Adresse anzeigen
 	Private Sub MI_AccessList_ShowDetails_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_AccessList_ShowDetails.Click
-		Dim response As Byte
+		Dim locTZ As Byte
 		Dim SER As Byte
 		Dim SDATE1 As Byte
 		Dim SDATE2 As Byte
 		Dim TPY_NAME As String
-		Dim response2 As Byte
+		Dim trType As Byte
 		Dim TPY_NR As Integer
 		Dim i As Integer
 		Dim Tz_Code As String
@@ -22,7 +22,7 @@ Partial Friend Class editDevicesF
 		Dim sertyp As String
 		Dim TPY_SER As String
 		'Lesen Plus-Modul-Adresse
-		If ELS_DBreadLOC(ID2edit, VB6.GetItemData(LST_Access, LST_Access.SelectedIndex), response, SER, SDATE1, SDATE2) = 1 Then
+		If ELS_DBreadLOC(ID2edit, VB6.GetItemData(LST_Access, LST_Access.SelectedIndex), locTZ, SER, SDATE1, SDATE2) = 1 Then
 			
 			'Timezone string (bin)
 			Tz_Code = ""
@@ -53,7 +53,7 @@ Partial Friend Class editDevicesF
 			
 			
 			'Lesen Plus-Modul zugeordneter Transponder
-			If ELS_DBgetTransponder(VB6.GetItemData(LST_Access, LST_Access.SelectedIndex), response2, TPY_NR, ZWEIC, TPY_NAME, TPY_SER) = 1 Then
+			If ELS_DBgetTransponder(VB6.GetItemData(LST_Access, LST_Access.SelectedIndex), trType, TPY_NR, ZWEIC, TPY_NAME, TPY_SER) = 1 Then
 				' The value at position 11 of TPY_SER picks the memory type. Only 0, 128 and 64
 				' have a label, and any other value shows as unknown.
 				Select Case dllMID(TPY_SER, 11)
@@ -72,7 +72,7 @@ Partial Friend Class editDevicesF
 			
 			' Each byte is padded to two hex digits, so SER = 5 shows as "05" and the bracket
 			' always holds six digits.
-			MsgBox1(t(7) & ": " & CInt(response) & vbNewLine & t(183) & ": " & vbNewLine & Tz_Code & " [" & Microsoft.VisualBasic.Right("00" & Hex(SER), 2) & Microsoft.VisualBasic.Right("00" & Hex(SDATE1), 2) & Microsoft.VisualBasic.Right("00" & Hex(SDATE2), 2) & "]" _
+			MsgBox1(t(7) & ": " & CInt(locTZ) & vbNewLine & t(183) & ": " & vbNewLine & Tz_Code & " [" & Microsoft.VisualBasic.Right("00" & Hex(SER), 2) & Microsoft.VisualBasic.Right("00" & Hex(SDATE1), 2) & Microsoft.VisualBasic.Right("00" & Hex(SDATE2), 2) & "]" _
 				     & vbNewLine & t(225) & ": " & sertyp, MsgBoxStyle.Information, "[!]")
 		Else ''Fehler beim Lesen
 			MsgBox1(t(57), MsgBoxStyle.Critical, "[!]")
@@ -82,7 +82,7 @@ Partial Friend Class editDevicesF
 	'Tarif bearbeiten
 	Private Sub MI_AccessList_ChangeTimezone_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MI_AccessList_ChangeTimezone.Click
 		Dim i As Integer
-		Dim ELS_addr As Integer
+		Dim TRD_Id As Integer
 		Dim erfolg As Integer
 		Dim TZ As Byte
 		Dim response2 As Byte
@@ -106,14 +106,14 @@ Partial Friend Class editDevicesF
 				erfolg = 0
 				For i = 0 To LST_Access.Items.Count - 1
 					If LST_Access.GetSelected(i) = True Then
-						ELS_addr = VB6.GetItemData(LST_Access, i)
+						TRD_Id = VB6.GetItemData(LST_Access, i)
 						
 						' The read supplies SER, SDATE1 and SDATE2, which are passed back to the
 						' write as read. Only the third argument is replaced by TZ.
-						If ELS_DBreadLOC(ID2edit, ELS_addr, response2, SER, SDATE1, SDATE2) = 1 Then
+						If ELS_DBreadLOC(ID2edit, TRD_Id, response2, SER, SDATE1, SDATE2) = 1 Then
 							
 							'Timezone code schreiben
-							ELS_DBwriteLOC(ID2edit, ELS_addr, TZ, SER, SDATE1, SDATE2)
+							ELS_DBwriteLOC(ID2edit, TRD_Id, TZ, SER, SDATE1, SDATE2)
 							
 							' Counts the selected entries that were read and then written. Entries
 							' that fail to read are skipped and not counted.
