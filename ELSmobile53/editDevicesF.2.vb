@@ -121,14 +121,12 @@ Partial Friend Class editDevicesF
         BUT_Save.Enabled = True
     End Sub
     Private Sub CMB_SpecialFunction_SelectedIndexChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles cbSpecialFunction.SelectedIndexChanged
-        Dim i As Integer, tmpIndex As Integer
+        Dim tmpIndex As Integer
 
         ' Item data 3 or 4 shows the office time-zone list and restores the index kept in its Tag;
         ' any other value selects the last office time-zone item and hides the list.
         If cbSpecialFunction.SelectedIndex >= 0 Then
-            i = VB6.GetItemData(cbSpecialFunction, cbSpecialFunction.SelectedIndex)
-
-            Select Case i
+            Select Case VB6.GetItemData(cbSpecialFunction, cbSpecialFunction.SelectedIndex)
                 Case 3, 4
                     If cbOfficeTZ.Items.Count > 0 Then
                         If cbOfficeTZ.Tag IsNot Nothing Then
@@ -160,7 +158,7 @@ Partial Friend Class editDevicesF
 
     End Sub
     Private Sub CMB_SpsSelect_SelectedIndexChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles CMB_SpsSelect.SelectedIndexChanged
-        Dim i As Byte, tmpDaux As Boolean
+        Dim tmpDaux As Boolean
 
         ' SelectedIndex is -1 when the list has no selection, and GetItemData cannot be called
         ' with that index.
@@ -170,8 +168,7 @@ Partial Friend Class editDevicesF
 
         ' The item data must fit in a Byte; the second value returned by show_sps is not used
         ' here.
-        i = CInt2Byte(VB6.GetItemData(CMB_SpsSelect, CMB_SpsSelect.SelectedIndex))
-        show_sps(i, tmpDaux)
+        show_sps(CInt2Byte(VB6.GetItemData(CMB_SpsSelect, CMB_SpsSelect.SelectedIndex)), tmpDaux)
 
     End Sub
     Private Sub TXT_Description_TextChanged(ByVal Sender As Object, ByVal e As System.EventArgs) Handles TXT_Description.TextChanged

@@ -27,8 +27,6 @@ Partial Friend Class editDevicesF
 		Dim SpsModus As Byte
 		Dim DbMode As Byte
 		
-		Dim s64 As String
-		
 		Dim tempS, tempP As String
 		' Guards against re-entry while the controls below are being filled. The flag is cleared
 		' only at the end, so every path must reach that line.
@@ -294,8 +292,7 @@ Partial Friend Class editDevicesF
 							' "42"; a Tag of "7012345" gives "4212345".
 							TXT_Extended.Text = "42" & Mid(TXT_SerialNumber.Tag, 3)
 							TXT_Extended.ForeColor = System.Drawing.Color.Red
-							s64 = LAB_Modus.Text
-							LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & s64)
+							LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & LAB_Modus.Text)
 							LAB_Modus.ForeColor = System.Drawing.Color.Red
 						End If
 					End If
@@ -393,8 +390,7 @@ Partial Friend Class editDevicesF
 							If new2ndPin Then
 								TXT_Extended.Text = "42" & Mid(TXT_SerialNumber.Tag, 3)
 								TXT_Extended.ForeColor = System.Drawing.Color.Red
-								s64 = LAB_Modus.Text
-								LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & s64)
+								LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & LAB_Modus.Text)
 								LAB_Modus.ForeColor = System.Drawing.Color.Red
 							End If
 						End If
@@ -634,8 +630,7 @@ Partial Friend Class editDevicesF
 								TXT_Extended.Text = "42" & Mid(TXT_SerialNumber.Tag, 3)
 								TXT_Extended.ForeColor = System.Drawing.Color.Red
 							End If
-							s64 = LAB_Modus.Text
-							LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & s64)
+							LAB_Modus.Text = Format2(t(525) & ": " & t(526), t(17) & "-" & LAB_Modus.Text)
 							LAB_Modus.ForeColor = System.Drawing.Color.Red
 						End If
 					End If
