@@ -654,26 +654,26 @@ Do_Exit:
         End If
         Dim deviceDBIdx As Integer = valI(Mid(lvDevices.SelectedItems(0).Name, 5))
         Dim DeviceTyp As Byte
-        Dim sDevID As String = New String(dllChr(0), 41)
+        Dim sDevDesc As String = New String(dllChr(0), 41)
         Dim idTxt As String = New String(dllChr(0), 21)
 
-        Dim DeviceID As Integer
+        Dim DeviceNumber As Integer
         Dim txtDeviceDesc As String
         'Scanevents
-        Dim evtFound As Integer
+        Dim evtDevNr As Integer
         Dim Anz As Integer
         Dim sSet As String
         Dim iIdx1, iIdx2 As Integer
-        Dim evtToFind As Byte
+        Dim evtDevTyp As Byte
         Dim anyFound As Boolean
         'read Device
-        If ELS_DBgetELSdevice(deviceDBIdx, DeviceTyp, DeviceID, sDevID, idTxt) <> 1 Then
+        If ELS_DBgetELSdevice(deviceDBIdx, DeviceTyp, DeviceNumber, sDevDesc, idTxt) <> 1 Then
             e.Cancel = True
             Exit Sub
         End If
         '
-        cmsDevices.Items(0).Text = hex0(DeviceTyp, 2) & "." & hex0(DeviceID, 8)
-        txtDeviceDesc = RTrim(sDevID)
+        cmsDevices.Items(0).Text = hex0(DeviceTyp, 2) & "." & hex0(DeviceNumber, 8)
+        txtDeviceDesc = RTrim(sDevDesc)
         ' Long descriptions are cut to 27 characters plus "...", 30 in all.
         If Len(txtDeviceDesc) > 30 Then
             cmsDevices.Items(1).Text = Mid(txtDeviceDesc, 1, 27) & "..."
@@ -698,16 +698,16 @@ Do_Exit:
                 ' Each list entry is 5 characters: the device type, then 4 characters of id. Entry
                 ' iIdx1 starts at 5 * iIdx1 + 1, so entry 2 has its type at 11 and its id at 12 to
                 ' 15. Ten entries fill 50 of the 51 buffer characters.
-                evtToFind = dllMID(bufStr, iIdx2)
-                If evtToFind <> DeviceTyp Then
+                evtDevTyp = dllMID(bufStr, iIdx2)
+                If evtDevTyp <> DeviceTyp Then
                 Else
                     'check for matching id
                     sSet = Mid(bufStr, iIdx2 + 1, 4)
-                    evtFound = Wchars2integer(sSet, 4)
-                    ' DeviceID here holds the device number read from the DB, not the DB index.
+                    evtDevNr = Wchars2integer(sSet, 4)
+                    ' DeviceNumber here holds the device number read from the DB, not the DB index.
                     ' The inner Exit For, and the check after the loop, stop both loops at the
                     ' first match.
-                    If evtFound = DeviceID Then
+                    If evtDevNr = DeviceNumber Then
                         'an event exists for this device
                         anyFound = True
                         Exit For
@@ -857,8 +857,8 @@ Do_Exit:
                                     outstr = outstr & t(542) & " - " & t(522)
                             End Select
                             outstr = outstr & vbCrLf
-                            ' Byte 1 holds whatever the add routine stored there: ctrl_DevCount
-                            ' for the Protector types and trpTyp for &H47.
+                            ' Byte 1 holds whatever the add routine stored there: dbMode
+                            ' for the Protector types and trspMode for &H47.
                             Select Case dllMID(idTxt, 1)
                                 Case 0
                                     outstr = outstr & t(525) & ": " & t(526) & vbCrLf
@@ -873,7 +873,7 @@ Do_Exit:
                             Select Case dllMID(idTxt, 20)
                                 ' Byte 20 is the battery status code set by Protector_GetBattLevel
                                 ' or GO_FOR_ELS_PRO. Codes 1 to 4 are level bands, and 5 to 7 are
-                                ' battery types 1 to 3.
+                                ' battery warning levels 1 to 3.
                                 Case 1
                                     outstr = outstr & t(537) & ": > 75%" & vbCrLf
                                 Case 2
@@ -1245,15 +1245,15 @@ Do_Exit:
         Dim txtDeviceDesc As String
         Dim dummy_k As Byte
         Dim sDevID As String
-        Dim trpType, trpCnt, trpCntA As Byte
-        Dim ctrl_A0pCounter, ctrl_A0pCheck As Byte
-        Dim ctrl_DevCount As Byte
+        Dim specialFunc, overrideTZ1, overrideTZ2 As Byte
+        Dim battSaveMode, officeTZ As Byte
+        Dim dbMode As Byte
         Dim ctrl_Type As Byte
         Dim ctrl_Number As Integer
         Dim devIdx As Integer
         Dim trpIdx As Integer
-        Dim ReaderCount As Byte
-        Dim GDEvent As Byte
+        Dim freeOpenTZ As Byte
+        Dim couplingTime As Byte
         'Authorisations
         Dim auth_rc As Byte
         Dim pop_rc As Byte
@@ -1274,26 +1274,26 @@ Do_Exit:
         MousePointer = 11
         Dim userDefined As Boolean = False
         '
-        If PROTECTOR_getParameters(GDEvent, ReaderCount, trpType, trpCnt, trpCntA, ctrl_A0pCounter, ctrl_A0pCheck) = 0 Then
+        If PROTECTOR_getParameters(couplingTime, freeOpenTZ, specialFunc, overrideTZ1, overrideTZ2, battSaveMode, officeTZ) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
             Exit Sub
         End If
         '
-        If PROTECTOR_getDBMode(ctrl_DevCount) = 0 Then
+        If PROTECTOR_getDBMode(dbMode) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
             Exit Sub
         End If
         '
-        Dim batType As Byte
-        Dim FWversion As Byte
+        Dim fwDay As Byte
+        Dim fwMonth As Byte
         Dim HW_Version As Byte
-        Dim EventGroup As Byte
+        Dim fwYear As Byte
         '
-        If PROTECTOR_getDeviceFirmware(batType, FWversion, EventGroup, HW_Version) = 0 Then
+        If PROTECTOR_getDeviceFirmware(fwDay, fwMonth, fwYear, HW_Version) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
@@ -1311,15 +1311,15 @@ Do_Exit:
                 Exit Sub
             End If
             txtDeviceDesc = hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & t(52) & (New String(dllChr(0), 40))
-            ' Device record layout: 1 ctrl_DevCount, 10 GDEvent, 11 ReaderCount, 12 trpType, 17
-            ' trpCnt, 18 trpCntA, 19 ctrl_A0pCounter, 20 battery status.
-            dllSetMID(sDevID, 1, ctrl_DevCount)
-            dllSetMID(sDevID, 10, GDEvent)
-            dllSetMID(sDevID, 11, ReaderCount)
-            dllSetMID(sDevID, 12, trpType)
-            dllSetMID(sDevID, 17, trpCnt)
-            dllSetMID(sDevID, 18, trpCntA)
-            dllSetMID(sDevID, 19, ctrl_A0pCounter)
+            ' Device record layout: 1 dbMode, 10 couplingTime, 11 freeOpenTZ, 12 specialFunc, 17
+            ' overrideTZ1, 18 overrideTZ2, 19 battSaveMode, 20 battery status.
+            dllSetMID(sDevID, 1, dbMode)
+            dllSetMID(sDevID, 10, couplingTime)
+            dllSetMID(sDevID, 11, freeOpenTZ)
+            dllSetMID(sDevID, 12, specialFunc)
+            dllSetMID(sDevID, 17, overrideTZ1)
+            dllSetMID(sDevID, 18, overrideTZ2)
+            dllSetMID(sDevID, 19, battSaveMode)
             dllSetMID(sDevID, 20, Protector_GetBattLevel())
             Call ELS_DBsetELSdevice(devIdx, CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID)
             Dim pData(9) As Byte
@@ -1327,11 +1327,11 @@ Do_Exit:
             ' stored values. Byte 0 takes HW_Version.
             Call ELS_DBgetELSdevice2(devIdx, pData(0))
             pData(0) = HW_Version
-            ' Only a new device with trpType 3 or 4 gets ctrl_A0pCheck in byte 2. Other types get
+            ' Only a new device with specialFunc 3 or 4 gets officeTZ in byte 2. Other values get
             ' 0, and existing records keep theirs.
-            Select Case trpType
+            Select Case specialFunc
                 Case 3, 4
-                    pData(2) = ctrl_A0pCheck
+                    pData(2) = officeTZ
                 Case Else
                     pData(2) = 0
             End Select
@@ -1350,13 +1350,13 @@ Do_Exit:
             doRead = MsgBox1(t(211), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
         Else
             If ELS_DBgetELSdevice(devIdx, dummy_k, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID) = 1 Then
-                dllSetMID(sDevID, 1, ctrl_DevCount)
-                dllSetMID(sDevID, 10, GDEvent)
-                dllSetMID(sDevID, 11, ReaderCount)
-                dllSetMID(sDevID, 12, trpType)
-                dllSetMID(sDevID, 17, trpCnt)
-                dllSetMID(sDevID, 18, trpCntA)
-                dllSetMID(sDevID, 19, ctrl_A0pCounter)
+                dllSetMID(sDevID, 1, dbMode)
+                dllSetMID(sDevID, 10, couplingTime)
+                dllSetMID(sDevID, 11, freeOpenTZ)
+                dllSetMID(sDevID, 12, specialFunc)
+                dllSetMID(sDevID, 17, overrideTZ1)
+                dllSetMID(sDevID, 18, overrideTZ2)
+                dllSetMID(sDevID, 19, battSaveMode)
                 dllSetMID(sDevID, 20, Protector_GetBattLevel())
                 Call ELS_DBsetELSdevice(devIdx, CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID)
                 Dim pData(9) As Byte
@@ -1466,15 +1466,15 @@ Do_Exit:
         Dim dummy_k As Byte
         Dim sDevID As String
         'Transponder
-        Dim trpType, trpCnt, trpCntA As Byte
-        Dim ctrl_A0pCounter, ctrl_A0pCheck As Byte
-        Dim ctrl_DevCount As Byte
+        Dim specialFunc, overrideTZ1, overrideTZ2 As Byte
+        Dim battSaveMode, officeTZ As Byte
+        Dim dbMode As Byte
         Dim ctrl_Type As Byte
         Dim ctrl_Number As Integer
         Dim devIdx As Integer
         Dim trpIdx As Integer
-        Dim ReaderCount As Byte
-        Dim GDEvent As Byte
+        Dim freeOpenTZ As Byte
+        Dim couplingTime As Byte
         'Authorisations
         Dim auth_rc As Byte
         Dim pop_rc As Byte
@@ -1494,26 +1494,26 @@ Do_Exit:
         MousePointer = 11
         Dim userDefined As Boolean = False
         '
-        If PROTECTOR_getParameters(GDEvent, ReaderCount, trpType, trpCnt, trpCntA, ctrl_A0pCounter, ctrl_A0pCheck) = 0 Then
+        If PROTECTOR_getParameters(couplingTime, freeOpenTZ, specialFunc, overrideTZ1, overrideTZ2, battSaveMode, officeTZ) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
             Exit Sub
         End If
         '
-        If PROTECTOR_getDBMode(ctrl_DevCount) = 0 Then
+        If PROTECTOR_getDBMode(dbMode) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
             Exit Sub
         End If
         '
-        Dim batType As Byte
-        Dim FWversion As Byte
+        Dim fwDay As Byte
+        Dim fwMonth As Byte
         Dim HW_Version As Byte
-        Dim EventGroup As Byte
+        Dim fwYear As Byte
         '
-        If PROTECTOR_getDeviceFirmware(batType, FWversion, EventGroup, HW_Version) = 0 Then
+        If PROTECTOR_getDeviceFirmware(fwDay, fwMonth, fwYear, HW_Version) = 0 Then
             MousePointer = 0
             MsgBox1(t(77), MsgBoxStyle.Exclamation, "")
             show_Devices() 'refresh device-screen
@@ -1531,13 +1531,13 @@ Do_Exit:
                 Exit Sub
             End If
             txtDeviceDesc = hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & t(52) & (New String(dllChr(0), 40))
-            dllSetMID(sDevID, 1, ctrl_DevCount)
-            dllSetMID(sDevID, 10, GDEvent)
-            dllSetMID(sDevID, 11, ReaderCount)
-            dllSetMID(sDevID, 12, trpType)
-            dllSetMID(sDevID, 17, trpCnt)
-            dllSetMID(sDevID, 18, trpCntA)
-            dllSetMID(sDevID, 19, ctrl_A0pCounter)
+            dllSetMID(sDevID, 1, dbMode)
+            dllSetMID(sDevID, 10, couplingTime)
+            dllSetMID(sDevID, 11, freeOpenTZ)
+            dllSetMID(sDevID, 12, specialFunc)
+            dllSetMID(sDevID, 17, overrideTZ1)
+            dllSetMID(sDevID, 18, overrideTZ2)
+            dllSetMID(sDevID, 19, battSaveMode)
             dllSetMID(sDevID, 20, Protector_GetBattLevel())
             Call ELS_DBsetELSdevice(devIdx, CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID)
             Dim pData(9) As Byte
@@ -1556,13 +1556,13 @@ Do_Exit:
             doRead = MsgBox1(t(211), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
         Else
             If ELS_DBgetELSdevice(devIdx, dummy_k, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID) = 1 Then
-                dllSetMID(sDevID, 1, ctrl_DevCount)
-                dllSetMID(sDevID, 10, GDEvent)
-                dllSetMID(sDevID, 11, ReaderCount)
-                dllSetMID(sDevID, 12, trpType)
-                dllSetMID(sDevID, 17, trpCnt)
-                dllSetMID(sDevID, 18, trpCntA)
-                dllSetMID(sDevID, 19, ctrl_A0pCounter)
+                dllSetMID(sDevID, 1, dbMode)
+                dllSetMID(sDevID, 10, couplingTime)
+                dllSetMID(sDevID, 11, freeOpenTZ)
+                dllSetMID(sDevID, 12, specialFunc)
+                dllSetMID(sDevID, 17, overrideTZ1)
+                dllSetMID(sDevID, 18, overrideTZ2)
+                dllSetMID(sDevID, 19, battSaveMode)
                 dllSetMID(sDevID, 20, Protector_GetBattLevel())
                 Call ELS_DBsetELSdevice(devIdx, CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID)
                 Dim pData(9) As Byte
@@ -1674,13 +1674,13 @@ Do_Exit:
         Dim uxParamStr As String = ""
         Dim K0paramStr As String
         Dim tzValid As Boolean
-        Dim rc As Integer
+        Dim blockNr As Integer
         'device parameters (R8)
         Dim rB, rS, rsB As Byte
         Dim rU1, rU2, rT1, rT2 As Byte
-        Dim trpTyp As Byte
+        Dim trspMode As Byte
         'identification data (V8)
-        Dim dSNr As String
+        Dim idDataStr As String
         Dim KMat As String
         Dim U_Code As String
         Dim ProdVar As String
@@ -1690,9 +1690,9 @@ Do_Exit:
         Dim rStr As String
         Dim rV As Byte
         'battery data (S8)
-        Dim batV As Integer
-        Dim sLen As Integer
-        Dim pc_V As Double
+        Dim batWarn As Integer
+        Dim batCap As Integer
+        Dim batVolt As Double
         Dim m1 As Integer
         Dim m2 As Integer
         Dim BatStr As Byte
@@ -1761,20 +1761,20 @@ Do_Exit:
                     If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, -1, uxParamStr) Then
                         DisplayDebug("Command: T8 (GetTrspMode) failed.!", True)
                     Else
-                        trpTyp = valHexStrB(uxParamStr)
+                        trspMode = valHexStrB(uxParamStr)
 
-                        dSNr = ""
+                        idDataStr = ""
                         paramStr = "V8"
                         domcom.dalvobex.Set_EpromAddr(0, -1)
-                        If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, -1, dSNr) Then
+                        If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, -1, idDataStr) Then
                             DisplayDebug("Command: V8 (GetIdData) failed.!", True)
                         Else
                             ' The V8 reply is split as KMat (1 to 6), U_Code (7 to 12), ProdVar
                             ' (13 to 16) and OID (17 to 24).
-                            KMat = Mid(dSNr, 1, 6)
-                            U_Code = Mid(dSNr, 7, 6)
-                            ProdVar = Mid(dSNr, 13, 4)
-                            OID = Mid(dSNr, 17, 8)
+                            KMat = Mid(idDataStr, 1, 6)
+                            U_Code = Mid(idDataStr, 7, 6)
+                            ProdVar = Mid(idDataStr, 13, 4)
+                            OID = Mid(idDataStr, 17, 8)
                             'Q (Protocol id)
                             paramStr = "Q"
                             domcom.dalvobex.Set_EpromAddr(0, -1)
@@ -1790,19 +1790,19 @@ Do_Exit:
                                 'get Batterielevel
                                 paramStr = "S8°"
                                 domcom.dalvobex.Set_EpromAddr(0, -1)
-                                rc = 1
-                                If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, rc, uxParamStr) Then
+                                blockNr = 1
+                                If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, blockNr, uxParamStr) Then
                                     DisplayDebug("Command: S8 (GetBatteryData) failed.!", True)
                                 Else
-                                    ' A valid S8 reply is 10 hex digits (5 bytes): battery type,
+                                    ' A valid S8 reply is 10 hex digits (5 bytes): warning level,
                                     ' capacity in percent, a voltage byte, and two signed values
                                     ' m1 and m2.
                                     If uxParamStr.Length() = 10 Then
-                                        batV = valHexStrI(Mid(uxParamStr, 1, 2))
-                                        sLen = valHexStrI(Mid(uxParamStr, 3, 2))
+                                        batWarn = valHexStrI(Mid(uxParamStr, 1, 2))
+                                        batCap = valHexStrI(Mid(uxParamStr, 3, 2))
                                         ' The voltage byte is scaled by 4 * 0.004, so &HC8 = 200
                                         ' gives 3.2.
-                                        pc_V = valHexStrI(Mid(uxParamStr, 5, 2)) * 4 * 0.004
+                                        batVolt = valHexStrI(Mid(uxParamStr, 5, 2)) * 4 * 0.004
                                         m1 = valHexStrI(Mid(uxParamStr, 7, 2))
                                         ' The byte is read as signed, so &HF6 = 246 becomes -(256
                                         ' - 246) = -10.
@@ -1813,19 +1813,19 @@ Do_Exit:
                                         If m2 > 127 Then
                                             m2 = 0 - (256 - m2)
                                         End If
-                                        Errmsg = "WS=" & batV & " | " & "Kap.=" & sLen & "% | " & "UL=" & pc_V & " | " & "m1=" & m1 & " | " & "m2=" & m2
+                                        Errmsg = "WS=" & batWarn & " | " & "Kap.=" & batCap & "% | " & "UL=" & batVolt & " | " & "m1=" & m1 & " | " & "m2=" & m2
                                         Errmsg = Errmsg & " (" & uxParamStr & ")"
                                     Else
-                                        ' With any other reply length, batV = 0 and sLen = 100
+                                        ' With any other reply length, batWarn = 0 and batCap = 100
                                         ' give battery status 1.
-                                        batV = 0 : sLen = 100
+                                        batWarn = 0 : batCap = 100
                                         Errmsg = uxParamStr
                                     End If
                                     DisplayDebug(Errmsg, True)
-                                    ' This uses the same coding as Protector_GetBattLevel. Battery
-                                    ' types 1 to 3 map to 5 to 7; otherwise 75% and above gives 1,
+                                    ' This uses the same coding as Protector_GetBattLevel. Warning
+                                    ' levels 1 to 3 map to 5 to 7; otherwise 75% and above gives 1,
                                     ' 50% gives 2, 25% gives 3, and below 25% gives 4.
-                                    Select Case batV
+                                    Select Case batWarn
                                         Case 1
                                             BatStr = 5
                                         Case 2
@@ -1833,11 +1833,11 @@ Do_Exit:
                                         Case 3
                                             BatStr = 7
                                         Case Else
-                                            If sLen >= 75 Then
+                                            If batCap >= 75 Then
                                                 BatStr = 1
-                                            ElseIf sLen >= 50 Then
+                                            ElseIf batCap >= 50 Then
                                                 BatStr = 2
-                                            ElseIf sLen >= 25 Then
+                                            ElseIf batCap >= 25 Then
                                                 BatStr = 3
                                             Else
                                                 BatStr = 4
@@ -1853,14 +1853,14 @@ Do_Exit:
                                             GoTo Do_Exit
                                         End If
                                         txtDeviceDesc = hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & t(52) & (New String(dllChr(0), 40))
-                                        dllSetMID(sDevID, 1, trpTyp)
+                                        dllSetMID(sDevID, 1, trspMode)
                                         ixp = 2
                                         ' The first 16 hex digits of the V8 reply go into sDevID
                                         ' bytes 2 to 9, for example "A1B2..." gives &HA1, &HB2.
                                         ' Only a new device gets these bytes; an existing record
                                         ' keeps its stored ones.
                                         For ix = 1 To 15 Step 2
-                                            dByte = valHexStrB(Mid(dSNr, ix, 2))
+                                            dByte = valHexStrB(Mid(idDataStr, ix, 2))
                                             dllSetMID(sDevID, ixp, dByte)
                                             ixp = ixp + 1
                                         Next ix
@@ -1894,7 +1894,7 @@ Do_Exit:
                                         ' Existing record: only bytes 1, 10 to 12 and 17 to 20 are
                                         ' refreshed.
                                         If ELS_DBgetELSdevice(devIdx, dummy_k, CURRENT_DEVICE_NUMBER, txtDeviceDesc, sDevID) = 1 Then
-                                            dllSetMID(sDevID, 1, trpTyp)
+                                            dllSetMID(sDevID, 1, trspMode)
                                             dllSetMID(sDevID, 10, rB)
                                             dllSetMID(sDevID, 11, rS)
                                             dllSetMID(sDevID, 12, rsB)
@@ -1928,9 +1928,9 @@ Do_Exit:
                                         CancelRequest = False
                                         'start reading all transponder configs
                                         ReDim trs(56981)
-                                        ' rc counts the T blocks requested, starting at 0, and is
+                                        ' blockNr counts the T blocks requested, starting at 0, and is
                                         ' passed to Send_DomCom for each block.
-                                        rc = -1
+                                        blockNr = -1
                                         trsIdx = -1
                                         ' trs has 56982 elements, room for 2999 records of 19
                                         ' bytes (56981 bytes). Each reply character is stored as
@@ -1940,8 +1940,8 @@ Do_Exit:
                                         paramStr = "T"
                                         domcom.dalvobex.Set_EpromAddr(0, -1)
                                         Do
-                                            rc = rc + 1
-                                            If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, rc, uxParamStr) Then
+                                            blockNr = blockNr + 1
+                                            If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, paramStr, blockNr, uxParamStr) Then
                                                 DisplayDebug("Command: T (GetCards) failed.!", True)
                                                 GoTo Do_Exit
                                             End If
@@ -2103,18 +2103,18 @@ Do_Exit:
     End Sub   ' private sub GO_FOR_ELS_PRO()
     ''' <summary>
     ''' Returns the battery status code stored in device byte 20, or 0 when the battery read fails.
-    ''' Types 1 to 3 give 5 to 7; otherwise a level of 60 gives 2, 25 gives 3 and 10 gives 4.
+    ''' Warning levels 1 to 3 give 5 to 7; otherwise a level of 60 gives 2, 25 gives 3 and 10 gives 4.
     ''' </summary>
     Private Function Protector_GetBattLevel() As Byte
-        Dim batType As Byte
+        Dim batWarn As Byte
         Dim batLevel As Byte
         Dim batStr As Byte
-        Dim sTRPmodes As Byte
+        Dim batLoad As Byte
         Dim sLEgrün As Byte
         Dim sLErot As Byte
         Protector_GetBattLevel = 0
-        If PROTECTOR_getBattery(batType, batLevel, sTRPmodes, sLEgrün, sLErot) > 0 Then
-            Select Case batType
+        If PROTECTOR_getBattery(batWarn, batLevel, batLoad, sLEgrün, sLErot) > 0 Then
+            Select Case batWarn
                 Case 1
                     batStr = 5
                 Case 2
