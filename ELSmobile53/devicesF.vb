@@ -116,7 +116,7 @@ Friend Class devicesF
         Dim Errmsg As String
         Dim ProdNr As String
         Dim rcPair As Boolean
-        Dim rcSC, rc47 As Boolean
+        Dim rcSC As Boolean
         Dim DataStr2, DataStr1 As String
         '
         ProdNr = ""
@@ -139,8 +139,7 @@ Friend Class devicesF
             ' whether it is parsed.
             Call Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, CmdStr1, TagCount, Resultstr1)
         End If
-        rc47 = Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, CmdStr, TagCount, Resultstr2)
-        If Not rc47 Then
+        If Not Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, CmdStr, TagCount, Resultstr2) Then
             ' A failed R6 read returns True without any message, so the caller goes on to login.
             Get_DOM_MFProdData = True
             Exit Function
@@ -298,7 +297,6 @@ Friend Class devicesF
     ''' </summary>
     Private Sub btnAddDevice47_Click(ByVal Sender As Object, ByVal e As System.EventArgs) Handles btnAddDevice47.Click
         Dim Errmsg, dSNr, dTyp, dSid, dDesc As String
-        Dim rc As Boolean
         Dim LoginFailed As Boolean
         Dim ListIdx As Integer = -1
         Dim LCti As ListViewItem
@@ -320,10 +318,9 @@ Friend Class devicesF
         '
         dDesc = "ELS Pro" 'default
         dSid = ELS_CONSTS_FCTS.StringS("0", 24)
-        ' Broadcast to type "47" with serial "FFFFFFFF". Only when rc is True is
+        ' Broadcast to type "47" with serial "FFFFFFFF". Only when it returns True is
         ' domcom.xBroadcastData read.
-        rc = STKCOM_4.Handle_DeviceBroadcast4("47", "FFFFFFFF", dSid, True)
-        If rc Then
+        If STKCOM_4.Handle_DeviceBroadcast4("47", "FFFFFFFF", dSid, True) Then
             '
             dTyp = Mid(domcom.xBroadcastData._02_DEVICE_TYP_SNR, 1, 2)
             ' The type is the first two characters and the serial is the rest. When the reply's
@@ -723,9 +720,8 @@ Do_Exit:
         '
     End Sub
     Private Sub cmsDevices_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles cmsDevices.ItemClicked
-        Dim gIdx As Integer = valI(Mid(e.ClickedItem.Name, 5))
         '
-        TimerMenuAction.Interval = gIdx + 1
+        TimerMenuAction.Interval = valI(Mid(e.ClickedItem.Name, 5)) + 1
         ' The Interval carries the menu code, because the Tick handler reads it back minus 1. The
         ' +1 keeps it above zero, which a Timer Interval requires. The action runs on the next
         ' tick, after the menu has closed.
@@ -966,9 +962,7 @@ Do_Exit:
                 'remove
                 If ELS_DBgetELSdevice(deviceDBIdx, devTyp, devID, txtDeviceDesc, idTxt) = 1 Then
                     Dim Msgtext As String = hex0(devTyp, 2) & "." & hex0(devID, 8) & vbCrLf & vbCrLf & t(182)
-                    Dim iReply As Integer
-                    iReply = MsgBox1(Msgtext, MsgBoxStyle.YesNo, t(174))
-                    If iReply = MsgBoxResult.Yes Then
+                    If MsgBox1(Msgtext, MsgBoxStyle.YesNo, t(174)) = MsgBoxResult.Yes Then
                         ' After deleting, the list is rebuilt and ReloadToDoList is set so that
                         ' other screens reload.
                         ELS_DBdeleteELSdeviceID(deviceDBIdx)
@@ -1037,7 +1031,6 @@ Do_Exit:
         Dim iReply As Integer
         Dim s1 As String
         Dim iCnt As Byte
-        Dim DlgResult As System.Windows.Forms.DialogResult
         '
         txtDeviceDesc = New String(dllChr(0), 41)
         ' The description and device data buffers need their DB sizes (41 and 21) before
@@ -1221,7 +1214,7 @@ Do_Exit:
                     addCnt = addCnt + 1
                 Next iZk
             End While
-            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(CShort(addCnt)) & " " & t(13), MsgBoxStyle.Information, "")
+            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(addCnt) & " " & t(13), MsgBoxStyle.Information, "")
         End If
         ' The list is refreshed with devIdx selected whatever the edit dialog returns.
         If MsgBox1(t(188), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes Then
@@ -1230,7 +1223,7 @@ Do_Exit:
             editDevicesF.LoadForm()
             editDevicesF.set_devID2edit(CInt2Byte(devIdx))
             MousePointer = 0
-            DlgResult = editDevicesF.ShowDialog()
+            editDevicesF.ShowDialog()
             Pause(50)
             show_Devices(devIdx)
         Else
@@ -1266,7 +1259,6 @@ Do_Exit:
         Dim addCnt As Integer
         Dim iZk As Integer
         Dim doRead As Boolean
-        Dim DlgResult As System.Windows.Forms.DialogResult
         '
         txtDeviceDesc = New String(dllChr(0), 41)
         ' Filled with 255, so bytes not set below stay 255 in a new record.
@@ -1442,7 +1434,7 @@ Do_Exit:
                     PROTECTOR_disconnect()
                 End If
             End If
-            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(CShort(addCnt)) & " " & t(13), MsgBoxStyle.Information, "")
+            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(addCnt) & " " & t(13), MsgBoxStyle.Information, "")
         End If
         'edit
         If MsgBox1(t(188), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes Then
@@ -1450,7 +1442,7 @@ Do_Exit:
             editDevicesF.LoadForm()
             editDevicesF.set_devID2edit(CInt2Byte(devIdx))
             MousePointer = 0
-            DlgResult = editDevicesF.ShowDialog()
+            editDevicesF.ShowDialog()
             Pause(50)
             show_Devices(devIdx)
         Else
@@ -1487,7 +1479,6 @@ Do_Exit:
         Dim addCnt As Integer
         Dim iZk As Integer
         Dim doRead As Boolean
-        Dim DlgResult As System.Windows.Forms.DialogResult
         '
         txtDeviceDesc = New String(dllChr(0), 41)
         sDevID = New String(dllChr(255), 21)
@@ -1578,8 +1569,7 @@ Do_Exit:
             End If
             '
             lvSelectDevice(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, True)
-            Dim Msgtext As String = t(212)
-            doRead = MsgBox1(Msgtext, MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
+            doRead = MsgBox1(t(212), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
         End If
         '
         If doRead Then
@@ -1644,7 +1634,7 @@ Do_Exit:
                     PROTECTOR_disconnect()
                 End If
             End If
-            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(CShort(addCnt)) & " " & t(13), MsgBoxStyle.Information, "")
+            MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(addCnt) & " " & t(13), MsgBoxStyle.Information, "")
         End If
         'edit
         If MsgBox1(t(188), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes Then
@@ -1652,7 +1642,7 @@ Do_Exit:
             editDevicesF.LoadForm()
             editDevicesF.set_devID2edit(CInt2Byte(devIdx))
             MousePointer = 0
-            DlgResult = editDevicesF.ShowDialog()
+            editDevicesF.ShowDialog()
             Pause(50)
             show_Devices(devIdx)
         Else
@@ -1687,7 +1677,6 @@ Do_Exit:
         Dim OID As String
         'version (Q)
         Dim iIdx As Integer
-        Dim rStr As String
         Dim rV As Byte
         'battery data (S8)
         Dim batWarn As Integer
@@ -1711,7 +1700,6 @@ Do_Exit:
         Dim a1, e1, flg1, h1, mi1 As Byte
         Dim pnr, bitNrI, p, p0, bitNr As Byte
         Dim addCnt As Integer
-        Dim DlgResult As System.Windows.Forms.DialogResult
         '
         txtDeviceDesc = New String(dllChr(0), 41)
         sDevID = New String(dllChr(255), 21)
@@ -1785,8 +1773,7 @@ Do_Exit:
                                 ' number. That text is then read again as hex, so the digits "1"
                                 ' and "2" give rV = &H12 (18).
                                 iIdx = valI(Mid(uxParamStr, 2, 1) & Mid(uxParamStr, 4, 1))
-                                rStr = Hex("&H" & iIdx)
-                                rV = CByte(valHexStrI(rStr) And &HFF)
+                                rV = CByte(valHexStrI(Hex("&H" & iIdx)) And &HFF)
                                 'get Batterielevel
                                 paramStr = "S8°"
                                 domcom.dalvobex.Set_EpromAddr(0, -1)
@@ -1916,8 +1903,7 @@ Do_Exit:
                                             Call ELS_DBsetELSdevice2(devIdx, pData(0))
                                         End If
                                         lvSelectDevice(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, True)
-                                        Errmsg = t(212)
-                                        doRead = MsgBox1(Errmsg, MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
+                                        doRead = MsgBox1(t(212), MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.Critical, "[?]") = MsgBoxResult.Yes
                                     End If
                                     'transponders
                                     If doRead Then
@@ -2065,8 +2051,7 @@ Do_Exit:
                                             addCnt = addCnt + 1
                                         Next ix
                                         '
-                                        Errmsg = t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(CShort(addCnt)) & " " & t(13)
-                                        MsgBox1(Errmsg, MsgBoxStyle.Information, "")
+                                        MsgBox1(t(88) & vbCrLf & t(12) & ": " & hex0(CURRENT_DEVICE_TYPE, 2) & "." & hex0(CURRENT_DEVICE_NUMBER, 8) & vbCrLf & CStr(addCnt) & " " & t(13), MsgBoxStyle.Information, "")
                                         '
                                         If DO_DEBUGMODE Then
                                             ' In debug mode trspstdF opens without a modal wait,
@@ -2085,7 +2070,7 @@ Do_Exit:
                                         editDevicesF.LoadForm()
                                         editDevicesF.set_devID2edit(CInt2Byte(devIdx))
                                         MousePointer = 0
-                                        DlgResult = editDevicesF.ShowDialog()
+                                        editDevicesF.ShowDialog()
                                         Pause(50)
                                     End If
                                 End If
@@ -2137,13 +2122,11 @@ Do_Exit:
     End Function
     '
     Private Sub TimerMenuAction_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles TimerMenuAction.Tick
-        Dim gIdx As Integer
         ' The timer is switched off first so that each click runs its action once. Interval - 1
         ' gives back the code from the item name: CMSI03 to CMSI08 become cases 3 to 8 of
         ' DoMenuAction.
         TimerMenuAction.Enabled = False
-        gIdx = TimerMenuAction.Interval - 1
-        Call DoMenuAction(gIdx)
+        Call DoMenuAction(TimerMenuAction.Interval - 1)
     End Sub
     '
     Private Sub lvDevices_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lvDevices.DoubleClick
