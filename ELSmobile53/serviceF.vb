@@ -419,35 +419,35 @@ ende:
 		Dim batteryS As String
 		Dim sendMode As Integer
 		Dim cmd As String
-		Dim military As Byte
+		Dim couplingTime As Byte
 		Dim tzone0 As Byte
-		Dim batteryman As Byte
+		Dim specialFunction As Byte
 		Dim highlevtz As Byte
 		Dim lowlevtz As Byte
 		Dim elspower As Byte
 		Dim officetz As Byte
 		Dim trspmode As Byte
 		Dim dbIndex As Integer
-		Dim add As Byte
-		Dim shift As Integer
+		Dim epromLen As Byte
+		Dim epromAddr As Integer
 		Dim dateS As String
 		Dim firmwareHEXstr As String
 		Dim lastserviceS As String
-		Dim battwarningS As String
+		Dim serviceDataS As String
 		Dim serviceAnswer As String
 		Dim fieldS As String
 		Dim infrabuffer As String
 		Dim infrabuffer1 As String
 		Dim answer As String
-		Dim dummy As Integer
-		Dim result As Byte
-		Dim militime As Integer
-		Dim siglev As Integer
+		Dim fwDigits As Integer
+		Dim devfirmH As Byte
+		Dim battwarning As Integer
+		Dim battcap As Integer
 		Dim cycles As Integer
-		Dim ELSpro As Double
+		Dim battloadV As Double
 		Dim dateValue As Double
-		Dim IndIndex As Integer
-		Dim lvIndication() As Byte
+		Dim svPtr As Integer
+		Dim lvDevice() As Byte
 		Dim m1S As String
 		Dim m2S As String
 		Dim swID1 As String
@@ -462,7 +462,7 @@ ende:
 		
 		' -1 tells DisplayAndSave_ServiceData there is no service-event data. The empty arrays
 		' passed with it are not read for an ELS Pro.
-		IndIndex = -1
+		svPtr = -1
 		Dim valuesSVE As String = Nothing
 		
 		lstService.Items.Clear()
@@ -495,20 +495,20 @@ ende:
 		' Characters 2 and 4 of the answer are read as decimal digits and reused as the two hex
 		' nibbles. Digits 3 and 1 give 31, then &H31 = 49. This is the same byte form devfirmH has
 		' in GO_FOR_PROTECTOR, and the form stored in the device database below.
-		dummy = CInt(valI(Mid(answer, 2, 1) & Mid(answer, 4, 1)))
-		firmwareHEXstr = Hex("&H" & dummy)
-		result = CByte(valHexStrI(firmwareHEXstr) And &HFF)
+		fwDigits = CInt(valI(Mid(answer, 2, 1) & Mid(answer, 4, 1)))
+		firmwareHEXstr = Hex("&H" & fwDigits)
+		devfirmH = CByte(valHexStrI(firmwareHEXstr) And &HFF)
 		AddToList(USINGX.using1S("Firmware-Version: #", answer))
 		
 		dbIndex = ELS_DBfindELSdeviceID(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER)
 		' Indices of 200 and up are treated as no record. The database is written only when the
 		' stored firmware byte differs.
 		If dbIndex < 200 Then
-			ReDim lvIndication(9)
-			ELS_DBgetELSdevice2(dbIndex, lvIndication(0))
-			If lvIndication(0) <> result Then
-				lvIndication(0) = result
-				ELS_DBsetELSdevice2(dbIndex, lvIndication(0))
+			ReDim lvDevice(9)
+			ELS_DBgetELSdevice2(dbIndex, lvDevice(0))
+			If lvDevice(0) <> devfirmH Then
+				lvDevice(0) = devfirmH
+				ELS_DBsetELSdevice2(dbIndex, lvDevice(0))
 			End If
 		End If
 		
@@ -526,11 +526,11 @@ ende:
 		' with capacity 100 and 2.8 V, and m1/m2 stay 0.
 		Select Case Len(answer)
 			Case 10
-				militime = valHexStrI(Mid(answer, 1, 2))
-				siglev = valHexStrI(Mid(answer, 3, 2))
+				battwarning = valHexStrI(Mid(answer, 1, 2))
+				battcap = valHexStrI(Mid(answer, 3, 2))
 				' This uses the same 16 mV scale as the Protector, since 4 * 0.004 = 0.016. Hex B4
 				' (180) gives 2.88 V.
-				ELSpro = valHexStrI(Mid(answer, 5, 2)) * 4 * 0.004
+				battloadV = valHexStrI(Mid(answer, 5, 2)) * 4 * 0.004
 				meas1 = valHexStrI(Mid(answer, 7, 2))
 				' The byte is two's complement, so 0xFE (254) becomes 254-256 = -2.
 				If meas1 > 127 Then meas1 = 0 - (256 - meas1)
@@ -538,11 +538,11 @@ ende:
 				If meas2 > 127 Then meas2 = 0 - (256 - meas2)
 				Dim parts(9) As String
 				parts(0) = "WS="
-				parts(1) = CStr(militime)
+				parts(1) = CStr(battwarning)
 				parts(2) = " | Kap.="
-				parts(3) = CStr(siglev)
+				parts(3) = CStr(battcap)
 				parts(4) = "% | UL="
-				parts(5) = CStr(ELSpro)
+				parts(5) = CStr(battloadV)
 				parts(6) = " | m1="
 				parts(7) = CStr(meas1)
 				parts(8) = " | m2="
@@ -550,20 +550,20 @@ ende:
 				batteryS = String.Concat(parts)
 				batteryS = batteryS & " (" & answer & ")"
 			Case Else
-				militime = 0
-				siglev = 100
+				battwarning = 0
+				battcap = 100
 				batteryS = answer
-				ELSpro = 2.8
+				battloadV = 2.8
 		End Select
 		DisplayDebug(batteryS, True)
 		If LG_GR Then
-			AddToList("Batterie-Kapazität: " & CStr(siglev) & "%")
-			AddToList("Batterielastspannung : " & CStr(ELSpro) & "V")
-			AddToList("Batteriewarnstufe: " & CStr(militime))
+			AddToList("Batterie-Kapazität: " & CStr(battcap) & "%")
+			AddToList("Batterielastspannung : " & CStr(battloadV) & "V")
+			AddToList("Batteriewarnstufe: " & CStr(battwarning))
 		Else
-			AddToList("Battery-capacity: " & CStr(siglev) & "%")
-			AddToList("Battery load voltage: " & CStr(ELSpro) & "V")
-			AddToList("Battery warning level: " & CStr(militime))
+			AddToList("Battery-capacity: " & CStr(battcap) & "%")
+			AddToList("Battery load voltage: " & CStr(battloadV) & "V")
+			AddToList("Battery warning level: " & CStr(battwarning))
 		End If
 		If ELS4PDA_SERVICE Then
 			m1S = CStr(meas1)
@@ -583,15 +583,15 @@ ende:
 		' The service answer holds 40 bytes as 80 hex characters, followed by an 8-character
 		' timestamp. All zeros in the timestamp is shown as not initialised.
 		lastserviceS = Mid(serviceAnswer, 81, 8)
-		battwarningS = Mid(serviceAnswer, 1, 80)
+		serviceDataS = Mid(serviceAnswer, 1, 80)
 		
 		cmd = "C"
 		infrabuffer1 = ""
-		add = 24
-		shift = 100728
+		epromLen = 24
+		epromAddr = 100728
 		' Only this read uses a non-default EEPROM address. Every other command sets (0, -1)
 		' first, so none of them runs with this one.
-		domcom.dalvobex.Set_EpromAddr(add, shift)
+		domcom.dalvobex.Set_EpromAddr(epromLen, epromAddr)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, CInt(-1), infrabuffer1) Then
 			DisplayDebug("Command: C (GetEprom) failed.!", True)
 			AddToList(t(45))
@@ -614,7 +614,7 @@ ende:
 			x = 12
 			x = x * 2
 			x = x + 1
-			fieldS = Mid(battwarningS, x, 8)
+			fieldS = Mid(serviceDataS, x, 8)
 			cycles = valH8LoHi(fieldS)
 			AddToList("Zyklen berechtigt (alle): " & CStr(cycles))
 			
@@ -649,14 +649,14 @@ ende:
 			x = 6
 			x = x * 2
 			x = x + 1
-			fieldS = Mid(battwarningS, x, 4)
+			fieldS = Mid(serviceDataS, x, 4)
 			cycles = valH4LoHi(fieldS)
 			AddToList("Zyklen MasterCard-FollowUp: " & CStr(cycles))
 			
 			x = 8
 			x = x * 2
 			x = x + 1
-			fieldS = Mid(battwarningS, x, 4)
+			fieldS = Mid(serviceDataS, x, 4)
 			cycles = valH4LoHi(fieldS)
 			AddToList("Zyklen Watchdog-Restart: " & CStr(cycles))
 		End If
@@ -709,9 +709,9 @@ ende:
 			AddToList(t(45))
 			GoTo NEXT_STEP
 		End If
-		military = valHexStrB(Mid(answer, 1, 2))
+		couplingTime = valHexStrB(Mid(answer, 1, 2))
 		tzone0 = valHexStrB(Mid(answer, 3, 2))
-		batteryman = valHexStrB(Mid(answer, 5, 2))
+		specialFunction = valHexStrB(Mid(answer, 5, 2))
 		highlevtz = valHexStrB(Mid(answer, 7, 2))
 		lowlevtz = valHexStrB(Mid(answer, 9, 2))
 		elspower = valHexStrB(Mid(answer, 11, 2))
@@ -727,9 +727,9 @@ ende:
 						AddToList("Low-Power-Modus: 0x" & Hex(elspower))
 				End Select
 			End If
-			AddToList("Einkuppelzeit: " & CStr(military) & "s")
+			AddToList("Einkuppelzeit: " & CStr(couplingTime) & "s")
 			AddToList("Freischaltezeitzone: " & CStr(tzone0))
-			Select Case batteryman
+			Select Case specialFunction
 				Case 0
 					AddToList("Sonderfunktion: Keine")
 				Case 1
@@ -741,7 +741,7 @@ ende:
 					AddToList("Sonderfunktion: Office-Funktion 2")
 					AddToList("Zeitzone Office-Funktion: " & CStr(officetz))
 				Case Else
-					AddToList(String.Format("Sonderfunktion: {0} unbekannt ??", CStr(batteryman)))
+					AddToList(String.Format("Sonderfunktion: {0} unbekannt ??", CStr(specialFunction)))
 			End Select
 			AddToList("Übergeordnete Zeitzone <A>: " & CStr(highlevtz))
 			AddToList("Übergeordnete Zeitzone <B>: " & CStr(lowlevtz))
@@ -756,9 +756,9 @@ ende:
 						AddToList("Low-Power-Mode: 0x" & hex0(elspower, 2))
 				End Select
 			End If
-			AddToList("Coupling time: " & CStr(military) & "s")
+			AddToList("Coupling time: " & CStr(couplingTime) & "s")
 			AddToList("Free door timezone: " & CStr(tzone0))
-			Select Case batteryman
+			Select Case specialFunction
 				Case 0
 					AddToList("Special function: " & t(191))
 				Case 1
@@ -770,7 +770,7 @@ ende:
 					AddToList("Special function: Office-Function 2")
 					AddToList("Timezone Office-Function: " & CStr(officetz))
 				Case Else
-					AddToList(String.Format("Special function: {0} unknown ??", CStr(batteryman)))
+					AddToList(String.Format("Special function: {0} unknown ??", CStr(specialFunction)))
 			End Select
 			AddToList("Superordinate timezone <A>: " & CStr(highlevtz))
 			AddToList("Superordinate timezone <B>: " & CStr(lowlevtz))
@@ -853,7 +853,7 @@ ende:
 			chkResetBattery.Checked = False
 		End If
 		
-		DisplayAndSave_ServiceData(nextlsptr, lvUser, overflowlogBit, nextlsspg, ptrV, overflowlsBit, IndIndex, valuesSVE, overflowsvBit, a_swID0)
+		DisplayAndSave_ServiceData(nextlsptr, lvUser, overflowlogBit, nextlsspg, ptrV, overflowlsBit, svPtr, valuesSVE, overflowsvBit, a_swID0)
 NEXT_STEP: 
 		
 		MousePointer = VB6.MousePointerConstants.vbDefault
@@ -877,8 +877,8 @@ NEXT_STEP:
 		Dim fwMonth As Byte
 		Dim trspmode As Byte
 		Dim officetz As Byte
-		Dim OvMC2 As Boolean
-		Dim swMC2 As Boolean
+		Dim overflowInd As Boolean
+		Dim overflowSpg As Boolean
 		Dim OvEvB As Boolean
 		Dim upper_a As Byte
 		Dim upper_b As Byte
@@ -907,8 +907,8 @@ NEXT_STEP:
 		Dim answer As String
 		Dim m1S As String
 		Dim m2S As String
-		Dim lvUser(100) As Byte
-		Dim lvPaiCo2(500) As Byte
+		Dim valuesInd(100) As Byte
+		Dim valuesSpg(500) As Byte
 		Dim cards(3) As String
 		
 		MousePointer = VB6.MousePointerConstants.vbHourglass
@@ -1205,7 +1205,7 @@ NEXT_STEP:
 				' graph and the report.
 				If dllMIDB(h, 0) > 0 Then
 					AddToList("Überlauf (Zyklus): Ja")
-					swMC2 = True
+					overflowSpg = True
 				Else
 					AddToList("Überlauf (Zyklus): Nein")
 				End If
@@ -1227,7 +1227,7 @@ NEXT_STEP:
 			If PROTECTOR_ReadEEPROM(a, 0, 2, h) > 0 Then
 				If dllMIDB(h, 0) > 0 Then
 					AddToList("Überlauf (Indikationspulse): Ja", True)
-					OvMC2 = True
+					overflowInd = True
 				Else
 					AddToList("Überlauf (Indikationspulse): Nein", True)
 				End If
@@ -1371,7 +1371,7 @@ NEXT_STEP:
 				' &HFB07 + 500 = &HFCFB, where the 100 indication-pulse samples read next begin.
 				If PROTECTOR_ReadEEPROM(a, 0, 100, h) > 0 Then
 					For i = 0 To 99
-						lvPaiCo2(ptr1) = dllMIDB(h, i)
+						valuesSpg(ptr1) = dllMIDB(h, i)
 						ptr1 = ptr1 + 1
 					Next 
 				Else
@@ -1384,7 +1384,7 @@ NEXT_STEP:
 			a = &HFCFB
 			If PROTECTOR_ReadEEPROM(a, 0, 100, h) > 0 Then
 				For i = 0 To 99
-					lvUser(i) = dllMIDB(h, i)
+					valuesInd(i) = dllMIDB(h, i)
 				Next 
 			Else
 				MsgBox1(t(77), MsgBoxStyle.Exclamation)
@@ -1421,9 +1421,9 @@ NEXT_STEP:
 			PROTECTOR_disconnect()
 		End If
 		
-		' lvPaiCo2 goes in as the 500-value load-voltage ring and lvUser as the 100-value
+		' valuesSpg goes in as the 500-value load-voltage ring and valuesInd as the 100-value
 		' indication ring. Pointers and overflow flags must be passed in the matching pairs.
-		DisplayAndSave_ServiceData(ptrInd, lvUser, OvMC2, ptrSpg, lvPaiCo2, swMC2, swOvTimeEvtBuffer, valuesOvTimeEvt, OvEvB, cards)
+		DisplayAndSave_ServiceData(ptrInd, valuesInd, overflowInd, ptrSpg, valuesSpg, overflowSpg, swOvTimeEvtBuffer, valuesOvTimeEvt, OvEvB, cards)
 Get_out: 
 		
 		MousePointer = VB6.MousePointerConstants.vbDefault
@@ -1447,8 +1447,8 @@ Get_out:
 		Dim fwMonth As Byte
 		Dim trspmode As Byte
 		Dim officetz As Byte
-		Dim OvMC2 As Boolean
-		Dim swMC2 As Boolean
+		Dim overflowInd As Boolean
+		Dim overflowSpg As Boolean
 		Dim OvEvB As Boolean
 		Dim upper_a As Byte
 		Dim upper_b As Byte
@@ -1478,8 +1478,8 @@ Get_out:
 		Dim answer As String
 		Dim m1S As String
 		Dim m2S As String
-		Dim lvUser(100) As Byte
-		Dim lvPaiCo2(500) As Byte
+		Dim valuesInd(100) As Byte
+		Dim valuesSpg(500) As Byte
 		Dim cards(3) As String
 		
 		MousePointer = VB6.MousePointerConstants.vbHourglass
@@ -1880,7 +1880,7 @@ Get_out:
 				If PROTECTOR_ReadEEPROM(a, 0, 2, h) > 0 Then
 					If dllMIDB(h, 0) > 0 Then
 						AddToList("Überlauf (Zyklus): Ja")
-						swMC2 = True
+						overflowSpg = True
 					Else
 						AddToList("Überlauf (Zyklus): Nein")
 					End If
@@ -1903,7 +1903,7 @@ Get_out:
 				If PROTECTOR_ReadEEPROM(a, 0, 2, h) > 0 Then
 					If dllMIDB(h, 0) > 0 Then
 						AddToList("Überlauf (Indikationspulse): Ja")
-						OvMC2 = True
+						overflowInd = True
 					Else
 						AddToList("Überlauf (Indikationspulse): Nein")
 					End If
@@ -2058,7 +2058,7 @@ Get_out:
 				' indication-pulse bytes read below.
 				If PROTECTOR_ReadEEPROM(a, 0, 100, h) > 0 Then
 					For i = 0 To 99
-						lvPaiCo2(ptr1) = dllMIDB(h, i)
+						valuesSpg(ptr1) = dllMIDB(h, i)
 						ptr1 = ptr1 + 1
 					Next 
 				Else
@@ -2071,7 +2071,7 @@ Get_out:
 			a = &HFCFB
 			If PROTECTOR_ReadEEPROM(a, 0, 100, h) > 0 Then
 				For i = 0 To 99
-					lvUser(i) = dllMIDB(h, i)
+					valuesInd(i) = dllMIDB(h, i)
 				Next 
 			Else
 				MsgBox1(t(77), MsgBoxStyle.Exclamation)
@@ -2108,9 +2108,9 @@ Get_out:
 			PROTECTOR_disconnect()
 		End If
 		
-		' The load-voltage ring (lvPaiCo2, 500) and indication ring (lvUser, 100) must be paired
+		' The load-voltage ring (valuesSpg, 500) and indication ring (valuesInd, 100) must be paired
 		' with their own pointer and overflow flag.
-		DisplayAndSave_ServiceData(ptrInd, lvUser, OvMC2, ptrSpg, lvPaiCo2, swMC2, swOvTimeEvtBuffer, valuesOvTimeEvt, OvEvB, cards)
+		DisplayAndSave_ServiceData(ptrInd, valuesInd, overflowInd, ptrSpg, valuesSpg, overflowSpg, swOvTimeEvtBuffer, valuesOvTimeEvt, OvEvB, cards)
 Get_out: 
 		
 		MousePointer = VB6.MousePointerConstants.vbDefault
@@ -2128,12 +2128,12 @@ Get_out:
 		Dim Y0 As Integer
 		Dim n As Integer
 		Dim o As Integer
-		Dim t1 As Integer
+		Dim evDay As Integer
 		Dim j1 As Integer
 		Dim k1 As Integer
-		Dim byt2 As Byte
-		Dim byt3 As Integer
-		Dim byt4 As Integer
+		Dim evCard As Byte
+		Dim evMonth As Integer
+		Dim evYear As Integer
 		' Compares the two-digit hex text, so type &H47 counts as ELS Pro here even when it came
 		' through GO_FOR_PROTECTOR. Such devices get no graph and the short report.
 		Dim isElsPro As Boolean = (hex0(CURRENT_DEVICE_TYPE, 2) = "47")
@@ -2367,11 +2367,11 @@ Get_out:
 						' bit 7 of byte 2. Year is bits 1..5 of byte 2 plus 2000. For example, 05
 						' 5C A4 gives card 5, day 92\8 = 11, month 4*2 Or 1 = 9, and year 2000 +
 						' 36\2 = 2000 + 18.
-						byt2 = dllMIDB(valuesSVE, x * 3)
-						t1 = dllMIDB(valuesSVE, x * 3 + 1) \ 8
-						byt3 = (dllMIDB(valuesSVE, x * 3 + 1) And 7) * 2 Or (dllMIDB(valuesSVE, x * 3 + 2) And 128) \ 128
-						byt4 = (dllMIDB(valuesSVE, x * 3 + 2) And 62) \ 2 + 2000
-						PrintLine((n), CStr(byt2) & ";" & CStr(byt4) & ";" & CStr(byt3) & ";" & CStr(t1) & ";")
+						evCard = dllMIDB(valuesSVE, x * 3)
+						evDay = dllMIDB(valuesSVE, x * 3 + 1) \ 8
+						evMonth = (dllMIDB(valuesSVE, x * 3 + 1) And 7) * 2 Or (dllMIDB(valuesSVE, x * 3 + 2) And 128) \ 128
+						evYear = (dllMIDB(valuesSVE, x * 3 + 2) And 62) \ 2 + 2000
+						PrintLine((n), CStr(evCard) & ";" & CStr(evYear) & ";" & CStr(evMonth) & ";" & CStr(evDay) & ";")
 						x = x + 1
 					Next 
 				End If
