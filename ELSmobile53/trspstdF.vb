@@ -20,22 +20,22 @@ Public Class trspstdF
 
     Private Sub trspstdF_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim SByteCount As Integer
-        Dim T_Typ As String
-        Dim GUVon As String
+        Dim tMode As String
+        Dim trspSNr As String
         Dim GUBis As String
         Dim SBytes(21) As Byte
-        Dim city As String
+        Dim devTyp As String
 
         Call LoadFormSettings(Me)
 
         '   den allerersten Austrag NICHT beeinflussen !!!!, denn die Masterkarten werden nicht übertragen
         If trspstdF_loaded Then Exit Sub
 
-        city = Me.lv1.Tag
+        devTyp = Me.lv1.Tag
         ' A code starting with "4", or exactly "20", "21" or "22", selects the Pro layout: 19-byte
         ' records with zone last, instead of 21 bytes with zone first.
-        IsProDevice = (Microsoft.VisualBasic.Left(city, 1) = "4")
-        Select Case city
+        IsProDevice = (Microsoft.VisualBasic.Left(devTyp, 1) = "4")
+        Select Case devTyp
             ' xvc     = xvc-Version von 22
             ' xvz     = xvz-Version von 21
             ' SystemC = existiert noch nicht als Flash-Version
@@ -75,7 +75,7 @@ Public Class trspstdF
         Dim xvon As String
         Dim xbis As String
         Dim trspType As String
-        Dim zwei As Integer
+        Dim trsPos As Integer
         Dim zone As String
         Dim sByte2 As String
         Dim sByte3 As String
@@ -84,21 +84,21 @@ Public Class trspstdF
 
         Dim trsplen As Integer
         trsplen = valI(Me.Tag)
-        zwei = -1
+        trsPos = -1
         For ii = 0 To trsplen - 1
-            ' Records are packed back to back in trs, SByteCount bytes each, and zwei carries on
+            ' Records are packed back to back in trs, SByteCount bytes each, and trsPos carries on
             ' across records. SBytes is filled from index 1, so index 0 stays unused. Example: a
             ' Pro device's second record (ii = 1) reads trs(19) to trs(37).
             For zz = 1 To SByteCount
-                zwei = zwei + 1
-                SBytes(zz) = trs(zwei)
+                trsPos = trsPos + 1
+                SBytes(zz) = trs(trsPos)
             Next
             trspType = hex0(SBytes(1), 2)
-            GUVon = ""
+            trspSNr = ""
             For zz = 2 To 5
-                GUVon = GUVon & hex0(SBytes(zz), 2)
+                trspSNr = trspSNr & hex0(SBytes(zz), 2)
             Next
-            T_Typ = hex0(SBytes(6), 2)
+            tMode = hex0(SBytes(6), 2)
             ' Five bytes of 255 mean no date is set, and the field is shown as "FFFFFFFFFF"
             ' instead of a date.
             If SBytes(7) = 255 And SBytes(8) = 255 And SBytes(9) = 255 And SBytes(10) = 255 And SBytes(11) = 255 Then
@@ -131,8 +131,8 @@ Public Class trspstdF
                 ' Row numbers are 1-based and four digits wide, e.g. "0001".
                 .ListItems.Insert(ii, str0(ii + 1, 4, False))
                 .xSubItems(ii, 1) = trspType
-                .xSubItems(ii, 2) = GUVon
-                .xSubItems(ii, 3) = T_Typ
+                .xSubItems(ii, 2) = trspSNr
+                .xSubItems(ii, 3) = tMode
                 .xSubItems(ii, 4) = xvon
                 .xSubItems(ii, 5) = xbis
                 If IsProDevice Then

@@ -108,7 +108,7 @@ Public Class waitbroadcast4F
 
         Dim bFrame() As Byte
         Dim ByteArrayLength%, iSync%
-        Dim DummyHexStr As String, CommandByte As Byte
+        Dim FrameHexStr As String, CommandByte As Byte
         Dim bPacketDataError As Boolean, bIsLong As Boolean, bReceivedCrcValid As Boolean, bReceivedIsLong As Boolean
         Try
 
@@ -123,7 +123,7 @@ Public Class waitbroadcast4F
             ' A single-byte result is treated as no frame.
             If ByteArrayLength = 1 Then Exit Try
 
-            DummyHexStr = ELS_CONSTS_FCTS.ByteArrayToHexAscii(bFrame)
+            FrameHexStr = ELS_CONSTS_FCTS.ByteArrayToHexAscii(bFrame)
             _BroadcastDotData = ELS_CONSTS_FCTS.ByteArrayToHexAscii(bFrame, True)
             DisplayDebug("Broadcast received: " & _BroadcastDotData, True)
 
@@ -143,17 +143,17 @@ Public Class waitbroadcast4F
             ' are 71 bytes, or 72 with the channel.
             If bReceivedIsLong AndAlso ByteArrayLength = 116 Then
                 ' BROADCASTRESET in long umwandeln!
-                CommandByte = valHexStrB(Mid(DummyHexStr, 75, 2))  ' Commandbyte
-                Dim TempStringX$ = Mid(DummyHexStr, 1, 20) ' 0-9 DEST_TYP_SNR + SOURCE_TYP_SNR
-                TempStringX &= Mid(DummyHexStr, 79, 10)    ' DEVICE_TYP_SNR
-                TempStringX &= Mid(DummyHexStr, 89, 24)   ' CPU_ID
-                TempStringX &= Mid(DummyHexStr, 113, 64)   ' KEY_DEV_PUB  --  RF_CHANNEL
-                TempStringX &= Mid(DummyHexStr, 177, 24)   ' "CNT_SM_DL;"CRYPTO; SIGNATURE; NONCE"
+                CommandByte = valHexStrB(Mid(FrameHexStr, 75, 2))  ' Commandbyte
+                Dim TempStringX$ = Mid(FrameHexStr, 1, 20) ' 0-9 DEST_TYP_SNR + SOURCE_TYP_SNR
+                TempStringX &= Mid(FrameHexStr, 79, 10)    ' DEVICE_TYP_SNR
+                TempStringX &= Mid(FrameHexStr, 89, 24)   ' CPU_ID
+                TempStringX &= Mid(FrameHexStr, 113, 64)   ' KEY_DEV_PUB  --  RF_CHANNEL
+                TempStringX &= Mid(FrameHexStr, 177, 24)   ' "CNT_SM_DL;"CRYPTO; SIGNATURE; NONCE"
                 If bIsLong Then
-                    TempStringX &= Mid(DummyHexStr, 201, 2)  ' RF_CHANNEL
+                    TempStringX &= Mid(FrameHexStr, 201, 2)  ' RF_CHANNEL
                 End If
                 ByteArrayLength = TempStringX.Length \ 2    ' 71 bzw. 72
-                DummyHexStr = TempStringX
+                FrameHexStr = TempStringX
             End If
             ' 72 bytes is the 71-byte ident plus the RF channel byte.
             If ByteArrayLength = 72 Then
@@ -178,30 +178,30 @@ Public Class waitbroadcast4F
             ' A destination of 01FFFFFFFF leaves the number at FFFFFFFF. Otherwise it is the 8 hex
             ' chars after the first byte.
             _AnlagenNr = "FFFFFFFF"
-            If Mid(DummyHexStr, 1, 10) <> "01FFFFFFFF" Then
-                _AnlagenNr = Mid(DummyHexStr, 3, 8)
+            If Mid(FrameHexStr, 1, 10) <> "01FFFFFFFF" Then
+                _AnlagenNr = Mid(FrameHexStr, 3, 8)
             End If
 
 
             ' Offsets are 1-based hex character positions, two per byte. The fields fill exactly
             ' 142 chars, which is 71 bytes.
-            domcom.xBroadcastData._00_DEST_TYP_SNR = Mid(DummyHexStr, 1, 10)
-            domcom.xBroadcastData._01_SOURCE_TYP_SNR = Mid(DummyHexStr, 11, 10)
-            domcom.xBroadcastData._02_DEVICE_TYP_SNR = Mid(DummyHexStr, 21, 10)
-            domcom.xBroadcastData._03_CPU_ID = Mid(DummyHexStr, 31, 24)
-            domcom.xBroadcastData._04_KEY_DEV_PUB = Mid(DummyHexStr, 55, 64) ' KEY_DEV_PUB
-            domcom.xBroadcastData._05_ROUTING_NO = valHexStrI(Mid(DummyHexStr, 119, 2))
+            domcom.xBroadcastData._00_DEST_TYP_SNR = Mid(FrameHexStr, 1, 10)
+            domcom.xBroadcastData._01_SOURCE_TYP_SNR = Mid(FrameHexStr, 11, 10)
+            domcom.xBroadcastData._02_DEVICE_TYP_SNR = Mid(FrameHexStr, 21, 10)
+            domcom.xBroadcastData._03_CPU_ID = Mid(FrameHexStr, 31, 24)
+            domcom.xBroadcastData._04_KEY_DEV_PUB = Mid(FrameHexStr, 55, 64) ' KEY_DEV_PUB
+            domcom.xBroadcastData._05_ROUTING_NO = valHexStrI(Mid(FrameHexStr, 119, 2))
             ' Both counters are 4 bytes, read from 8 hex chars each.
-            domcom.xBroadcastData._06_CNT_SM_DL = valH8ILoHi(Mid(DummyHexStr, 121, 8))
-            domcom.xBroadcastData._07_CNT_SM_UL = valH8ILoHi(Mid(DummyHexStr, 129, 8))
-            domcom.xBroadcastData._08_CRYPTO = valHexStrI(Mid(DummyHexStr, 137, 2))
-            domcom.xBroadcastData._09_SIGNATURE = valHexStrI(Mid(DummyHexStr, 139, 2))
-            domcom.xBroadcastData._10_NONCE = valHexStrI(Mid(DummyHexStr, 141, 2))
+            domcom.xBroadcastData._06_CNT_SM_DL = valH8ILoHi(Mid(FrameHexStr, 121, 8))
+            domcom.xBroadcastData._07_CNT_SM_UL = valH8ILoHi(Mid(FrameHexStr, 129, 8))
+            domcom.xBroadcastData._08_CRYPTO = valHexStrI(Mid(FrameHexStr, 137, 2))
+            domcom.xBroadcastData._09_SIGNATURE = valHexStrI(Mid(FrameHexStr, 139, 2))
+            domcom.xBroadcastData._10_NONCE = valHexStrI(Mid(FrameHexStr, 141, 2))
             ' The syncword comes from the receive call and replaces any value set through
             ' Broadcast_Syncword.
             _BroadcastSyncword = iSync ' broadcast syncword 16 bit 057F // 57FF
             If bIsLong Then
-                domcom.xBroadcastData._11_RF_CHANNEL = valHexStrI(Mid(DummyHexStr, 143, 2))
+                domcom.xBroadcastData._11_RF_CHANNEL = valHexStrI(Mid(FrameHexStr, 143, 2))
             Else
                 ' A short frame has no channel byte, so the channel is stored as 0.
                 domcom.xBroadcastData._11_RF_CHANNEL = 0
