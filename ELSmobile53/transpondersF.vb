@@ -60,15 +60,15 @@ Partial Class transpondersF
             ELS_DEVsetType(TLPortType)
             ELS_DEVsetNum(TLPortID)
 
-            Dim dev_FwVerMajor As Byte
-            Dim dev_FwVerMinor As Byte
-            Dim dev_hwVerMajor As Byte
-            Dim dev_hwVerMinor As Byte
+            Dim fwDay As Byte
+            Dim fwMonth As Byte
+            Dim fwYear As Byte
+            Dim fwVersion As Byte
 
-            ' Only the return value is used; the version numbers go no further in this method.
+            ' Only the return value is used; the firmware date and version go no further in this method.
             If ELS_P_PDAgetDeviceFirmware( _
-                dev_FwVerMajor, dev_FwVerMinor, _
-                dev_hwVerMajor, dev_hwVerMinor) _
+                fwDay, fwMonth, _
+                fwYear, fwVersion) _
                 <> 1 Then
                 MsgBox1(t(610), MsgBoxStyle.Exclamation, "")
             Else
@@ -283,7 +283,7 @@ nextPoll:
             Select Case trdArt
                 Case 0 : ImgIdx = ICON_IDX._HITAG2
                 Case 1
-                    ' Position 11 of SID is the slot that Add_Transponder_Wizard fills with tSum2:
+                    ' Position 11 of SID is the slot that Add_Transponder_Wizard fills with trdFnCode:
                     ' 128 for "04010005" pages and 64 for "04020006" pages. Any other value keeps
                     ' the plain HITAG1 icon.
                     If dllMID(SID, 11) = 128 _
@@ -413,7 +413,7 @@ nextRecord:
 
         Dim pwT(3) As Byte
         Dim tSum As Integer
-        Dim tSum2 As Byte
+        Dim trdFnCode As Byte
         Dim recID As Integer
 
         ' For type 1, pages carrying one of the listed codes stop the add with a message.
@@ -421,9 +421,9 @@ nextRecord:
             trdAuthArt = 0
             ' Hex of a negative Integer gives its eight-digit two's complement, so -3 becomes
             ' "FFFFFFFD". The padding matters for small values: 5 becomes "00000005".
-            Dim sTemConHex As String = Microsoft.VisualBasic.Right("00000000" & Hex(Page1), 8)
+            Dim page1Hex As String = Microsoft.VisualBasic.Right("00000000" & Hex(Page1), 8)
 
-            Select Case sTemConHex
+            Select Case page1Hex
                 Case "02FFFF00" : MsgBox1(t(231), MsgBoxStyle.Critical, "[!]") : MousePointer = 0 : Exit Function 'expired
                 Case "03FFFF01" : MsgBox1(t(230), MsgBoxStyle.Critical, "[!]") : MousePointer = 0 : Exit Function 'Malfunction
                     '[Found ELS2 Code (#02e37928#) in Page 4...?!]
@@ -482,23 +482,23 @@ nextRecord:
             Select Case devType
                 Case 21, 49, 50, 51, 52, 53, 54
                     If trdType = 1 Or trdType = 0 Then
-                        Dim sTemConHex As String = Microsoft.VisualBasic.Right("00000000" & Hex(Page1), 8)
-                        Select Case sTemConHex
+                        Dim page1Hex As String = Microsoft.VisualBasic.Right("00000000" & Hex(Page1), 8)
+                        Select Case page1Hex
                             Case "04010005"
                                 tSum = 227 : Tnachname = t(tSum)
-                                tSum2 = 128 '0x80 => will display as "-" because this trd/type doesn't need special Protocol
+                                trdFnCode = 128 '0x80 => will display as "-" because this trd/type doesn't need special Protocol
                             Case "04020006"
                                 tSum = 228 : Tnachname = t(tSum)
-                                tSum2 = 64  '0x40 => will display as "-" because this trd/type doesn't need special Protocol
+                                trdFnCode = 64  '0x40 => will display as "-" because this trd/type doesn't need special Protocol
                             Case "FFFFFFFD"
                                 tSum = 52 : Tnachname = t(tSum) 'Truck Driver card
-                                tSum2 = 0
+                                trdFnCode = 0
                             Case "10FFFF0E" 'FW-Update-Karte
                                 tSum = 114 : Tnachname = t(tSum)
-                                tSum2 = 0
+                                trdFnCode = 0
                             Case Else
                                 tSum = 52 : Tnachname = t(tSum) 'Truck Driver card
-                                tSum2 = 0
+                                trdFnCode = 0
                         End Select
                         trdHrLfdNr = Build_HR_LfdNr(hex0(Page2, 8))
                         ' Uses the same form as the list text: type 12 with number 6699 gives
@@ -510,7 +510,7 @@ nextRecord:
                         trdHrLfdNr = Build_HR_LfdNr(hex0(Page2, 8))
                         If trdHrLfdNr = "" Then trdHrLfdNr = hex0(trdType, 2) & "." & hex0(trdNum, 8)
 
-                        tSum2 = 0
+                        trdFnCode = 0
                     ElseIf trdType = 2 OrElse trdType = 3 Then
                         tSum = 52 : Tnachname = t(tSum)
                         trdHrLfdNr = hex0(trdNum, 8)
@@ -522,17 +522,17 @@ nextRecord:
 
                         End If
                         If trdHrLfdNr = "" Then trdHrLfdNr = hex0(trdType, 2) & "." & hex0(trdNum, 8)
-                        tSum2 = 0
+                        trdFnCode = 0
                     Else
                         tSum = 52 : Tnachname = t(tSum) 'Truck Driver card
                         trdHrLfdNr = Microsoft.VisualBasic.Right("00" & Hex(trdType), 2) & "." & Microsoft.VisualBasic.Right("00000000" & Hex(trdNum), 8)
-                        tSum2 = 0
+                        trdFnCode = 0
                     End If
                     ' This layout is read back elsewhere. Positions 1–5 and 6–10 appear as two
-                    ' timestamps in the details box. Position 11 holds tSum2, which sets the list
+                    ' timestamps in the details box. Position 11 holds trdFnCode, which sets the list
                     ' icon and the type text in details. Position 12 holds trdAuthArt, which sets
                     ' the function text in details.
-                    SID = dllChr(1) & dllChr(1) & dllChr(0) & dllChr(0) & dllChr(0) & dllChr(31) & dllChr(12) & dllChr(99) & dllChr(23) & dllChr(50) & dllChr(tSum2) & dllChr(trdAuthArt) & New String(dllChr(0), 20)
+                    SID = dllChr(1) & dllChr(1) & dllChr(0) & dllChr(0) & dllChr(0) & dllChr(31) & dllChr(12) & dllChr(99) & dllChr(23) & dllChr(50) & dllChr(trdFnCode) & dllChr(trdAuthArt) & New String(dllChr(0), 20)
 
                     'BUG Transpondertyp ändern und neu auslesen: Hinzufügen wird suggeriert + kann vom Anwender auch bestätigt werden [Block auf letztes 0]
                     ELS_DBsetTransponder(recID, trdType, trdNum, RTrim(trdHrLfdNr) & New String(dllChr(0), 20), RTrim(Tnachname) & New String(dllChr(0), 20), SID)
