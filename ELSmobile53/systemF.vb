@@ -51,7 +51,7 @@ Friend Class systemF
         LoadForm()
     End Sub
 
-    Private Sub userF_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub systemF_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         If FormShown Then Exit Sub
         Me.FormShown = True
     End Sub
@@ -59,12 +59,12 @@ Friend Class systemF
     ''' <summary>
     ''' A close that does not go through btnBack is routed through it, so the form still returns OK.
     ''' </summary>
-    Private Sub userF_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub systemF_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If Not FormShown Then Exit Sub
         btnBack_Click(btnBack, New System.EventArgs())
     End Sub
 
-    Private Sub userF_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub systemF_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         FormLoaded = False
     End Sub
 
@@ -227,7 +227,7 @@ Friend Class systemF
         Dim DevType As String
         Dim DeviceDesc As String
 
-        Dim Valid As Boolean
+        Dim GotNoAnswer As Boolean
         Dim MsgTxt As String
 
         DeviceName = "ELS Pro"
@@ -248,7 +248,7 @@ Friend Class systemF
             DevType = Mid(xBroadcastData._02_DEVICE_TYP_SNR, 1, 2)
             DevSnr = Mid(xBroadcastData._02_DEVICE_TYP_SNR, 3) 'hex serial number stream
 
-            ELSPro_Authenticate(DevType, DevSnr, DeviceName, Valid)
+            ELSPro_Authenticate(DevType, DevSnr, DeviceName, GotNoAnswer)
         End If
         MousePointer = 0
     End Sub
