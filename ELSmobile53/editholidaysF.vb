@@ -34,14 +34,14 @@ Partial Friend Class editholidaysF
 	
 	Public Sub set_date(ByVal hNum As Byte)
 		
-		Dim SER, MONAT, TAG, Jahr As Byte
+		Dim Jahrhundert, MONAT, TAG, Jahr As Byte
 		
 		holidayNum = hNum
 		
 		' Shows hNum + 1, so holiday 0 appears as [1].
 		Me.Text = t(10) & " [" & CStr(hNum + 1) & "]"
 		
-		If ELS_DBreadHol(holidayNum, TAG, MONAT, SER, Jahr) = 1 Then
+		If ELS_DBreadHol(holidayNum, TAG, MONAT, Jahrhundert, Jahr) = 1 Then
 			' The stored two-digit year is read back as 2000 plus the year.
 			DateTimePicker1.Value = New Date(Jahr + 2000, MONAT, TAG)
 		Else

@@ -328,7 +328,7 @@ Bad_Data:
         Dim ioDesc As String
         Dim fpath As String
         Dim file_id As Integer
-        Dim ioCfg32Desc As String
+        Dim ioCfg32 As String
 
         fpath = GetSetting(AppTitle, "Settings", "rfioconfigF_LastUsedDir", "")
         If fpath = "" Then fpath = WorkingDir0
@@ -354,13 +354,13 @@ Bad_Data:
         Pause(50)
         ChDir(WorkingDir0)
         '
-        ioCfg32Desc = BuildIOConfig16x2()
+        ioCfg32 = BuildIOConfig16x2()
         ioDesc = txtDesc.Text
         file_id = FreeFile()
         FileOpen(file_id, fnam, OpenMode.Output, OpenAccess.Write, OpenShare.LockReadWrite)
         ' Writes the record and the description as a single line, the format LoadIOConfig reads
         ' back.
-        PrintLine(file_id, ioCfg32Desc & ioDesc)
+        PrintLine(file_id, ioCfg32 & ioDesc)
         FileClose(file_id)
 
 Exit_Here:
