@@ -486,8 +486,8 @@ ende:
 		End If
 		answer = ""
 		cmd = "Q"
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
-		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, CInt(-1), answer) Then
+		domcom.dalvobex.Set_EpromAddr(0, -1)
+		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: Q (GetVersion) failed.!", True)
 			AddToList(t(45))
 			GoTo NEXT_STEP
@@ -495,7 +495,7 @@ ende:
 		' Characters 2 and 4 of the answer are read as decimal digits and reused as the two hex
 		' nibbles. Digits 3 and 1 give 31, then &H31 = 49. This is the same byte form devfirmH has
 		' in GO_FOR_PROTECTOR, and the form stored in the device database below.
-		fwDigits = CInt(valI(Mid(answer, 2, 1) & Mid(answer, 4, 1)))
+		fwDigits = valI(Mid(answer, 2, 1) & Mid(answer, 4, 1))
 		firmwareHEXstr = Hex("&H" & fwDigits)
 		devfirmH = CByte(valHexStrI(firmwareHEXstr) And &HFF)
 		AddToList(USINGX.using1S("Firmware-Version: #", answer))
@@ -513,7 +513,7 @@ ende:
 		End If
 		
 		cmd = "S8°"
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+		domcom.dalvobex.Set_EpromAddr(0, -1)
 		sendMode = 1
 		' sendMode 1 makes this S8 command a read of the battery data. The same command with
 		' sendMode 0 further down resets the battery data, so this value must stay 1.
@@ -573,7 +573,7 @@ ende:
 		
 		cmd = "88°"
 		serviceAnswer = ""
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, serviceAnswer) Then
 			DisplayDebug("Command: 88 (GetServiceData) failed.!", True)
 			AddToList(t(45))
@@ -592,7 +592,7 @@ ende:
 		' Only this read uses a non-default EEPROM address. Every other command sets (0, -1)
 		' first, so none of them runs with this one.
 		domcom.dalvobex.Set_EpromAddr(epromLen, epromAddr)
-		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, CInt(-1), infrabuffer1) Then
+		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, infrabuffer1) Then
 			DisplayDebug("Command: C (GetEprom) failed.!", True)
 			AddToList(t(45))
 			GoTo NEXT_STEP
@@ -678,7 +678,7 @@ ende:
 		End If
 		
 		cmd = "4³"
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: 4 (GetEvtXMode) failed.!", True)
 			AddToList(t(45))
@@ -703,7 +703,7 @@ ende:
 		AddToList((infrabuffer))
 		
 		cmd = "R8°"
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: R8 (GetDevicePara) failed.!", True)
 			AddToList(t(45))
@@ -777,7 +777,7 @@ ende:
 		End If
 		
 		cmd = "T8"
-		domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: T8 (GetTrspMode) failed.!", True)
 			AddToList(t(45))
@@ -810,7 +810,7 @@ ende:
 		If ELS4PDA_SERVICE Then
 			infrabuffer = ""
 			cmd = "V8"
-			domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+			domcom.dalvobex.Set_EpromAddr(0, -1)
 			If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, infrabuffer) Then
 				DisplayDebug("Command: V8 (GetIdData) failed.!", True)
 				AddToList(t(45))
@@ -828,7 +828,7 @@ ende:
 		
 		If chkResetBattery.Checked Then
 			cmd = "S8°"
-			domcom.dalvobex.Set_EpromAddr(CByte(&H0), CInt(-1))
+			domcom.dalvobex.Set_EpromAddr(0, -1)
 			' sendMode 0 turns the S8 read used above into the reset of the battery data on the
 			' device.
 			sendMode = 0
@@ -1141,11 +1141,11 @@ NEXT_STEP:
 			If LG_GR Then
 				' Eight bytes: day, month, then the year as byte 2 times 100 plus byte 3. Bytes
 				' 4..7 repeat this layout for the battery change.
-				AddToList("Initialisierung: " & CStr(CInt(dllMIDB(h, 0))) & "." & CStr(CInt(dllMIDB(h, 1))) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
-				AddToList("Batterietausch: " & CStr(CInt(dllMIDB(h, 4))) & "." & CStr(CInt(dllMIDB(h, 5))) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
+				AddToList("Initialisierung: " & CStr(dllMIDB(h, 0)) & "." & CStr(dllMIDB(h, 1)) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
+				AddToList("Batterietausch: " & CStr(dllMIDB(h, 4)) & "." & CStr(dllMIDB(h, 5)) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
 			Else
-				AddToList("Initialising: " & CStr(CInt(dllMIDB(h, 0))) & "." & CStr(CInt(dllMIDB(h, 1))) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
-				AddToList("Battery replaced: " & CStr(CInt(dllMIDB(h, 4))) & "." & CStr(CInt(dllMIDB(h, 5))) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
+				AddToList("Initialising: " & CStr(dllMIDB(h, 0)) & "." & CStr(dllMIDB(h, 1)) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
+				AddToList("Battery replaced: " & CStr(dllMIDB(h, 4)) & "." & CStr(dllMIDB(h, 5)) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
 			End If
 		Else
 			MsgBox1(t(77), MsgBoxStyle.Exclamation)
@@ -1722,11 +1722,11 @@ Get_out:
 			a = &HFDC0
 			If PROTECTOR_ReadEEPROM(a, 0, 8, h) > 0 Then
 				If LG_GR Then
-					AddToList("Initialisierung: " & CStr(CInt(dllMIDB(h, 0))) & "." & CStr(CInt(dllMIDB(h, 1))) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
-					AddToList("Batterietausch: " & CStr(CInt(dllMIDB(h, 4))) & "." & CStr(CInt(dllMIDB(h, 5))) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
+					AddToList("Initialisierung: " & CStr(dllMIDB(h, 0)) & "." & CStr(dllMIDB(h, 1)) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
+					AddToList("Batterietausch: " & CStr(dllMIDB(h, 4)) & "." & CStr(dllMIDB(h, 5)) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
 				Else
-					AddToList("Initialising: " & CStr(CInt(dllMIDB(h, 0))) & "." & CStr(CInt(dllMIDB(h, 1))) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
-					AddToList("Battery replaced: " & CStr(CInt(dllMIDB(h, 4))) & "." & CStr(CInt(dllMIDB(h, 5))) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
+					AddToList("Initialising: " & CStr(dllMIDB(h, 0)) & "." & CStr(dllMIDB(h, 1)) & "." & CStr(dllMIDB(h, 2) * 100 + dllMIDB(h, 3)))
+					AddToList("Battery replaced: " & CStr(dllMIDB(h, 4)) & "." & CStr(dllMIDB(h, 5)) & "." & CStr(dllMIDB(h, 6) * 100 + dllMIDB(h, 7)))
 				End If
 			Else
 				MsgBox1(t(77), MsgBoxStyle.Exclamation)
