@@ -109,10 +109,8 @@ Public Class debugvlistF
         If e.Control Then
             'copy to clipboard
             If e.KeyCode = Keys.A Then
-                Dim s As String
                 Dim start, ende, start2, ende2 As Integer
-                s = "Alle Debug-Einträge in die Zwischenablage kopieren.?"
-                If MsgBox1(s, vbQuestion Or vbYesNo, "") <> vbYes Then
+                If MsgBox1("Alle Debug-Einträge in die Zwischenablage kopieren.?", vbQuestion Or vbYesNo, "") <> vbYes Then
                     Exit Sub
                 End If
                 ' A non-default cursor marks a copy in progress, and FormClosing refuses to close
@@ -148,10 +146,8 @@ Public Class debugvlistF
                 Me.Cursor = Cursors.Default
 
             ElseIf (e.KeyCode = Keys.C) OrElse (e.KeyCode = Keys.Insert) Then
-                Dim s As String
                 Dim start, ende, start2, ende2 As Integer
-                s = "Alle selektierten Debug-Einträge in die Zwischenablage kopieren.?"
-                If MsgBox1(s, vbQuestion Or vbYesNo, "") <> vbYes Then
+                If MsgBox1("Alle selektierten Debug-Einträge in die Zwischenablage kopieren.?", vbQuestion Or vbYesNo, "") <> vbYes Then
                     Exit Sub
                 End If
                 Me.Cursor = Cursors.AppStarting
@@ -193,9 +189,7 @@ Public Class debugvlistF
         Me.BringToFront()
     End Sub
     Private Sub debugvlistF_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim s As String
         Dim str() As String
-        Dim l As Integer
         Dim i As Integer
 
         LoadFormSettings(Me)
@@ -208,8 +202,7 @@ Public Class debugvlistF
         Me.Left = 0
         Me.Top = 0
 
-        s = GetSetting(AppTitle, "Settings", Name & "_MaxItems", "5000")
-        i = valI(s)
+        i = valI(GetSetting(AppTitle, "Settings", Name & "_MaxItems", "5000"))
         'select 5000 *, 10000, 25000, 50000, 100000
         Select Case i
             Case 5000, 10000, 25000, 50000, 100000
@@ -237,11 +230,9 @@ Public Class debugvlistF
         lvDebug.VirtualMode = True
 
         'set columns
-        l = 140
-        lvDebug.Columns.Add("Timestamp", l)
+        lvDebug.Columns.Add("Timestamp", 140)
 
-        l = 300
-        lvDebug.Columns.Add("Debug message ...", l)
+        lvDebug.Columns.Add("Debug message ...", 300)
         lvDebug.FitColumnWidth0(1, 300) '1/w,300
 
         stopTimer1 = New Timer
@@ -313,14 +304,12 @@ Public Class debugvlistF
         End Select
     End Function
     Private Sub stopTimer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles stopTimer1.Tick
-        Dim difTime As Integer
         If Not stopTimer(0, 2) Then Exit Sub
 
         stopTimer1.Enabled = False
         stopTimerActive = False
         ' This shows the length of the burst, from its first message to its last one.
-        difTime = ticks2 - ticks1
-        tssl3.Text = difTime & " ms"
+        tssl3.Text = (ticks2 - ticks1) & " ms"
         ticks1 = 0
         ticks2 = 0
         If lvUpdateActive Then

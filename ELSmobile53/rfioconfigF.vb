@@ -448,12 +448,11 @@ Error_Handler:
 
     Private Sub WriteOrReadConfig(ByVal bShallWrite As Boolean)
         Dim s0 As String
-        Dim log1 As String
 
         If bShallWrite Then
-            log1 = "DEV: user wants to write NMIO-Config to a device [0036]" : PDA_log(log1)
+            PDA_log("DEV: user wants to write NMIO-Config to a device [0036]")
         Else
-            log1 = "DEV: user wants to read NMIO-Config from a device [0037]" : PDA_log(log1)
+            PDA_log("DEV: user wants to read NMIO-Config from a device [0037]")
         End If
         ' Every early exit closes the IR link with domComDll_closeIr. The supported-device path
         ' below uses cleanup_Communication instead.
@@ -965,7 +964,6 @@ Error_Handler:
     Private Sub CheckTuerOffenOk()
         Dim cbi1 As Boolean
         Dim cbi2 As Boolean
-        Dim i0 As Integer
         Select Case cbEingang1.ListIndex
             Case 8, 9, 10, 11
                 cbi1 = True
@@ -981,8 +979,7 @@ Error_Handler:
                 .Text = "0"
                 .Enabled = False
             Else
-                i0 = valI(.Tag)
-                .Text = CStr(i0)
+                .Text = CStr(valI(.Tag))
                 .Enabled = True
             End If
         End With
@@ -1216,28 +1213,23 @@ Error_Handler:
     End Sub
     '
     Private Sub txtZeitA_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtZeitA.TextChanged
-        Dim wrk As Integer
         ' Remembers typed or loaded values. It is skipped while TagDisabled is set, so forced
         ' values of 0 or 255 do not replace them.
         If TagDisabled Then Exit Sub
         With txtZeitA
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
     '
     Private Sub txtZeitB_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtZeitB.TextChanged
-        Dim wrk As Integer
         ' Same remembering scheme as txtZeitA, read back by CheckTuerOffenOk.
         If TagDisabled Then Exit Sub
         With txtZeitB
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
     '
     Private Sub cbEvent1_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cbEvent1.SelectedIndexChanged
-        Dim i0 As Integer
         TagDisabled = True
         With txtEventTime1
             ' Index 0 means no event: its time shows 0 and is disabled, while the Tag keeps the
@@ -1252,8 +1244,7 @@ Error_Handler:
                 cbEvent1.ForeColor = System.Drawing.SystemColors.WindowText
             Else
                 If Not .ReadOnly Then
-                    i0 = valI(.Tag)
-                    .Text = CStr(i0)
+                    .Text = CStr(valI(.Tag))
                     .Enabled = True
                 End If
                 cbEvent1.ForeColor = System.Drawing.Color.Brown
@@ -1262,7 +1253,6 @@ Error_Handler:
         TagDisabled = False
     End Sub
     Private Sub cbEvent2_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cbEvent2.SelectedIndexChanged
-        Dim i0 As Integer
         TagDisabled = True
         With txtEventTime2
             If cbEvent2.ListIndex = 0 Then
@@ -1273,8 +1263,7 @@ Error_Handler:
                 cbEvent2.ForeColor = System.Drawing.SystemColors.WindowText
             Else
                 If Not .ReadOnly Then
-                    i0 = valI(.Tag)
-                    .Text = CStr(i0)
+                    .Text = CStr(valI(.Tag))
                     .Enabled = True
                 End If
                 cbEvent2.ForeColor = System.Drawing.Color.Brown
@@ -1283,7 +1272,6 @@ Error_Handler:
         TagDisabled = False
     End Sub
     Private Sub cbEvent3_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cbEvent3.SelectedIndexChanged
-        Dim i0 As Integer
         TagDisabled = True
         With txtEventTime3
             If cbEvent3.ListIndex = 0 Then
@@ -1294,8 +1282,7 @@ Error_Handler:
                 cbEvent3.ForeColor = System.Drawing.SystemColors.WindowText
             Else
                 If Not .ReadOnly Then
-                    i0 = valI(.Tag)
-                    .Text = CStr(i0)
+                    .Text = CStr(valI(.Tag))
                     .Enabled = True
                 End If
                 cbEvent3.ForeColor = System.Drawing.Color.Brown
@@ -1304,7 +1291,6 @@ Error_Handler:
         TagDisabled = False
     End Sub
     Private Sub cbEvent4_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cbEvent4.SelectedIndexChanged
-        Dim i0 As Integer
         TagDisabled = True
         With txtEventTime4
             If cbEvent4.ListIndex = 0 Then
@@ -1315,8 +1301,7 @@ Error_Handler:
                 cbEvent4.ForeColor = System.Drawing.SystemColors.WindowText
             Else
                 If Not .ReadOnly Then
-                    i0 = valI(.Tag)
-                    .Text = CStr(i0)
+                    .Text = CStr(valI(.Tag))
                     .Enabled = True
                 End If
                 cbEvent4.ForeColor = System.Drawing.Color.Brown
@@ -1325,37 +1310,29 @@ Error_Handler:
         TagDisabled = False
     End Sub
     Private Sub txtEventTime1_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtEventTime1.TextChanged
-        Dim wrk As Integer
         ' Same remembering scheme, read back by cbEvent1_SelectedIndexChanged.
         If TagDisabled Then Exit Sub
         With txtEventTime1
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
     '
     Private Sub txtEventTime2_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtEventTime2.TextChanged
-        Dim wrk As Integer
         If TagDisabled Then Exit Sub
         With txtEventTime2
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
     Private Sub txtEventTime3_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtEventTime3.TextChanged
-        Dim wrk As Integer
         If TagDisabled Then Exit Sub
         With txtEventTime3
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
     Private Sub txtEventTime4_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtEventTime4.TextChanged
-        Dim wrk As Integer
         If TagDisabled Then Exit Sub
         With txtEventTime4
-            wrk = valI(.Text)
-            .Tag = CStr(wrk)
+            .Tag = CStr(valI(.Text))
         End With
     End Sub
 End Class

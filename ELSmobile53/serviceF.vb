@@ -64,14 +64,12 @@ Friend Class serviceF
 		Dim DeviceDesc As String = ""
 		Dim DeviceSNr As String
 		Dim DeviceTyp As String
-		Dim msgVal As String
 		
 		MousePointer = VB6.MousePointerConstants.vbHourglass
 		
 		' The broadcast and authentication run only after OK. Cancel ends with no infrared
 		' traffic.
-		msgVal = MasterCardInfo()
-		If MsgBox1(msgVal, MsgBoxStyle.OkCancel, "") = MsgBoxResult.Ok Then
+		If MsgBox1(MasterCardInfo(), MsgBoxStyle.OkCancel, "") = MsgBoxResult.Ok Then
 			' prüfe, ob die ELS Pro im Fenster steht.!
 			If Not Handle_DeviceBroadcast4("47", "FFFFFFFF", sndFromPDA, True) Then GoTo PROG_END
 			' The first two characters of the broadcast data are the device type and the rest is

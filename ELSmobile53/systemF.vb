@@ -228,15 +228,13 @@ Friend Class systemF
         Dim DeviceDesc As String
 
         Dim GotNoAnswer As Boolean
-        Dim MsgTxt As String
 
         DeviceName = "ELS Pro"
         DevSnr = StringS("0", 24)
 
         DeviceDesc = ""
 
-        MsgTxt = MasterCardInfo()
-        If MsgBox1(MsgTxt, vbOKCancel, "") <> vbOK Then Exit Sub
+        If MsgBox1(MasterCardInfo(), vbOKCancel, "") <> vbOK Then Exit Sub
 
         ' Cancelling the card prompt leaves before the wait cursor is set, so nothing has to be
         ' restored.
