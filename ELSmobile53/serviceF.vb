@@ -483,7 +483,7 @@ ende:
 			AddToList("Device: " & DeviceTyp & "." & DeviceSNr)
 		End If
 		answer = ""
-		cmd = "Q"
+		cmd = DC_CMD_GETVERSION
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: Q (GetVersion) failed.!", True)
@@ -510,7 +510,7 @@ ende:
 			End If
 		End If
 		
-		cmd = "S8°"
+		cmd = DC_CMD_PRO_GETBATTERYDATA
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		sendMode = 1
 		' sendMode 1 makes this S8 command a read of the battery data. The same command with
@@ -569,7 +569,7 @@ ende:
 			AddToList("Batterie-Stg. m1/m2: " & m1S & "/" & m2S, True)
 		End If
 		
-		cmd = "88°"
+		cmd = DC_CMD_PRO_GETSERVICEDATA
 		serviceAnswer = ""
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, serviceAnswer) Then
@@ -583,7 +583,7 @@ ende:
 		lastserviceS = Mid(serviceAnswer, 81, 8)
 		serviceDataS = Mid(serviceAnswer, 1, 80)
 		
-		cmd = "C"
+		cmd = DC_CMD_GETEPROM
 		infrabuffer1 = ""
 		epromLen = 24
 		epromAddr = 100728
@@ -675,7 +675,7 @@ ende:
 			End If
 		End If
 		
-		cmd = "4³"
+		cmd = DC_CMD_PRO_ACM3_EVTXMODE
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: 4 (GetEvtXMode) failed.!", True)
@@ -700,7 +700,7 @@ ende:
 		End Select
 		AddToList((infrabuffer))
 		
-		cmd = "R8°"
+		cmd = DC_CMD_PRO_GETDEVICEPARA
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: R8 (GetDevicePara) failed.!", True)
@@ -774,7 +774,7 @@ ende:
 			AddToList("Superordinate timezone <B>: " & CStr(lowlevtz))
 		End If
 		
-		cmd = "T8"
+		cmd = DC_CMD_PRO_GETTRSPMODE
 		domcom.dalvobex.Set_EpromAddr(0, -1)
 		If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, answer) Then
 			DisplayDebug("Command: T8 (GetTrspMode) failed.!", True)
@@ -807,7 +807,7 @@ ende:
 		End If
 		If ELS4PDA_SERVICE Then
 			infrabuffer = ""
-			cmd = "V8"
+			cmd = DC_CMD_PRO_GETIDDATA
 			domcom.dalvobex.Set_EpromAddr(0, -1)
 			If Not domcom.Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, infrabuffer) Then
 				DisplayDebug("Command: V8 (GetIdData) failed.!", True)
