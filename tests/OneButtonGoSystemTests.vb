@@ -14,7 +14,7 @@ Public Class OneButtonGoSystemTests
         ELS_DBsetFlag(NewDevice(typ, sn, "Door"), 1)
     End Sub
 
-    ' #22 (and #24's close): with other devices than ELS Pro the run asks first; Cancel ends it,
+    ' With other devices than ELS Pro the run asks first; Cancel ends it,
     ' No goes to infrared, where DEMO mode stops it. Run twice, as the user may: each run starts.
     <Fact>
     Public Sub OneButtonGoByInfraredStopsAtLicenceCheck()
@@ -31,7 +31,7 @@ Public Class OneButtonGoSystemTests
         m.Close()
     End Sub
 
-    ' #23: only ELS Pro devices: no question, straight to the radio, which finds no stick. With
+    ' Only ELS Pro devices: no question, straight to the radio, which finds no stick. With
     ' sound on, its start and stop sounds from the data folder play.
     <Fact>
     Public Sub OneButtonGoByRadioStopsAtMissingStick()
@@ -53,7 +53,7 @@ Public Class OneButtonGoSystemTests
         m.Close()
     End Sub
 
-    ' #29-#31 and #25-#26: every device job of the system and service screens stops at the
+    ' Every device job of the system and service screens stops at the
     ' licence check before any port is opened or report written.
     <Fact>
     Public Sub AuthorizeAndServiceReportStopAtLicenceCheck()
@@ -75,7 +75,7 @@ Public Class OneButtonGoSystemTests
         v.Dispose()
     End Sub
 
-    ' #27: the battery reset warning comes once; No clears the box again.
+    ' The battery reset warning comes once; No clears the box again.
     <Fact>
     Public Sub BatteryResetWarnsOnce()
         BatteryResetInfoDone = False
@@ -92,7 +92,7 @@ Public Class OneButtonGoSystemTests
         BatteryResetInfoDone = False
     End Sub
 
-    ' #37: the wipe needs two Yes; then the database is empty and the program ends.
+    ' The wipe needs two Yes; then the database is empty and the program ends.
     <Fact>
     Public Sub CleanPdaNeedsTwoYesThenEndsTheProgram()
         ToDo(&H15, &H1234)
@@ -115,7 +115,7 @@ Public Class OneButtonGoSystemTests
         Unloading = False
     End Sub
 
-    ' #38/#39: backup to a file, then restore it over a changed database.
+    ' Backup to a file, then restore it over a changed database.
     <Fact>
     Public Sub BackupThenRestore()
         ToDo(&H15, &H1234)
@@ -138,7 +138,7 @@ Public Class OneButtonGoSystemTests
         s.Dispose()
     End Sub
 
-    ' #56: the port settings in the registry become the ports; a bad TLPORTADDR gives the default.
+    ' The port settings in the registry become the ports; a bad TLPORTADDR gives the default.
     <Fact>
     Public Sub PortSettingsFromRegistry()
         Const KEY As String = "Software\ExampleVendor\ELSmobile"
@@ -166,7 +166,7 @@ Public Class OneButtonGoSystemTests
         End Try
     End Sub
 
-    ' #59: the link is set up without DlgMF.dat; a radio send without stick ends in error 200,
+    ' The link is set up without DlgMF.dat; a radio send without stick ends in error 200,
     ' a device type other than 47 in error 5, and the link is free again after each. In debug
     ' mode the command sent shows in the debug window.
     <Fact>
