@@ -14,7 +14,7 @@ Partial Public Class dalbevio
 
         Dim i, SubOp As Integer
         ' Indexes 0 to 10, but only 1 to 10 go into the telegram, so byte 0 is never sent.
-        Dim bTslNachricht(TYP_ISDN_TA - 1) As Byte
+        Dim bTslNachricht(10) As Byte
         Dim ReturnBuf As String
         Dim Op As String
         Dim TslLen As Integer
@@ -43,7 +43,7 @@ Partial Public Class dalbevio
                 ' two op characters, the marker, and five hex pairs.
                 If (Str1 = "f") Then
 
-                    If TslLen <> TYP_ISDN_TA + 2 Then
+                    If TslLen <> 13 Then
                         Return CreateUndefEvent()
                     End If
 
@@ -61,7 +61,7 @@ Partial Public Class dalbevio
             Case "I"
                 ' The layout is the op character, four date characters, four time characters and
                 ' two sub-op hex digits, 11 in all.
-                If TslLen <> TYP_ISDN_TA Then
+                If TslLen <> 11 Then
                     Return CreateUndefEvent()
                 End If
 
@@ -84,7 +84,7 @@ Partial Public Class dalbevio
             Case "N"
                 ' 17 characters are the 11 used by "I" plus a six-character card field at
                 ' positions 12 to 17.
-                If TslLen <> TYP_ZYLINDER Then
+                If TslLen <> 17 Then
                     Return CreateUndefEvent()
                 End If
 
@@ -124,7 +124,7 @@ Partial Public Class dalbevio
                 GetTslDate(Mid(PtgEvent, 2, 4), bTslNachricht(2), bTslNachricht(3), bTslNachricht(4), bTslNachricht(5))
                 GetTslTime(Mid(PtgEvent, 6, 4), bTslNachricht(6), bTslNachricht(7))
 
-                bTslNachricht(1) = BI_CMD_READ_IDG_SW_VERSION
+                bTslNachricht(1) = &H52
                 ' Or 3 then Xor 2 sets bit 0 and clears bit 1, whatever they held before. Example:
                 ' 0A becomes 0B, then 09. pstatbuf must already hold an entry at index LesNr.
                 pstatbuf(LesNr) = pstatbuf(LesNr) Or 3
@@ -154,7 +154,7 @@ Partial Public Class dalbevio
 
                         Else
                             'Produktdatenzugriff läuft
-                            bTslNachricht(1) = BI_CMD_WRITE_IDG_PRODDATA
+                            bTslNachricht(1) = &H50
                             ' Or 3 then Xor 1 sets bit 1 and clears bit 0.
                             pstatbuf(LesNr) = pstatbuf(LesNr) Or 3
                             pstatbuf(LesNr) = pstatbuf(LesNr) Xor 1
@@ -169,7 +169,7 @@ Partial Public Class dalbevio
                         End If
                     Case 2
                         If (Mid(PtgEvent, 12, 2) = "01") Then
-                            bTslNachricht(1) = TYP_THEKLA_0 'Anmeldung nach Kartenherausgabe
+                            bTslNachricht(1) = &HC0 'Anmeldung nach Kartenherausgabe
                             ' Or 12 then Xor 8 sets bit 2 and clears bit 3.
                             pstatbuf(LesNr) = pstatbuf(LesNr) Or 12
                             pstatbuf(LesNr) = pstatbuf(LesNr) Xor 8
@@ -207,7 +207,7 @@ Partial Public Class dalbevio
                             pstatbuf(LesNr) = pstatbuf(LesNr) Xor 2
                         Else
                             'Produktdatenzugriff läuft
-                            bTslNachricht(1) = BI_CMD_WRITE_IDG_PRODDATA
+                            bTslNachricht(1) = &H50
                             pstatbuf(LesNr) = pstatbuf(LesNr) Or 3
                             pstatbuf(LesNr) = pstatbuf(LesNr) Xor 1
                         End If
@@ -255,7 +255,7 @@ Partial Public Class dalbevio
         ReturnBuf = ""
         ' Builds a 10-character string, one character per byte. Chr maps 128 to 255 through the
         ' system ANSI code page, so the receiver has to decode with the same code page.
-        For i = 1 To TYP_ISDN_TA - 1
+        For i = 1 To 10
             ReturnBuf = ReturnBuf & Chr(bTslNachricht(i))
         Next i
 

@@ -10,8 +10,6 @@ Partial Public Class dalbevio
 	'constants...
 	Const TYP_BSL_PRO_21 As Integer = 33
 	Const TYP_BSL_PRO_22 As Integer = 34
-	Const TYP_ACM1_READER As Integer = 49
-	Const TYP_STG_ACM1 As Integer = 50
 	Const TYP_ACM2_READER As Integer = 51
 	Const TYP_STG_ACM2 As Integer = 52
 

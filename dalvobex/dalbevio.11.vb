@@ -67,9 +67,9 @@ Partial Public Class dalbevio
                     checksum = checksum + Asc((Mid(rechbuf, n, 1)))
                 Next n
                 ' Sum of the record's characters, kept to 6 bits and moved into the printable
-                ' range 32..95; the two constants act here only as mask &H3F and offset 32.
+                ' range 32..95 by the mask &H3F and the offset &H20.
                 ' Example "01A": 48+49+65 = 162, 162 And 63 = 34, plus 32 = 66 ("B").
-                checksum = (((checksum Mod 256) And TYP_ACM3_DOM_ITT) + TYP_BSL_PRO_20) ' 3F & in vB
+                checksum = (((checksum Mod 256) And &H3F) + &H20) ' 3F & in vB
                 'send command
                 send2str = Chr(1) & rechbuf & CStr(Chr(checksum)) & Chr(3)
                 AckCount = 0
@@ -240,7 +240,7 @@ START:
                 Next n
                 NewCmd = recvbuf(1) = 16
                 If NewCmd Then
-                    NewCmd = recvbuf(2) = TYP_ACM1_READER
+                    NewCmd = recvbuf(2) = &H31
                 End If
                 If Not (NewCmd) Then
                     retinfo = HexAsciiStr(recv)
@@ -392,7 +392,7 @@ START:
             For i = 2 To Len_recv - 2
                 sum = sum + recvbuf(i)
             Next i
-            sum = (((sum Mod 256) And TYP_ACM3_DOM_ITT) + TYP_BSL_PRO_20) ' 3F & in vB
+            sum = (((sum Mod 256) And &H3F) + &H20) ' 3F & in vB
             isFrame = (recvbuf(Len_recv - 1) = sum)
         End If
         If Not (isFrame) Then
@@ -708,11 +708,10 @@ START:
             ' VB cases do not fall through: H, I, J and R send the header alone.
             Case "H", "I", "J" ' Codesperre, öffnen-sperren, Sonderrecht
             Case "K" ' Code  = 32
-                ' "K" always sends 16 bytes (32 hex characters) whatever Eprom_dLen is; the
-                ' constant serves here only as the length 32.
-                j2 = StringC(CChar(vbNullChar), TYP_BSL_PRO_20)
+                ' "K" always sends 16 bytes (32 hex characters) whatever Eprom_dLen is.
+                j2 = StringC(CChar(vbNullChar), 32)
                 i = 1
-                For i2 = 1 To TYP_BSL_PRO_20 Step 2
+                For i2 = 1 To 32 Step 2
                     Mid(j2, i2, 2) = hex0(Eprom_dBuf(i), 2)
                     i = i + 1
                 Next i2

@@ -287,7 +287,7 @@ L1:
             Dim j As Integer = 0
             ' Reads 32 hex characters as 16 key bytes. A pair past the end of a shorter string
             ' becomes 0.
-            For i As Integer = 1 To TYP_BSL_PRO_20 Step 2
+            For i As Integer = 1 To 32 Step 2
                 b = Val("&H" & Mid(AESKey32, i, 2))
                 tempKeyBuf(j) = b
                 j += 1
@@ -304,7 +304,7 @@ L1:
             ProtectorAESKey = tempKey.Value
         Else
             Dim j As Integer = 1
-            For i As Integer = 1 To TYP_BSL_PRO_20 Step 2
+            For i As Integer = 1 To 32 Step 2
                 b = Val("&H" & Mid(AESKey32, i, 2))
                 With tempKey
                     Mid(.Value, j, 1) = Chr(b)

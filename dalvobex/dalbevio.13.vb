@@ -111,9 +111,7 @@ Partial Public Class dalbevio
                 GoTo Command6Len
             Case Chr(206)
                 GoTo Command6Len
-            ' Chr(TYP_THEKLA_F) is Chr(207) here, so changing that constant changes which command
-            ' code is accepted.
-            Case Chr(TYP_THEKLA_F)   '  PWM-Device einstellen
+            Case Chr(207)   '  PWM-Device einstellen
                 GoTo Command6Len
             Case Chr(209)   '  Schalter eines Devices einstellen
                 GoTo Command6Len
@@ -287,9 +285,9 @@ lblContinue:
             Case 4, 5, 6
                 RF_Kanal = 47
             Case 7, 8, 9
-                RF_Kanal = TYP_ACM3_DOM_ITT '(&H3F = 63)
+                RF_Kanal = 63 '(&H3F = 63)
             Case Else
-                RF_Kanal = TYP_ZYLINDER ' (17 = &H11)
+                RF_Kanal = 17 ' (17 = &H11)
         End Select
 
         ' sendbuf(0) + 4 is an Integer assigned to a Byte, so sendbuf(0) above 251 raises an
@@ -298,8 +296,8 @@ lblContinue:
         bSendBuf(1) = 16        ' &H10
         bSendBuf(2) = 0
         Insert_RF_SequenceNr(3, bSendBuf)
-        bSendBuf(4) = TYP_BSL_PRO_20
-        bSendBuf(5) = BI_CMD_SET_DOORSTATE
+        bSendBuf(4) = 32
+        bSendBuf(5) = 25
         ' Payload lengths above 255 keep only their low byte here.
         bSendBuf(6) = datalen And 255
         bSendBuf(7) = 1     ' &H1

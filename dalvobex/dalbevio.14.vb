@@ -23,16 +23,16 @@ Partial Public Class dalbevio
             sendbuf(7) = Asc(cmd)
             sendbuf(8) = dLen
             Insert_SequenceNr2(9, sendbuf)
-            Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+            Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
         Else
 
             ' Option Compare Text makes these Case matches case-insensitive, so "n" selects Case
             ' "N". Asc(cmd) still sends the character exactly as passed in.
             Select Case cmd
                 Case "5"
-                    ' Fixed-size frames use the constant BI_CMD_SET_DOORSTATE as the end index.
+                    ' Fixed-size frames use 25 as the end index.
                     ' Their payload length in byte 8 must fit before the two checksum bytes.
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -52,10 +52,10 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case "B"
                     ' Three extra bytes carry the EEPROM address ahead of the data. The data is
-                    ' copied from TYP_BUTLER_READER, which must be exactly 3 past TYP_ISDN_TA.
+                    ' copied from byte 14, 3 past the address at byte 11.
                     Dim dLen As Integer = 3 + Eprom_dLen
                     sendbuf(0) = 9 + MOD16(dLen + 4)
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
@@ -64,10 +64,10 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_EpromAdr3(TYP_ISDN_TA, sendbuf)
-                    Insert_BufArray(TYP_BUTLER_READER, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_EpromAdr3(11, sendbuf)
+                    Insert_BufArray(14, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case "C"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -79,7 +79,7 @@ Partial Public Class dalbevio
                     sendbuf(11) = Eprom_dLen
                     Insert_EpromAdr3(12, sendbuf)
                 Case "D"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -115,7 +115,7 @@ Partial Public Class dalbevio
                     sendbuf(17) = Val(Mid(Zeit, 4, 2))
                     sendbuf(18) = Val(Mid(Zeit, 7, 2))
                 Case "E"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -130,8 +130,8 @@ Partial Public Class dalbevio
                     Dim keysLeft As Integer = xDevKeyCntBuf(xdev) - (block - 1) * dCnt
 
                     If (keysLeft > dCnt) Then keysLeft = dCnt
-                    Dim dLen As Integer = keysLeft * TYP_READER_UNIT
-                    ' Each key written below takes 1+4+1+5+5+1+1+1 = 19 bytes. TYP_READER_UNIT
+                    Dim dLen As Integer = keysLeft * 19
+                    ' Each key written below takes 1+4+1+5+5+1+1+1 = 19 bytes. The factor 19
                     ' must match that, or the length byte and the bytes written disagree. Five
                     ' keys give 95 bytes.
                     sendbuf(0) = 9 + MOD16(dLen + 4)
@@ -141,7 +141,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         ' Stops at the device's key count, so a short last block writes exactly
                         ' keysLeft entries, matching dLen.
@@ -174,7 +174,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         If i > xDevKeyCntBuf(xdev) Then Exit For
                         sendbuf(pTx2) = xKeyBuf(xdev, i).tTyp : pTx2 = pTx2 + 1 'OK41018
@@ -182,7 +182,7 @@ Partial Public Class dalbevio
                         pTx2 = pTx2 + 4
                     Next
                 Case "H"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -190,7 +190,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "I"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -198,7 +198,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "J"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -206,7 +206,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "K"
-                    Dim cntX2_Tag As Integer = TYP_BSL_PRO_20
+                    Dim cntX2_Tag As Integer = 32
                     ' The cap is written back to xFTagCnt, so later code sees the reduced holiday
                     ' count.
                     If (xFTagCnt > cntX2_Tag) Then xFTagCnt = cntX2_Tag
@@ -218,7 +218,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx1 As Integer = TYP_ISDN_TA
+                    Dim pTx1 As Integer = 11
                     For i As Integer = 1 To cntX2_Tag
                         If i > xFTagCnt Then Exit For
                         sendbuf(pTx1) = xFTagBuf(i).xtag : pTx1 = pTx1 + 1 'OK41018
@@ -291,7 +291,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         If i > xDevKeyCntBuf(xdev) Then Exit For
                         ' Each key is a 2-byte index, sByte1, sByte4 and zzone, which is 5 bytes
@@ -303,7 +303,7 @@ Partial Public Class dalbevio
                         sendbuf(pTx2) = xKeyBuf(xdev, i).zzone : pTx2 = pTx2 + 1 'OK39903
                     Next
                 Case "N"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     ' Bytes 2-6 are taken from Eprom_dBuf here, not from DeviceTyp and DeviceSNr.
                     ' The payload is status byte 8 plus the 4-byte AnlagenSNr, giving length 5.
@@ -314,14 +314,14 @@ Partial Public Class dalbevio
                     sendbuf(11) = 8 'xstatus
                     Insert_DeviceSNr(AnlagenSNr, 12, sendbuf)
                 Case "O"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = 4
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case "P"
                     Dim dLen As Integer = Eprom_dLen
                     sendbuf(0) = 9 + MOD16(dLen + 4)
@@ -331,9 +331,9 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case "Q"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -341,7 +341,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "R"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     ' Same layout as case N: bytes 2-6 come from Eprom_dBuf.
                     Insert_BufArray(2, 5, Eprom_dBuf, sendbuf)
@@ -351,7 +351,7 @@ Partial Public Class dalbevio
                     sendbuf(11) = 8 ' xstatus
                     Insert_DeviceSNr(AnlagenSNr, 12, sendbuf)
                 Case "S"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -365,7 +365,7 @@ Partial Public Class dalbevio
                     sendbuf(12) = sAdr Mod 256
                     sendbuf(13) = sAdr \ 256
                 Case "T"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -390,7 +390,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         If i > xDevKeyCntBuf(xdev) Then Exit For
                         sendbuf(pTx2) = xKeyBuf(xdev, i).tTyp : pTx2 = pTx2 + 1 'OK41018
@@ -411,7 +411,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         If i > xDevKeyCntBuf(xdev) Then Exit For
                         sendbuf(pTx2) = xKeyBuf(xdev, i).tTyp : pTx2 = pTx2 + 1 'OK41018
@@ -419,7 +419,7 @@ Partial Public Class dalbevio
                         pTx2 = pTx2 + 4
                     Next
                 Case "W"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -427,7 +427,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "X"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -435,7 +435,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case "Y"
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -448,12 +448,12 @@ Partial Public Class dalbevio
                     sendbuf(12) = sAdr Mod 256
                     sendbuf(13) = sAdr \ 256
                 Case "Z"
-                    Dim dCnt As Integer = TYP_STG_ACM1
+                    Dim dCnt As Integer = 50
                     Dim keysLeft As Integer = xDevKeyCntBuf(xdev) - (block - 1) * dCnt
 
                     If (keysLeft > dCnt) Then keysLeft = dCnt
                     Dim dLen As Integer = keysLeft * 2
-                    ' Only the 2-byte index is sent per key, TYP_STG_ACM1 keys per block.
+                    ' Only the 2-byte index is sent per key, 50 keys per block.
                     sendbuf(0) = 9 + MOD16(dLen + 4)
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
@@ -461,13 +461,13 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx2 As Integer = TYP_ISDN_TA
+                    Dim pTx2 As Integer = 11
                     For i As Integer = (block - 1) * dCnt + 1 To (block - 1) * dCnt + dCnt
                         If i > xDevKeyCntBuf(xdev) Then Exit For
                         Insert_IndexNr2(xKeyBuf(xdev, i).tNum, pTx2, sendbuf, False) : pTx2 = pTx2 + 2 'OK47083
                     Next
                 Case Chr(178)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -475,7 +475,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(181) 'Service Pin 
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -491,9 +491,9 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(183)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -501,7 +501,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(184)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -517,9 +517,9 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(194)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -537,10 +537,10 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    sendbuf(TYP_ISDN_TA) = (block And 255)
+                    sendbuf(11) = (block And 255)
                     Insert_BufArray(12, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(196)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -548,10 +548,10 @@ Partial Public Class dalbevio
                     sendbuf(8) = 2
                     Insert_SequenceNr2(9, sendbuf)
                     ' Payload is the low byte of block followed by the length Eprom_dLen.
-                    sendbuf(TYP_ISDN_TA) = (block And 255)
+                    sendbuf(11) = (block And 255)
                     sendbuf(12) = Eprom_dLen
                 Case Chr(197)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -559,7 +559,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(198) 'Test Pin 
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -567,7 +567,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(199)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -575,16 +575,16 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(200)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = 1
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, 1, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, 1, Eprom_dBuf, sendbuf)
                 Case Chr(201)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -592,7 +592,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(202)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     ' Type and serial bytes are all set to &HFF instead of a device address.
                     sendbuf(2) = &HFF
@@ -603,13 +603,13 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = 5
                     Insert_SequenceNr2(9, sendbuf)
-                    sendbuf(TYP_ISDN_TA) = BI_CMD_WRITE_IDG_PRODDATA
-                    sendbuf(12) = BI_CMD_INITIALIZE_IDG
+                    sendbuf(11) = &H50
+                    sendbuf(12) = &H69
                     sendbuf(13) = 110
                     sendbuf(14) = 103
                     sendbuf(15) = 63
                 Case Chr(203) 'Reinit Chip Id von BSL
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -617,7 +617,7 @@ Partial Public Class dalbevio
                     sendbuf(8) = 1
                     Insert_SequenceNr2(9, sendbuf)
                     ' CByte requires block Mod 256 to lie between 0 and 255.
-                    sendbuf(TYP_ISDN_TA) = CByte(block Mod 256) ' 0 - alle Byte auf 0 setzen und bzw 255     255(FF) nur Chip ID löschen 0xFF
+                    sendbuf(11) = CByte(block Mod 256) ' 0 - alle Byte auf 0 setzen und bzw 255     255(FF) nur Chip ID löschen 0xFF
                 Case Chr(204)
                     sendbuf(0) = 9 + MOD16(Eprom_dLen + 4)
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
@@ -626,7 +626,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(205)
                     Dim dLen As Integer = Eprom_dLen
                     sendbuf(0) = 9 + MOD16(dLen + 4)
@@ -636,7 +636,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(206)
                     'Nur beim IDG-Chip !
                     Dim dLen As Integer = Eprom_dLen
@@ -647,7 +647,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(207)
                     'Nur beim IDG-Chip !
                     Dim dLen As Integer = Eprom_dLen
@@ -658,7 +658,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = Eprom_dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(208) 'Feiertage einlesen
                     Dim cntX3_Tag As Integer = 30
                     ' Up to 30 holidays of 3 bytes each (day, month, year), at most 90 bytes. Like
@@ -672,7 +672,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Dim pTx1 As Integer = TYP_ISDN_TA
+                    Dim pTx1 As Integer = 11
                     For i As Integer = 1 To cntX3_Tag
                         If i > xFTagCnt Then Exit For
                         sendbuf(pTx1) = xFTagBuf(i).xtag : pTx1 = pTx1 + 1 'OK41018
@@ -680,16 +680,16 @@ Partial Public Class dalbevio
                         sendbuf(pTx1) = xFTagBuf(i).jahr : pTx1 = pTx1 + 1
                     Next
                 Case Chr(209)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = 12
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, 12, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, 12, Eprom_dBuf, sendbuf)
                 Case Chr(210)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -697,16 +697,16 @@ Partial Public Class dalbevio
                     sendbuf(8) = 0
                     Insert_SequenceNr2(9, sendbuf)
                 Case Chr(211)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = 1
                     Insert_SequenceNr2(9, sendbuf)
-                    sendbuf(TYP_ISDN_TA) = (block And 255)
+                    sendbuf(11) = (block And 255)
                 Case Chr(212)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -722,9 +722,9 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(214)
-                    sendbuf(0) = BI_CMD_SET_DOORSTATE
+                    sendbuf(0) = 25
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF
                     sendbuf(2) = DeviceTyp
                     Insert_DeviceSNr(DeviceSNr, 3, sendbuf)
@@ -740,7 +740,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
                 Case Chr(218)
                     Dim dLen As Integer = Eprom_dLen
                     sendbuf(0) = 9 + MOD16(dLen + 4)
@@ -750,7 +750,7 @@ Partial Public Class dalbevio
                     sendbuf(7) = Asc(cmd)
                     sendbuf(8) = dLen
                     Insert_SequenceNr2(9, sendbuf)
-                    Insert_BufArray(TYP_ISDN_TA, Eprom_dLen, Eprom_dBuf, sendbuf)
+                    Insert_BufArray(11, Eprom_dLen, Eprom_dBuf, sendbuf)
 
                 Case Else
                     RaiseError(100, "DALBEVIO.Build_PRO_Command() - Command: '" & cmd & "' not found")
@@ -758,7 +758,7 @@ Partial Public Class dalbevio
         End If
 
         '# fill all unused bytes
-        For i As Integer = TYP_ISDN_TA + sendbuf(8) To sendbuf(0) - 3
+        For i As Integer = 11 + sendbuf(8) To sendbuf(0) - 3
             ' Padding fills the bytes between the end of the payload and the checksum. These bytes
             ' are included in the CRC and in the encryption.
             sendbuf(i) = &H2D

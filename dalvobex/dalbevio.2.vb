@@ -487,8 +487,8 @@ Partial Public Class dalbevio
                 End If
             Case "K"                                                                    '
                 If IsOemDevice Or IsAcmDevice = True Then
-                    ' The holiday limit comes from a constant for OEM/ACM and is 16 otherwise.
-                    anzahl = TYP_BSL_PRO_20
+                    ' The holiday limit is 32 for OEM/ACM and 16 otherwise.
+                    anzahl = 32
                 Else
                     anzahl = 16
                 End If
@@ -1021,9 +1021,9 @@ Partial Public Class dalbevio
                     ' isacm3c is True only when DeviceTyp equals TYP_PTG_ACM3C, and it is passed
                     ' on to each Insert_IndexNr2 call.
                     isacm3c = (DeviceTyp = TYP_PTG_ACM3C)
-                    ' The page size comes from TYP_STG_ACM1. Each record is two bytes, so laenge =
+                    ' The page size is 50 records. Each record is two bytes, so laenge =
                     ' anzahl * 2.
-                    max_Datensaetze_pro_block = TYP_STG_ACM1
+                    max_Datensaetze_pro_block = 50
                     anzahl = xDevKeyCntBuf(xdev) - (block - 1) * max_Datensaetze_pro_block
                     If anzahl > max_Datensaetze_pro_block Then anzahl = max_Datensaetze_pro_block
                     laenge = anzahl * 2

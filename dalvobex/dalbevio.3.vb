@@ -257,13 +257,13 @@ Partial Public Class dalbevio
                                 ' becomes 8. A zone of 0 yields 0 whatever sByte1 holds.
                                 sumbyte = (sumbyte * 8) Mod 256
                                 ' Flag priority is &H80 (type 2), then &H40 (type 3), then
-                                ' TYP_BSL_PRO_20 (type 4), otherwise type 1. Example: zone 3 with
+                                ' &H20 (type 4), otherwise type 1. Example: zone 3 with
                                 ' &H80 gives 24 Or 2 = 26 (&H1A).
                                 If (xKeyBuf(xdev, k).sByte1 And &H80) = &H80 Then
                                     sumbyte = sumbyte Or &H2
                                 ElseIf (xKeyBuf(xdev, k).sByte1 And &H40) = &H40 Then
                                     sumbyte = sumbyte Or &H3
-                                ElseIf (xKeyBuf(xdev, k).sByte1 And TYP_BSL_PRO_20) = TYP_BSL_PRO_20 Then
+                                ElseIf (xKeyBuf(xdev, k).sByte1 And &H20) = &H20 Then
                                     sumbyte = sumbyte Or &H4
                                 Else
                                     sumbyte = sumbyte Or &H1
@@ -526,10 +526,10 @@ Partial Public Class dalbevio
             Case "N"
                 ' Türstatus zurücksetzen
                 BI_Cmd = 8
-                idglow = BI_CMD_SET_DOORSTATE_AC
+                idglow = &H1A
                 idghigh = 0
                 sendbufXLen = 4 * 4
-                ' Four records starting at BI_CMD_SET_DOORSTATE_AC. Their values stay zero from
+                ' Four records starting at &H1A. Their values stay zero from
                 ' the clear.
                 For idx = 1 To sendbufXLen Step 4
                     sendbufX(idx + 0) = idglow
@@ -541,7 +541,7 @@ Partial Public Class dalbevio
                 ' Klartext einlesen (UID.TXT)
                 sendbufXLen = 12
                 sendbufX(1) = &HF
-                sendbufX(5) = TYP_BUTLER_READER
+                sendbufX(5) = &HE
 
             Case "R"
                 ' Set Sicherungswert
@@ -552,7 +552,7 @@ Partial Public Class dalbevio
                 ' Read actual Event Cnt (2Byte)
                 BI_Cmd = 10
                 ' If the start address is already at or above &H8000, no frame is built.
-                varTmp = 768 + block * BI_CMD_WRITE_IDG_PRODDATA
+                varTmp = 768 + block * 80
                 varTmp2 = varTmp Mod 256 : id2low = varTmp2
                 varTmp2 = varTmp \ 256 : id2high = varTmp2
 
@@ -587,7 +587,7 @@ Partial Public Class dalbevio
                 ' The addresses are 76 and 77, then 40 onward. The jump happens after the
                 ' increment for the second record.
                 n = 76
-                sendbufXLen = TYP_BSL_PRO_20
+                sendbufXLen = 32
                 For idx = 1 To sendbufXLen Step 4
                     sendbufX(idx + 0) = n
                     sendbufX(idx + 1) = &H0
@@ -637,7 +637,7 @@ Partial Public Class dalbevio
             Case Chr(208)
                 ' Sicherungswerte einlesen (ZUSR 62Byte/14Byte) 448Byte/100Byte
                 BI_Cmd = 9
-                tagCnt = TYP_BSL_PRO_20 ' MaxTagCnt
+                tagCnt = 32 ' MaxTagCnt
                 idx = tagCnt * 3 ' 31Tage * 3 Datensätze(MoJaTag)
                 sendbufXLen = idx * 4 ' cnt * 4 = x
                 n = 1
@@ -680,7 +680,7 @@ Partial Public Class dalbevio
                 ' Transmit Macrodata
                 If (Eprom_dLen = 0) Then
                     BI_Cmd = 8
-                    idglow = BI_CMD_WRITE_IDG_PRODDATA
+                    idglow = &H50
                     idghigh = 0
                     sendbufXLen = 16 * 4
                     For idx = 1 To sendbufXLen Step 4
@@ -692,7 +692,7 @@ Partial Public Class dalbevio
                     Next idx
                 Else
                     BI_Cmd = 9
-                    idglow = BI_CMD_WRITE_IDG_PRODDATA
+                    idglow = &H50
                     idghigh = 0
                     ' The clamp writes Eprom_dLen itself, so after this call it is at most 16.
                     If Eprom_dLen > 16 Then Eprom_dLen = 16

@@ -8,15 +8,10 @@ Partial Public Class dalbevio
 	
 	'Configuration Parameters
 	
-	Private Const TYP_ISDN_TA As Integer = 11
     Private Const TYP_BUTLER_READER As Integer = 14
     Private Const TYP_ZYLINDER As Integer = 17
-	Private Const TYP_SWITCHBOX As Integer = 18
-	Private Const TYP_READER_UNIT As Integer = 19
-    Private Const TYP_BSL_PRO_20 As Integer = 32
 	
 	Private Const BI_CMD_SET_DOORSTATE As Integer = &H19 'zylinder
-	Private Const BI_CMD_SET_DOORSTATE_AC As Integer = &H1A 'zylinder (addon floor)
 	Private Const BI_CMD_TESTMODE_STG_OFF As Integer = &H41
 	
 	'Variables
@@ -31,7 +26,7 @@ Partial Public Class dalbevio
 		
 		Select Case cmd
 			Case "M" 'Movecard
-				sendbuf(0) = TYP_ISDN_TA
+				sendbuf(0) = 11
 				sendbuf(1) = &H70
                 Insert_KDS_SNr(DeviceSNr, 2, sendbuf)
 				sendbuf(6) = TYP_PRO_F
@@ -40,7 +35,7 @@ Partial Public Class dalbevio
 				sendbuf(9) = 0
                 Insert_BufArray(7, Eprom_dLen, Eprom_dBuf, sendbuf)
 			Case "R" 'Readcard
-				sendbuf(0) = TYP_ISDN_TA
+				sendbuf(0) = 11
 				sendbuf(1) = &H70
                 Insert_KDS_SNr(DeviceSNr, 2, sendbuf)
 				sendbuf(6) = &H49
@@ -67,7 +62,7 @@ Partial Public Class dalbevio
         Dim i, j, k, n As Integer
         Build_DeviceInfo65 = ""
         n = (Buffer(0) - 12) \ &H41
-        k = TYP_ISDN_TA
+        k = 11
         For i = 1 To n
             For j = 1 To &H41
                 Build_DeviceInfo65 = Build_DeviceInfo65 & Chr(Buffer(k))
@@ -80,7 +75,7 @@ Partial Public Class dalbevio
         Dim i, j, k, n As Integer
         Build_DeviceInfo75 = ""
         n = (Buffer(0) - 12) \ 75
-        k = TYP_ISDN_TA
+        k = 11
         For i = 1 To n
             For j = 1 To 75
                 Build_DeviceInfo75 = Build_DeviceInfo75 & Chr(Buffer(k))
@@ -95,7 +90,7 @@ Partial Public Class dalbevio
 		
 		Build_TransponderInfo = ""
 		n = (Buffer(0) - 12) \ &H41
-		k = TYP_ISDN_TA
+		k = 11
 		For i = 1 To n
 			For j = 1 To &H41
 				Build_TransponderInfo = Build_TransponderInfo & Chr(Buffer(k))
@@ -111,7 +106,7 @@ Partial Public Class dalbevio
 		
 		Build_Devices_5X = ""
 		n = (Buffer(0) - 12) \ 5
-		k = TYP_ISDN_TA
+		k = 11
 		For i = 1 To n
 			For j = 1 To 5
 				Build_Devices_5X = Build_Devices_5X & Chr(Buffer(k))
@@ -127,7 +122,7 @@ Partial Public Class dalbevio
 		
 		Build_Devices_6X = ""
 		n = (Buffer(0) - 12) \ 6
-		k = TYP_ISDN_TA
+		k = 11
 		For i = 1 To n
 			For j = 1 To 6
 				Build_Devices_6X = Build_Devices_6X & Chr(Buffer(k))
@@ -143,7 +138,7 @@ Partial Public Class dalbevio
 		
 		Build_Keys = ""
 		n = (Buffer(0) - 12) \ 6
-		i = TYP_ISDN_TA
+		i = 11
 		For j = 1 To n
 			For k = 1 To 6
 				Build_Keys = Build_Keys & Chr(Buffer(i))
@@ -159,7 +154,7 @@ Partial Public Class dalbevio
 		
 		Build_Keys_OEM = ""
 		n = (Buffer(0) - 12) \ 21
-		k = TYP_ISDN_TA
+		k = 11
 		For i = 1 To n
 			For j = 1 To 21
 				Build_Keys_OEM = Build_Keys_OEM & Chr(Buffer(k))
@@ -196,7 +191,7 @@ Partial Public Class dalbevio
 		Dim i, k As Integer
 		
 		Build_Key = ""
-		k = TYP_ISDN_TA
+		k = 11
 		For i = 1 To 13
 			Build_Key = Build_Key & Chr(Buffer(k))
 			k = k + 1
@@ -220,7 +215,7 @@ Partial Public Class dalbevio
 		Dim i, k As Integer
 		
 		Build_EpromData = ""
-		For i = TYP_ISDN_TA To 10 + Eprom_dLen
+		For i = 11 To 10 + Eprom_dLen
 			Build_EpromData = Build_EpromData & hex0(Buffer(i), 2)
 		Next i
 		
@@ -231,7 +226,7 @@ Partial Public Class dalbevio
 		Dim i As Integer
 		
 		Build_ServiceData = ""
-		For i = TYP_ISDN_TA To Buffer(0) - 2
+		For i = 11 To Buffer(0) - 2
 			Build_ServiceData = Build_ServiceData & Chr(Buffer(i))
 		Next i
 		
@@ -299,9 +294,9 @@ Partial Public Class dalbevio
 		Dim x As Integer
 		Dim weekday As String
 		
-		yr = str0(Buffer(TYP_ISDN_TA), 2)
+		yr = str0(Buffer(11), 2)
 		mt = str0(Buffer(12), 2)
-		dy = str0(Buffer(13), 2) & str0(Buffer(TYP_BUTLER_READER), 2)
+		dy = str0(Buffer(13), 2) & str0(Buffer(14), 2)
 		Select Case Buffer(15)
 			Case 0, 1, 2, 3, 4, 5, 6
 				weekday = CStr(Buffer(15))
@@ -309,8 +304,8 @@ Partial Public Class dalbevio
 				weekday = "-"
 		End Select
 		hh = str0(Buffer(16), 2)
-		ss = str0(Buffer(TYP_ZYLINDER), 2)
-		mm = str0(Buffer(TYP_SWITCHBOX), 2)
+		ss = str0(Buffer(17), 2)
+		mm = str0(Buffer(18), 2)
 		
 		Build_DateTime = weekday & " " & yr & "." & mt & "." & dy & " " & hh & ":" & ss & ":" & mm
 		
@@ -319,14 +314,14 @@ Partial Public Class dalbevio
 			Exit Function
 		End If
 		
-		yr = strS(Buffer(TYP_READER_UNIT), 2)
+		yr = strS(Buffer(19), 2)
 		mt = str0(Buffer(20), 2)
 		dy = str0(Buffer(21), 2) & str0(Buffer(22), 2)
 		Build_DateTime = Build_DateTime & " " & yr & "." & mt & "." & dy
 		
 		yr = strS(Buffer(23), 2)
 		mt = str0(Buffer(24), 2)
-		dy = str0(Buffer(BI_CMD_SET_DOORSTATE), 2) & str0(Buffer(BI_CMD_SET_DOORSTATE_AC), 2)
+		dy = str0(Buffer(25), 2) & str0(Buffer(26), 2)
 		Build_DateTime = Build_DateTime & " " & yr & "." & mt & "." & dy
 		
 	End Function
@@ -336,7 +331,7 @@ Partial Public Class dalbevio
 		Dim i As Integer
 		
 		Build_X_Level = ""
-		For i = TYP_ISDN_TA To Buffer(0) - 2
+		For i = 11 To Buffer(0) - 2
 			Build_X_Level = Build_X_Level & Chr(Buffer(i))
 		Next i
 		
@@ -348,7 +343,7 @@ Partial Public Class dalbevio
 		Dim sx As String
 		
 		Build_HexBufData = ""
-		For i = TYP_ISDN_TA To Buffer(0) - 2
+		For i = 11 To Buffer(0) - 2
 			sx = hex0(Buffer(i), 2)
 			Build_HexBufData = Build_HexBufData & sx
 		Next i
@@ -438,13 +433,13 @@ Partial Public Class dalbevio
 		Dim x1, y1, x2, x3, y3, audioStr As String
 		Dim xx, yy, mm, dd As String
 		
-		audioStr = hexS(Buffer(TYP_ISDN_TA), 2)
+		audioStr = hexS(Buffer(11), 2)
 		
 		xx = hex0(Buffer(12), 2)
 		yy = hex0(Buffer(13), 2)
 		
-		x1 = Hex(Buffer(TYP_BUTLER_READER) \ 16) 'version
-		y1 = Hex(Buffer(TYP_BUTLER_READER) And &HFS) 'release
+		x1 = Hex(Buffer(14) \ 16) 'version
+		y1 = Hex(Buffer(14) And &HFS) 'release
 		
 		Build_Version = "V" & x1 & "." & y1 & " - " & audioStr & "." & xx & "." & yy
 		
@@ -455,7 +450,7 @@ Partial Public Class dalbevio
 		Dim i As Integer
 		
 		Build_AddOnConfigData = ""
-		For i = TYP_ISDN_TA To Buffer(0) - 2
+		For i = 11 To Buffer(0) - 2
 			Build_AddOnConfigData = Build_AddOnConfigData & hex0(Buffer(i), 2)
 		Next i
 		
@@ -552,11 +547,11 @@ ErrExit:
             If j = dLenOfs Then j = j + 3 Else j = j + 1
 			If k = 0 Then
 				b(5) = b(0)
-                b(0) = CByte((((b(0) And &H1FS) * &H8S) + ((b(1) And &HE0S) \ CByte(TYP_BSL_PRO_20))))
-                b(1) = CByte((((b(1) And &H1FS) * &H8S) + ((b(2) And &HE0S) \ CByte(TYP_BSL_PRO_20))))
-                b(2) = CByte((((b(2) And &H1FS) * &H8S) + ((b(3) And &HE0S) \ CByte(TYP_BSL_PRO_20))))
-                b(3) = CByte((((b(3) And &H1FS) * &H8S) + ((b(4) And &HE0S) \ CByte(TYP_BSL_PRO_20))))
-                b(4) = CByte((((b(4) And &H1FS) * &H8S) + ((b(5) And &HE0S) \ CByte(TYP_BSL_PRO_20))))
+                b(0) = CByte((((b(0) And &H1FS) * &H8S) + ((b(1) And &HE0S) \ CByte(&H20))))
+                b(1) = CByte((((b(1) And &H1FS) * &H8S) + ((b(2) And &HE0S) \ CByte(&H20))))
+                b(2) = CByte((((b(2) And &H1FS) * &H8S) + ((b(3) And &HE0S) \ CByte(&H20))))
+                b(3) = CByte((((b(3) And &H1FS) * &H8S) + ((b(4) And &HE0S) \ CByte(&H20))))
+                b(4) = CByte((((b(4) And &H1FS) * &H8S) + ((b(5) And &HE0S) \ CByte(&H20))))
                 k = 4
             Else
                 k = k - 1

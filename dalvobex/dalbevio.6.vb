@@ -410,7 +410,7 @@ Partial Public Class dalbevio
                             ' reader is active.
                             Select Case recvbuf(2)
 
-                                Case TYP_BSL_PRO_20
+                                Case &H20
 
                                     xdata = Chr(5)
 

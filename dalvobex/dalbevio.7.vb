@@ -719,7 +719,7 @@ endloop1:
 
                 ' Byte 8 must equal the data length, meaning the total minus the header. Byte 9
                 ' must echo the second-to-last byte sent.
-                If version Then version = (recvbuf(7) = Asc(cmd1) + TYP_BSL_PRO_20) '(Protcode stimmt)
+                If version Then version = (recvbuf(7) = Asc(cmd1) + &H20) '(Protcode stimmt)
                 If version Then version = (recvbuf(8) = recb01 - len1)         '(Datenlänge stimmt)
                 If version Then version = (recvbuf(9) = sendbuf(sendbuf(0) - 1))   '(Original Komando stimmt)
 
@@ -852,7 +852,7 @@ endloop1:
                             End If
                         Case Chr(&HCC) : retinfo = Build_HexBufData(recvbuf)
                         Case Chr(&HCE) : retinfo = Build_HexBufData(recvbuf)
-                        Case Chr(TYP_THEKLA_F) : retinfo = Build_Devices_5X(recvbuf)
+                        Case Chr(&HCF) : retinfo = Build_Devices_5X(recvbuf)
                         Case Chr(&HD0) : retinfo = Build_Devices_6X(recvbuf)
                         Case Chr(&HD1) : retinfo = Build_ServiceData(recvbuf)
                         Case Chr(&HD3) : retinfo = Build_AddOnConfigData(recvbuf)

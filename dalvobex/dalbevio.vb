@@ -58,7 +58,6 @@ Partial Public Class dalbevio
     Private Const TYP_STG_ACM3 = 54
     Private Const TYP_ACM3_READER_3D = 61   '0x3D
     Private Const TYP_ACM3_TERMINAL = 62    '0x3E
-    Private Const TYP_ACM3_DOM_ITT = 63     '0x3F
 
     ''' <summary>
     ''' Each pair gives the first and last type code of a family range: &amp;H40..&amp;H4F and
@@ -86,7 +85,6 @@ Partial Public Class dalbevio
     Private Const BI_CMD_READ_STG_VERSION = &H46
     Private Const BI_CMD_WRITE_IDG_PRODDATA = &H50
     Private Const BI_CMD_READ_IDG_PRODDATA = &H51
-    Private Const BI_CMD_READ_IDG_SW_VERSION = &H52
     Private Const BI_CMD_WRITE_IDG_TYP = &H55
     Private Const BI_CMD_READ_IDG_TYP = &H56
     Private Const BI_CMD_READ_MID_COUNTER = &H59
@@ -98,7 +96,6 @@ Partial Public Class dalbevio
     Private Const BI_CMD_WRITE_SECRETKEY = &H60
     Private Const BI_CMD_WRITE_MASTER_ID = &H65
     Private Const BI_CMD_READ_MASTER_ID = &H66
-    Private Const BI_CMD_INITIALIZE_IDG = &H69
     Private Const BI_CMD_READ_RDR_VERSION = &H71
     Private Const BI_CMD_READ_RDR_SW_VERSION = &H72
     Private Const BI_CMD_INITIALIZE_RDR = &H79
