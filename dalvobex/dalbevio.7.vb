@@ -18,26 +18,26 @@ Partial Public Class dalbevio
     Private Function Send_Data_Request(ByVal cmd1 As String, ByVal block As Integer, ByVal xwait As Integer, ByVal DeviceTyp As Byte, ByVal DeviceSNr As Integer, ByVal IsHandheld As Boolean, ByVal UseIRDongle As Boolean, ByRef retcode As Integer, ByRef retinfo As String) As Boolean
         'LOCAL:
         Dim result As Integer
-        Dim cmd As String
+        Dim msg As String
         Dim retinfoprev As String,
             crc16 As Short,
-            key1, key2 As Byte
-        Dim i, K, x, wtime, len1, recb01, timerval, aesMode As Integer
+            crcLo, crcHi As Byte
+        Dim i, K, x, wtime, len1, RecvLen, timerval, aesMode As Integer
         Dim tout_flag As Boolean
         Dim ProtSent As Boolean,
-            RemassCmd, ISDN_Cmd As Boolean,
+            RemassCmd, VersionCmd As Boolean,
             CmpTerminalIdFlag As Boolean,
-            Btx_Cmd As Boolean,
+            WriteIdCmd As Boolean,
             But_IntArgCmd As Boolean,
-            BiKeyQueryFlag As Boolean,
-            DeviceInfoCmd As Boolean,
-            PtgDevParamsCmd As Boolean,
-            Req77cmd As Boolean,
-            version, isPcmdTst As Boolean,
-            retcodeprev, brc As Integer,
-            len2send As Integer,
+            IdgTestCmd As Boolean,
+            DateTimeCmd As Boolean,
+            SerialNoCmd As Boolean,
+            ReadKeysCmd As Boolean,
+            ReplyOk, StatusReported As Boolean,
+            retcodeprev, padLen As Integer,
+            ReplyLen As Integer,
             TK1_15_prev_packet As Boolean,
-            logcmd As String = ""
+            CommBuf As String = ""
         Dim BIcode As Byte,
             BUT_ct0 As Boolean
         Dim AnzPack As Integer,
@@ -76,15 +76,15 @@ Partial Public Class dalbevio
         len1 = 10
 
         Select Case cmd1
-            Case "4" : If IsButDevice Then Btx_Cmd = True
+            Case "4" : If IsButDevice Then WriteIdCmd = True
             Case "B" : If IsButDevice Then But_IntArgCmd = True
             Case "D" : If IsButDevice Then But_IntArgCmd = True
-            Case "E" : If IsButDevice Then DeviceInfoCmd = True
-            Case "M" : If IsButDevice Then BiKeyQueryFlag = True
-            Case "N" : If IsButDevice Then PtgDevParamsCmd = True
-            Case "Q" : If IsButDevice Then ISDN_Cmd = True
+            Case "E" : If IsButDevice Then DateTimeCmd = True
+            Case "M" : If IsButDevice Then IdgTestCmd = True
+            Case "N" : If IsButDevice Then SerialNoCmd = True
+            Case "Q" : If IsButDevice Then VersionCmd = True
             Case "R" : CmpTerminalIdFlag = False : If IsButDevice Then RemassCmd = True
-            Case "U" : If IsButDevice Then Req77cmd = True
+            Case "U" : If IsButDevice Then ReadKeysCmd = True
             Case Chr(&HCA) : CmpTerminalIdFlag = False
             Case Chr(&HCB) : CmpTerminalIdFlag = False
         End Select
@@ -100,12 +100,12 @@ Partial Public Class dalbevio
                 ' 2, 3.
                 AnzPack = (x + 3) \ 4
 
-                If Btx_Cmd Then
+                If WriteIdCmd Then
                     Select Case AnzPack
                         Case 1 : xwait = WAIT_OK : BIcode = BI_CMD_WRITE_OBJECT_ID
                         Case 2 : DoWait(200) : Application.DoEvents() : BIcode = BI_CMD_WRITE_IDG_ID
                     End Select
-                ElseIf Req77cmd Then
+                ElseIf ReadKeysCmd Then
                     Select Case AnzPack
                         Case 1 : xwait = WAIT_OK : BIcode = BI_CMD_READ_IDG_TYP
                         ' For "U", packets alternate object ID and IDG ID reads for the same
@@ -113,14 +113,14 @@ Partial Public Class dalbevio
                         Case 2, 4, 6, 8, 10, 12, 14, 16, 18, 20 : DoWait(20) : Application.DoEvents() : sendbufX(x + 0) = AnzPack \ 2 : BIcode = BI_CMD_READ_OBJECT_ID
                         Case 3, 5, 7, 9, 11, 13, 15, 17, 19, 21 : DoWait(20) : Application.DoEvents() : sendbufX(x + 0) = (AnzPack - 1) \ 2 : BIcode = BI_CMD_READ_IDG_ID
                     End Select
-                ElseIf BiKeyQueryFlag Then
+                ElseIf IdgTestCmd Then
                     Select Case AnzPack
                         Case 1 : BIcode = 20
                         Case 2 : BIcode = BI_CMD_TESTMODE_RDR_ON
                         Case 3 : DoWait(100) : Application.DoEvents() : BUT_ct0 = True : BIcode = BI_CMD_SET_DOORSTATE
                         Case 4 : BIcode = BI_CMD_TESTMODE_RDR_OFF
                     End Select
-                ElseIf ISDN_Cmd Then
+                ElseIf VersionCmd Then
                     Select Case AnzPack
                         Case 1 : BIcode = 8
                         Case 3 : BIcode = BI_CMD_READ_STG_VERSION
@@ -132,7 +132,7 @@ Partial Public Class dalbevio
                         If RemassCmd Then DoWait(100) : Application.DoEvents()
                     Case 2
                         If RemassCmd Then BIcode = 21
-                        If DeviceInfoCmd Then DoWait(200) : Application.DoEvents()
+                        If DateTimeCmd Then DoWait(200) : Application.DoEvents()
                     Case 7
                         If But_IntArgCmd Then DoWait(200) : Application.DoEvents()
                 End Select
@@ -194,7 +194,7 @@ Partial Public Class dalbevio
 
                                 sendbuf(1) = 20 ' set_crdr
 
-                                If PtgDevParamsCmd Then
+                                If SerialNoCmd Then
 
                                     sendbuf(2) = 1
                                     sendbuf(3) = 2
@@ -342,19 +342,19 @@ ProModule:
 
         For x = 1 To sendbufX(0)
             ' sendbufX(0) holds the command length, and the bytes from 1 onward are the command.
-            logcmd &= Chr(sendbufX(x))
+            CommBuf &= Chr(sendbufX(x))
         Next
 
         If TheklaAESIndex > 0 Then 'thekla mit Verschlüsselung
-            logcmd = THK_Encode_1_15(logcmd)
-            Comm_Output = logcmd
+            CommBuf = THK_Encode_1_15(CommBuf)
+            Comm_Output = CommBuf
             StopTimer1(1)
             Application.DoEvents()
             xTimer(xwait, 1)
             ProtSent = True
-            len2send = -1
+            ReplyLen = -1
             ComReadBuf = ""
-            logcmd = ""
+            CommBuf = ""
             Do While True
                 result = Get_CommData(ComReadBuf)
                 If result < 0 Then
@@ -366,8 +366,8 @@ ProModule:
                     ' More than 240 undecoded bytes stops reading. "LEN" is left in place of the
                     ' reply, and it then goes through the same checks as a reply.
                     If x > 240 Then
-                        logcmd = "LEN"
-                        recb01 = Len(logcmd)
+                        CommBuf = "LEN"
+                        RecvLen = Len(CommBuf)
                         ProtSent = False
                         Exit Do
                     End If
@@ -376,23 +376,23 @@ ProModule:
                     If x Mod 16 = 0 Then
                         decoded = THK_Decode_1_15(ComReadBuf, TK1_15_prev_packet)
                         If decoded = "" Then
-                            logcmd = "AES"
-                            recb01 = Len(logcmd)
+                            CommBuf = "AES"
+                            RecvLen = Len(CommBuf)
                             ProtSent = False
                             Exit Do
                         End If
-                        logcmd &= decoded
-                        recb01 = Len(logcmd)
+                        CommBuf &= decoded
+                        RecvLen = Len(CommBuf)
                         ComReadBuf = ""
-                        If len2send = -1 Then
-                            If recb01 > 7 Then
-                                len2send = Asc(Mid(logcmd, 8, 1)) + len1
+                        If ReplyLen = -1 Then
+                            If RecvLen > 7 Then
+                                ReplyLen = Asc(Mid(CommBuf, 8, 1)) + len1
                             End If
                         End If
                         ' Completion is checked only after THK_Decode_1_15 has set
                         ' TK1_15_prev_packet.
                         If TK1_15_prev_packet Then
-                            If recb01 = len2send Then
+                            If RecvLen = ReplyLen Then
                                 ProtSent = False
                                 Exit Do
                             End If
@@ -423,7 +423,7 @@ ProModule:
             End Select
         End If
 
-        Comm_Output = logcmd
+        Comm_Output = CommBuf
 
         If IsProDevice Then
             If ProTestModeEnabled Then
@@ -435,42 +435,42 @@ ProModule:
         Application.DoEvents()
         xTimer(xwait, 1)
         ProtSent = True
-        len2send = -1
-        logcmd = ""
+        ReplyLen = -1
+        CommBuf = ""
 
         Do While True
-            result = Get_CommData(logcmd)
+            result = Get_CommData(CommBuf)
             If result < 0 Then
-                retinfo = logcmd
+                retinfo = CommBuf
                 retcode = result
                 Exit Function
             ElseIf result > 0 Then
-                recb01 = Len(logcmd)
+                RecvLen = Len(CommBuf)
                 ' More than 255 bytes stops reading. The reply is then evaluated with its length
                 ' capped at 250.
-                If recb01 > 255 Then
+                If RecvLen > 255 Then
                     ProtSent = False
                     Exit Do
                 End If
                 If IsProDevice Then 'thekla
                     If ProTestModeEnabled Then
-                        If recb01 > 2 Then
-                            If len2send = -1 Then
-                                len2send = Asc(Mid(logcmd, 3, 1))
-                                len2send += len1
+                        If RecvLen > 2 Then
+                            If ReplyLen = -1 Then
+                                ReplyLen = Asc(Mid(CommBuf, 3, 1))
+                                ReplyLen += len1
                             End If
-                            If recb01 = len2send Then
+                            If RecvLen = ReplyLen Then
                                 ProtSent = False
                                 Exit Do
                             End If
                         End If
                     Else
-                        If recb01 > 7 Then
-                            If len2send = -1 Then
-                                len2send = Asc(Mid(logcmd, 8, 1))
-                                If len2send = 0 Then
+                        If RecvLen > 7 Then
+                            If ReplyLen = -1 Then
+                                ReplyLen = Asc(Mid(CommBuf, 8, 1))
+                                If ReplyLen = 0 Then
                                     ' A zero length byte still means one full 16-byte block.
-                                    len2send = 16
+                                    ReplyLen = 16
                                 Else
                                     ' PRO replies are AES-padded. The byte at position 8 gives the
                                     ' payload length. Adding 2 bytes before it and 2 after, then
@@ -478,35 +478,35 @@ ProModule:
                                     ' For example, length 10 gives 14, which rounds to 16, plus 9
                                     ' header bytes makes 25. Length 13 gives 17, which rounds to
                                     ' 32, making 41.
-                                    brc = (2 + len2send) + 2
-                                    If brc Mod 16 = 0 Then
-                                        len2send = (brc \ 16) * 16
+                                    padLen = (2 + ReplyLen) + 2
+                                    If padLen Mod 16 = 0 Then
+                                        ReplyLen = (padLen \ 16) * 16
                                     Else
-                                        len2send = ((brc \ 16) + 1) * 16
+                                        ReplyLen = ((padLen \ 16) + 1) * 16
                                     End If
                                 End If
-                                len2send += len1
+                                ReplyLen += len1
                             End If
-                            If recb01 = len2send Then
+                            If RecvLen = ReplyLen Then
                                 ProtSent = False
                                 Exit Do
                             End If
                         End If
                     End If
                 Else
-                    If recb01 > 7 Then
+                    If RecvLen > 7 Then
 
                         ' Expected total equals the length byte at position 8 plus the header
                         ' length. For example, length 5 with len1 10 expects 15 bytes.
-                        If len2send = -1 Then len2send = Asc(Mid(logcmd, 8, 1)) + len1
-                        If recb01 = len2send Then ProtSent = False : Exit Do
+                        If ReplyLen = -1 Then ReplyLen = Asc(Mid(CommBuf, 8, 1)) + len1
+                        If RecvLen = ReplyLen Then ProtSent = False : Exit Do
 
                     End If
 
                     ' A handheld first answers with a single "a". Once it has, the remaining wait
                     ' is capped at 400.
-                    If IsHandheld AndAlso recb01 = 1 Then
-                        If logcmd = "a" Then
+                    If IsHandheld AndAlso RecvLen = 1 Then
+                        If CommBuf = "a" Then
                             If xwait > 400 Then xwait = 400
                         End If
                     End If
@@ -523,18 +523,18 @@ ProModule:
 
 endloop1:
 
-        ' More bytes than expected mean recb01 never equals len2send, so the loop ends by timeout.
+        ' More bytes than expected mean RecvLen never equals ReplyLen, so the loop ends by timeout.
         ' Here the reply is cut to the expected length and checked instead of being reported as a
         ' timeout.
         If ProtSent AndAlso IsAcmDevice AndAlso UseIRDongle AndAlso Not IsTCP Then
-            If recb01 > 12 AndAlso len2send >= 12 AndAlso recb01 > len2send Then
-                cmd = "Zuviele Zeichen über IR empfangen."
-                cmd &= "!" & Chr(13) & Chr(10)
-                cmd &= "Die Auswertung wird fortgesetzt mit dem erwarteten Datenanteil."
+            If RecvLen > 12 AndAlso ReplyLen >= 12 AndAlso RecvLen > ReplyLen Then
+                msg = "Zuviele Zeichen über IR empfangen."
+                msg &= "!" & Chr(13) & Chr(10)
+                msg &= "Die Auswertung wird fortgesetzt mit dem erwarteten Datenanteil."
                 Application.DoEvents()
-                MsgBox(cmd, MsgBoxStyle.Exclamation)
+                MsgBox(msg, MsgBoxStyle.Exclamation)
                 Application.DoEvents()
-                recb01 = len2send
+                RecvLen = ReplyLen
                 ProtSent = False
             End If
         End If
@@ -544,13 +544,13 @@ endloop1:
         ' devices give -2.
         If ProtSent Then
 
-            If IsHandheld AndAlso logcmd = "a" Then
-                retinfo = logcmd
+            If IsHandheld AndAlso CommBuf = "a" Then
+                retinfo = CommBuf
                 retcode = -7
                 Exit Function
             End If
 
-            retinfo = HexAsciiStr(logcmd)
+            retinfo = HexAsciiStr(CommBuf)
 
             If IsProDevice OrElse IsAcmDevice OrElse IsOemDevice Then
                 retcode = -5
@@ -569,20 +569,20 @@ endloop1:
 
             ' Bytes from 251 onward hold the timer value written just above. Capping the copy at
             ' 250 keeps the reply from overwriting it.
-            If recb01 > 250 Then
+            If RecvLen > 250 Then
 
                 ' Begrenzung auf 250 statt 255 Zeichen
-                recb01 = 250
+                RecvLen = 250
 
             End If
 
             ' Index 0 holds the length, and the data is 1-based.
-            recvbuf(0) = recb01
-            recvbufX(0) = recb01
+            recvbuf(0) = RecvLen
+            recvbufX(0) = RecvLen
 
-            For x = 1 To recb01
+            For x = 1 To RecvLen
 
-                recvbuf(x) = Asc(Mid(logcmd, x, 1))
+                recvbuf(x) = Asc(Mid(CommBuf, x, 1))
                 recvbufX(x) = recvbuf(x)
 
             Next
@@ -599,7 +599,7 @@ endloop1:
                     i = 7
                     ' Decrypt from byte 9 to the end in 16-byte blocks. Bytes 1 to 8 stay plain,
                     ' so the type, serial, status and length checks below read them as received.
-                    For x = 9 To (recb01 - 1) Step 16
+                    For x = 9 To (RecvLen - 1) Step 16
                         aesblock = New Byte(15) {}
                         ' len1 is used as the byte index here, so after this loop it no longer
                         ' holds the header length.
@@ -622,14 +622,14 @@ endloop1:
 
                 ' A PRO reply must start with "a", then the device type and the serial from byte
                 ' 3. Test mode skips the type and serial checks.
-                version = recvbuf(1) = Asc("a")
+                ReplyOk = recvbuf(1) = Asc("a")
 
-                If version AndAlso Not DisableProSNrCheck Then
-                    version = recvbuf(2) = DeviceTyp
+                If ReplyOk AndAlso Not DisableProSNrCheck Then
+                    ReplyOk = recvbuf(2) = DeviceTyp
                 End If
 
-                If version AndAlso Not DisableProSNrCheck Then
-                    version = DeviceSNr = Extract_DeviceSNr(3, recvbuf)
+                If ReplyOk AndAlso Not DisableProSNrCheck Then
+                    ReplyOk = DeviceSNr = Extract_DeviceSNr(3, recvbuf)
                 End If
 
                 ' The skip applies to this one reply only.
@@ -637,15 +637,15 @@ endloop1:
 
                 ' The status byte is at i (2 in test mode, 7 otherwise). A 0 passes. A 1 or 2 is
                 ' returned as retcode with result False, and test mode accepts only 2.
-                If version Then
+                If ReplyOk Then
                     If ProTestModeEnabled Then
                         Select Case recvbuf(i)
                             Case 0
                             Case 2
                                 retcode = recvbuf(i)
-                                isPcmdTst = True
+                                StatusReported = True
                             Case Else
-                                version = False
+                                ReplyOk = False
                         End Select
 
                     Else
@@ -654,41 +654,41 @@ endloop1:
                             Case 0
                             Case 1, 2
                                 retcode = recvbuf(i)
-                                isPcmdTst = True
+                                StatusReported = True
                             Case Else
-                                version = False
+                                ReplyOk = False
                         End Select
                     End If
                 End If
 
                 ' The length byte follows the status byte, and the data starts right after it.
                 i += 1
-                len2send = recvbuf(i)
+                ReplyLen = recvbuf(i)
 
                 If Not ProTestModeEnabled Then
                     ' Bytes 9 and 10 must echo sendbuf 10 and 9, in swapped order.
-                    If version Then version = recvbuf(9) = sendbuf(10)
-                    If version Then version = recvbuf(10) = sendbuf(9)
+                    If ReplyOk Then ReplyOk = recvbuf(9) = sendbuf(10)
+                    If ReplyOk Then ReplyOk = recvbuf(10) = sendbuf(9)
                 End If
 
                 i += 1
 
-                If version Then
+                If ReplyOk Then
                     ' Running the CRC over the data and then over its own two CRC bytes gives 0
                     ' when the reply is intact.
                     crc16 = 0
-                    For x = i To (recb01 - 3)
+                    For x = i To (RecvLen - 3)
                         crc16 = M16C_crc16(recvbuf(x), crc16)
                     Next
-                    key1 = recvbuf(recb01 - 2)
-                    key2 = recvbuf(recb01 - 1)
-                    crc16 = M16C_crc16(key1, crc16)
-                    crc16 = M16C_crc16(key2, crc16)
-                    version = (crc16 = 0)
+                    crcLo = recvbuf(RecvLen - 2)
+                    crcHi = recvbuf(RecvLen - 1)
+                    crc16 = M16C_crc16(crcLo, crc16)
+                    crc16 = M16C_crc16(crcHi, crc16)
+                    ReplyOk = (crc16 = 0)
                 End If
 
                 ' The last byte must be CR (13).
-                If version Then version = ((recvbuf(recb01)) = 13) '(bcc sowie <cr> stimmt)
+                If ReplyOk Then ReplyOk = ((recvbuf(RecvLen)) = 13) '(bcc sowie <cr> stimmt)
 
             Else
 
@@ -700,55 +700,55 @@ endloop1:
                 Else
                     Crypto(DeviceTyp, DeviceSNr, recvbufX, recvbuf, x)
                 End If
-                version = (recvbuf(1) = Asc("a")) 'Format1
-                If version Then
+                ReplyOk = (recvbuf(1) = Asc("a")) 'Format1
+                If ReplyOk Then
                     If Crypto_Handheld Then
-                        version = recvbuf(2) = HandheldTyp
+                        ReplyOk = recvbuf(2) = HandheldTyp
                     Else
-                        version = recvbuf(2) = DeviceTyp 'auch wenn kein HH-Crypto, ist auch DeviceTyp korrekt
+                        ReplyOk = recvbuf(2) = DeviceTyp 'auch wenn kein HH-Crypto, ist auch DeviceTyp korrekt
                     End If
                 End If
 
-                If version Then
+                If ReplyOk Then
                     If Crypto_Handheld Then
-                        version = (HandheldSNr = Extract_DeviceSNr(3, recvbuf))
+                        ReplyOk = (HandheldSNr = Extract_DeviceSNr(3, recvbuf))
                     Else
-                        version = (DeviceSNr = Extract_DeviceSNr(3, recvbuf))
+                        ReplyOk = (DeviceSNr = Extract_DeviceSNr(3, recvbuf))
                     End If
                 End If
 
                 ' Byte 8 must equal the data length, meaning the total minus the header. Byte 9
                 ' must echo the second-to-last byte sent.
-                If version Then version = (recvbuf(7) = Asc(cmd1) + &H20) '(Protcode stimmt)
-                If version Then version = (recvbuf(8) = recb01 - len1)         '(Datenlänge stimmt)
-                If version Then version = (recvbuf(9) = sendbuf(sendbuf(0) - 1))   '(Original Komando stimmt)
+                If ReplyOk Then ReplyOk = (recvbuf(7) = Asc(cmd1) + &H20) '(Protcode stimmt)
+                If ReplyOk Then ReplyOk = (recvbuf(8) = RecvLen - len1)         '(Datenlänge stimmt)
+                If ReplyOk Then ReplyOk = (recvbuf(9) = sendbuf(sendbuf(0) - 1))   '(Original Komando stimmt)
 
-                If version Then
+                If ReplyOk Then
                     Select Case recvbuf(10)
                         Case 0 : 'ja : ok
                         Case 1, 2
                             retcode = recvbuf(10)
-                            isPcmdTst = True
-                        Case Else : version = False
+                            StatusReported = True
+                        Case Else : ReplyOk = False
                     End Select
                 End If
 
-                ' The checksum is the low byte of the sum of bytes 2 to recb01-2. For example, a
-                ' sum of 0x1F3 must match 0xF3 at recb01-1.
-                If version Then
+                ' The checksum is the low byte of the sum of bytes 2 to RecvLen-2. For example, a
+                ' sum of 0x1F3 must match 0xF3 at RecvLen-1.
+                If ReplyOk Then
                     K = 0
-                    For x = 2 To recb01 - 2
+                    For x = 2 To RecvLen - 2
                         K = K + recvbuf(x)
                     Next
                     K = K And 255
-                    version = (recvbuf(recb01 - 1) = K)
+                    ReplyOk = (recvbuf(RecvLen - 1) = K)
                 End If
 
-                If version Then
-                    version = (recvbuf(recb01) = 13) '(bcc sowie <cr> stimmt)
-                    If Not version Then
+                If ReplyOk Then
+                    ReplyOk = (recvbuf(RecvLen) = 13) '(bcc sowie <cr> stimmt)
+                    If Not ReplyOk Then
                         ' 0xD2 is accepted without the closing CR.
-                        If cmd1 = Chr(&HD2) Then version = True
+                        If cmd1 = Chr(&HD2) Then ReplyOk = True
                     End If
 
                 End If
@@ -757,13 +757,13 @@ endloop1:
 
             ' A reply that fails any check is returned as a hex dump. PRO, ACM and OEM give -8 and
             ' all other devices give -3.
-            If Not version Then
+            If Not ReplyOk Then
 
-                logcmd = ""
-                For x = 1 To recb01
-                    logcmd = logcmd + Chr(recvbuf(x))
+                CommBuf = ""
+                For x = 1 To RecvLen
+                    CommBuf = CommBuf + Chr(recvbuf(x))
                 Next
-                retinfo = HexAsciiStr(logcmd)
+                retinfo = HexAsciiStr(CommBuf)
 
                 If IsProDevice OrElse IsAcmDevice OrElse IsOemDevice Then
                     retcode = -8
@@ -774,7 +774,7 @@ endloop1:
             Else
                 ' The device reported status 1 or 2, so the function returns False with that
                 ' retcode.
-                If isPcmdTst Then
+                If StatusReported Then
                     GoTo tryen_ende
 
                 ElseIf IsProDevice Then
@@ -782,12 +782,12 @@ endloop1:
                     If ProTestModeEnabled Then
 
                         ' Test-mode data starts at byte 4, after the length byte at 3.
-                        If len2send = 0 Then
+                        If ReplyLen = 0 Then
                             retinfo = "(Dialog: OK)" : retcode = -4
                             GoTo tryen_ende
                         Else
                             retinfo = hex0(recvbuf(4), 2)
-                            For x = 2 To len2send
+                            For x = 2 To ReplyLen
                                 retinfo &= hex0(recvbuf(3 + x), 2)
                             Next
                         End If
@@ -795,19 +795,19 @@ endloop1:
                     Else
 
                         ' A PRO reply with no data ends with -4, except for "R".
-                        If len2send = 0 Then
+                        If ReplyLen = 0 Then
                             If cmd1 <> "R" Then
                                 retcode = -4
                                 GoTo tryen_ende
                             End If
                         End If
 
-                        retinfo = Build_PRO_ReturnData(cmd1, len2send)
+                        retinfo = Build_PRO_ReturnData(cmd1, ReplyLen)
 
                     End If
                     Send_Data_Request = True
 
-                ElseIf recb01 = 12 Then
+                ElseIf RecvLen = 12 Then
                     If IsOemDevice And cmd1 = "U" Then
                         retcode = 2
                         'fuer 'U' und comp. Key
