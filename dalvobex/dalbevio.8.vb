@@ -21,15 +21,15 @@ Partial Public Class dalbevio
 	Private Function Send_ShortAck_Request(ByVal cmd1 As String, ByVal block As Integer, ByVal xwait As Integer, ByVal DeviceTyp As Byte, ByVal DeviceSNr As Integer, ByVal IsHandheld As Boolean, ByVal UseIRDongle As Boolean, ByRef retcode As Integer, ByRef WaitNextAck As Integer, ByRef retinfo As String) As Boolean
 		Dim encbuffer As String
 		Dim Check As Integer
-		Dim negative As Boolean
+		Dim LastBlockDone As Boolean
 		Dim plain As String
 		Dim ok As Boolean
 		Dim clen As Integer
-		Dim allbits As Integer
+		Dim recCount As Integer
 		Dim crypt As String
 		Dim zi As Integer
 		Dim k As Integer
-		Dim repetition As Integer
+		Dim pieceDelay As Integer
 		Dim timeout As Integer
 		Dim itemp As Integer
 		Dim savecmd As String
@@ -62,10 +62,10 @@ Partial Public Class dalbevio
 		If IsHandheld = False And IsModem = False And IsTCP = False Then 'Serial
 			If clen > 60 Then
 				If DeviceTyp = TYP_ZYLINDER Then
-					repetition = 10 '(100 bis 150 nötig)
+					pieceDelay = 10 '(100 bis 150 nötig)
 					WaitNextAck = 220 * 2
 				Else
-					repetition = 30
+					pieceDelay = 30
 					WaitNextAck = 160 * 2
 				End If
 				
@@ -73,7 +73,7 @@ Partial Public Class dalbevio
 				' loop zi is 6, so for clen 75 the last piece is 15 characters from position 61.
 				For zi = 0 To 5
 					Comm_Output = Mid(plain, zi * 10 + 1, 10)
-					Call DoWait(repetition) 'im folgenden readdata kann nicht genügend gepuffert werden
+					Call DoWait(pieceDelay) 'im folgenden readdata kann nicht genügend gepuffert werden
 				Next zi
 				Comm_Output = Mid(plain, zi * 10 + 1)
 			Else
@@ -110,17 +110,17 @@ Partial Public Class dalbevio
 						
 						If clen > 240 Then
 							encbuffer = "LEN"
-							allbits = Len(encbuffer)
+							recCount = Len(encbuffer)
 							ok = False
 							Exit Do
 						End If
 						
 						' Decoding only runs once the buffer holds whole 16-byte blocks.
 						If (clen Mod 16) = 0 Then
-							crypt = THK_Decode_1_15(plain, negative)
+							crypt = THK_Decode_1_15(plain, LastBlockDone)
 							If crypt = "" Then
 								encbuffer = "AES"
-								allbits = Len(encbuffer)
+								recCount = Len(encbuffer)
 								ok = False
 								Exit Do
 							Else
@@ -128,14 +128,14 @@ Partial Public Class dalbevio
 								encbuffer = encbuffer & plain
 							End If
 							
-							allbits = Len(encbuffer)
+							recCount = Len(encbuffer)
 							plain = ""
 							
-							' The loop ends early only when the decoder reports a negative reply
+							' The loop ends early only when the decoder reports the last block as done
 							' and exactly 12 bytes were collected.
-							If negative = True Then
-								If allbits = reclen Then
-									ok = False 'negative
+							If LastBlockDone = True Then
+								If recCount = reclen Then
+									ok = False 'complete
 									Exit Do
 								End If
 							End If
@@ -189,8 +189,8 @@ EvalResponse:
 			' A partial reply of more than 8 bytes to a door-key command counts as a short message
 			' rather than a timeout.
 			If (reclen = 12) Then
-				allbits = Len(encbuffer)
-				If allbits > 8 Then
+				recCount = Len(encbuffer)
+				If recCount > 8 Then
 					Select Case (cmd1)
 						Case "F", "G", "V", "W" 'Doorkey
 							retinfo = HexAsciiStr(encbuffer)
@@ -204,11 +204,11 @@ EvalResponse:
 			retcode = -5 'encbuffer enthält antwort
 			
 		Else
-			allbits = Len(encbuffer)
-			' Index 0 holds the length, so both receive buffers need at least allbits + 1
+			recCount = Len(encbuffer)
+			' Index 0 holds the length, so both receive buffers need at least recCount + 1
 			' elements.
-			recvbufX(0) = allbits
-			For zi = 1 To allbits 'Asc() -> 0-255
+			recvbufX(0) = recCount
+			For zi = 1 To recCount 'Asc() -> 0-255
 				recvbuf(zi) = Asc(Mid(encbuffer, zi, 1))
 				recvbufX(zi) = recvbuf(zi)
 			Next zi
@@ -253,7 +253,7 @@ EvalResponse:
 NoCommand: 
 			If Not ok Then 
 				encbuffer = ""
-				For k = 1 To allbits 'Asc() -> 0-255
+				For k = 1 To recCount 'Asc() -> 0-255
 					encbuffer = encbuffer & Chr(recvbuf(k))
 				Next k
 				retinfo = HexAsciiStr(encbuffer)
@@ -506,12 +506,12 @@ NoCommand:
 	
 	Private Sub GetTslDate(ByVal TslHex4 As String, ByRef xtag As Byte, ByRef monat As Byte, ByRef jh As Byte, ByRef jahr As Byte)
 		
-		Dim ltag As Integer
+		Dim jahrMod4 As Integer
 		Dim schalt As Integer
 		Dim hibit As Integer
 		Dim tgsumminus As Integer
 		Dim jahrsumm As Integer
-		Dim schaltjahre As Integer
+		Dim jahrNr As Integer
 		Dim hsumm As Integer
 		
 		' The first byte is the low 8 bits of the day of year. In the second byte, bit 0 is the
@@ -521,12 +521,12 @@ NoCommand:
 		
 		hibit = jahrsumm Mod 2
 		If hibit > 0 Then jahrsumm = jahrsumm - 1
-		schaltjahre = jahrsumm \ 2
+		jahrNr = jahrsumm \ 2
 		
 		' A year divisible by 4 is a leap year. With year 0, "3C00" gives day 60, which is 29
 		' February; "3C02" gives year 1 and 1 March.
-		ltag = schaltjahre Mod 4
-		If ltag = 0 Then
+		jahrMod4 = jahrNr Mod 4
+		If jahrMod4 = 0 Then
 			schalt = 1
 		Else
 			schalt = 0
@@ -578,14 +578,14 @@ NoCommand:
 			Exit Sub
 		End If
 		
-		If schaltjahre >= 80 Then
+		If jahrNr >= 80 Then
 			jh = 19 '99-20xx
 		Else
 			jh = 20
 		End If
 		
 		xtag = CByte(tgsumminus)
-		jahr = CByte(schaltjahre)
+		jahr = CByte(jahrNr)
 	End Sub
 	
 	Private Sub GetTslTime(ByVal TslHex4 As String, ByRef hh As Byte, ByRef mm As Byte)
