@@ -32,14 +32,14 @@ Partial Public Class dalbevio
 		Array.Clear(sendbuf, 0, sendbuf.Length)
 		Insert_PTG_LesNr(DeviceSNr, 0, sendbuf)
 
-		Dim ltag, ltagMin, lstd, lmin As Integer
+		Dim vonHH, vonMM, bisHH, bisMM As Integer
 		Dim lstr, lstrstd As String
 
 		Dim lstrHH, lxWochentag As String
 		Dim i4, i5 As String
 		Dim i7 As Integer
 		Dim i, j, inr, x, xx, wert, wert1, vktnr, szZzone As Integer
-		Dim minStr, szStr, sstr1, sstr2, lstr1, lstr2, hstr1, hstr2, hstr, loopstr As String
+		Dim kartenHex, kartenHexBis, sstr1, sstr2, lstr1, lstr2, hstr1, hstr2, hstr, loopstr As String
 		Select Case cmd
 
 			Case "9" '*********************************************************
@@ -117,9 +117,9 @@ Partial Public Class dalbevio
 						sendbuf(idxImin) = sendbuf(idxImin) + 6
 					End If
 
-					minStr = Card4ToHex(xKeyBuf(xdev, i).tNum)
+					kartenHex = Card4ToHex(xKeyBuf(xdev, i).tNum)
 					For j = 1 To 6
-						sendbuf(x) = Asc(Mid(minStr, j, 1))
+						sendbuf(x) = Asc(Mid(kartenHex, j, 1))
 						x = x + 1
 					Next j
 				Next i
@@ -130,9 +130,9 @@ Partial Public Class dalbevio
 				x = x + 1
 				For i = (block - 1) * xx + 1 To (block - 1) * xx + xx
 					If i > xDevKeyCntBuf(xdev) Then Exit For
-					minStr = Card4ToHex(xKeyBuf(xdev, i).tNum)
+					kartenHex = Card4ToHex(xKeyBuf(xdev, i).tNum)
 					For j = 1 To 6
-						sendbuf(x) = Asc(Mid(minStr, j, 1))
+						sendbuf(x) = Asc(Mid(kartenHex, j, 1))
 						x = x + 1
 					Next j
 				Next i
@@ -149,9 +149,9 @@ Partial Public Class dalbevio
 				x = 5
 				For i = (block - 1) * xx + 1 To (block - 1) * xx + xx
 					If i > xDevKeyCntBuf(xdev) Then Exit For
-					minStr = Card4ToHex(xKeyBuf(xdev, i).tNum)
+					kartenHex = Card4ToHex(xKeyBuf(xdev, i).tNum)
 					For j = 1 To 6
-						sendbuf(x) = Asc(Mid(minStr, j, 1))
+						sendbuf(x) = Asc(Mid(kartenHex, j, 1))
 						x = x + 1
 					Next j
 				Next i
@@ -176,15 +176,15 @@ Partial Public Class dalbevio
 					sendbuf(x) = 48 'Addresscounter 2h
 					x = x + 1
 					If i = 0 Then j = 1 Else j = i
-					minStr = Card6ToHex(j, True)
+					kartenHex = Card6ToHex(j, True)
 					For j = 1 To 6
-						sendbuf(x) = Asc(Mid(minStr, j, 1))
+						sendbuf(x) = Asc(Mid(kartenHex, j, 1))
 						x = x + 1
 					Next j
 					If (i + 2047) > vktnr Then j = vktnr Else j = i + 2047
-					szStr = Card4ToHex(j)
+					kartenHexBis = Card4ToHex(j)
 					For j = 1 To 6
-						sendbuf(x) = Asc(Mid(szStr, j, 1))
+						sendbuf(x) = Asc(Mid(kartenHexBis, j, 1))
 						x = x + 1
 					Next j
 				Next i
@@ -223,25 +223,25 @@ Partial Public Class dalbevio
 				x += 1
 				For inr = 1 To 7
 					For i = 1 To 3
-						ltag = xZzoneBuf(block - 1).xtag(inr).intv(i).vonZeitHH
-						ltagMin = xZzoneBuf(block - 1).xtag(inr).intv(i).vonZeitMM
-						lstd = xZzoneBuf(block - 1).xtag(inr).intv(i).bisZeitHH
-						lmin = xZzoneBuf(block - 1).xtag(inr).intv(i).bisZeitMM
+						vonHH = xZzoneBuf(block - 1).xtag(inr).intv(i).vonZeitHH
+						vonMM = xZzoneBuf(block - 1).xtag(inr).intv(i).vonZeitMM
+						bisHH = xZzoneBuf(block - 1).xtag(inr).intv(i).bisZeitHH
+						bisMM = xZzoneBuf(block - 1).xtag(inr).intv(i).bisZeitMM
 						' One out-of-range field turns the whole interval into 00:00-00:00.
-						If ltag > 23 Or ltagMin > 59 Or lstd > 23 Or lmin > 59 Then
-							ltag = 0
-							ltagMin = 0
-							lstd = 0
-							lmin = 0
+						If vonHH > 23 Or vonMM > 59 Or bisHH > 23 Or bisMM > 59 Then
+							vonHH = 0
+							vonMM = 0
+							bisHH = 0
+							bisMM = 0
 						End If
 						' A time goes out as the decimal number HHMM in hex, low byte first: 17:30
 						' is 1730 = &H6C2 and becomes "C206".
-						wert = ltag * 100 + ltagMin
+						wert = vonHH * 100 + vonMM
 						wert1 = wert \ 256
 						i7 = wert Mod 256
 						lstr = hex0(wert1, 2)
 						sstr1 = hex0(i7, 2)
-						wert = lstd * 100 + lmin
+						wert = bisHH * 100 + bisMM
 						wert1 = wert \ 256
 						i7 = wert Mod 256
 						lstrstd = hex0(wert1, 2)
