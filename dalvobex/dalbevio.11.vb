@@ -264,7 +264,7 @@ START:
         Dim rebuffer As String = ""
         Dim RecvString As String
         Dim sendstr As String
-        Dim RecvStringEnc As String
+        Dim AckRecvString As String
         Dim i As Integer
         Dim NoTimeout As Boolean
         Dim sum As Integer
@@ -274,13 +274,13 @@ START:
         Dim D1 As String
         Dim D2 As String
         Dim AckString As String
-        Dim DirectRetCode As Integer
+        Dim PtgAddr As Integer
 
         ' sendbuf(0) is both the address and the eventbuf index. A stored event for it is returned
         ' in retinfo with retcode 255 and no traffic, and the function still returns False.
-        DirectRetCode = sendbuf(0)
-        If eventbuf(DirectRetCode) <> "" Then
-            retinfo = eventbuf(DirectRetCode)
+        PtgAddr = sendbuf(0)
+        If eventbuf(PtgAddr) <> "" Then
+            retinfo = eventbuf(PtgAddr)
             retcode = 255
             Exit Function
         End If
@@ -288,8 +288,8 @@ START:
 
         ' Same address split as the low command but counted from "A" (&H41), so address 18 polls
         ' as EOT "BBBB" ENQ.
-        D1 = CStr(Chr(((DirectRetCode - 1) \ 16) + BI_CMD_TESTMODE_STG_OFF))
-        D2 = CStr(Chr(((DirectRetCode - 1) Mod 16) + BI_CMD_TESTMODE_STG_OFF))
+        D1 = CStr(Chr(((PtgAddr - 1) \ 16) + BI_CMD_TESTMODE_STG_OFF))
+        D2 = CStr(Chr(((PtgAddr - 1) Mod 16) + BI_CMD_TESTMODE_STG_OFF))
 
         sendstr = Chr(4) & D1 & D1 & D2 & D2 & Chr(5)
 
@@ -411,28 +411,28 @@ START:
         xTimer(xwait, 1)
         NoTimeout = True
         rebuffer = ""
-        RecvStringEnc = ""
+        AckRecvString = ""
         Do
             If TheklaAESIndex > 0 Then
                 i = Get_CommData(rebuffer)
             Else
-                ' Without AES the reply is read straight into RecvStringEnc, which then holds
+                ' Without AES the reply is read straight into AckRecvString, which then holds
                 ' plain text.
-                i = Get_CommData(RecvStringEnc)
+                i = Get_CommData(AckRecvString)
             End If
             If (i < 0) Then
-                retinfo = RecvStringEnc
+                retinfo = AckRecvString
                 retcode = i
                 Exit Function
             ElseIf (i > 0) Then
                 Dim CheckRecvString As Boolean = True
                 If TheklaAESIndex > 0 Then
-                    If Not DecodeAES(rebuffer, CheckRecvString, retcode, RecvStringEnc, retinfo) Then
+                    If Not DecodeAES(rebuffer, CheckRecvString, retcode, AckRecvString, retinfo) Then
                         Exit Function
                     End If
                 End If
                 If CheckRecvString Then
-                    Len_recv = Len(RecvStringEnc)
+                    Len_recv = Len(AckRecvString)
                     If (Len_recv = 1) Then
                         NoTimeout = False
                     End If
@@ -446,7 +446,7 @@ START:
             End If
         Loop '                 ' Repeat until NoTimeout = FALSE
         If NoTimeout Then
-            retinfo = HexAsciiStr(RecvString + RecvStringEnc)
+            retinfo = HexAsciiStr(RecvString + AckRecvString)
             retcode = -5 ' TIMEOUT ACK
             Exit Function
         End If
@@ -454,12 +454,12 @@ START:
 
         recvbuf(0) = CByte(Len_recv)
         For i = 1 To Len_recv
-            recvbuf(i) = CByte(Asc(CStr(Mid(RecvStringEnc, i, 1))))
+            recvbuf(i) = CByte(Asc(CStr(Mid(AckRecvString, i, 1))))
         Next i
 
         isFrame = (recvbuf(1) = 4)
         If Not (isFrame) Then
-            retinfo = HexAsciiStr(RecvString + RecvStringEnc)
+            retinfo = HexAsciiStr(RecvString + AckRecvString)
             retcode = -8 ' WRONG RECEIVE DATA
             Exit Function
         End If
