@@ -198,7 +198,7 @@ L1:
         Dim i, j, n As Integer
         Dim xs As String
         Dim xs1 As String
-        Dim snr As Integer
+        Dim elapsedMs As Integer
         n = recvbuf(0)
         If n = 0 Then Return "<no data>"
         xs = StringS(".", n * 3)
@@ -219,9 +219,9 @@ L1:
             n = n + 1
         Next i
         ' Read before the buffer is cleared, since clearing zeroes the data it is taken from.
-        snr = Extract_DeviceSNr(251, recvbuf)
+        elapsedMs = Extract_DeviceSNr(251, recvbuf)
         Array.Clear(recvbuf, 0, recvbuf.Length)
-        Return "[" + CStr(snr) + "ms] " + Mid(xs, 1, j - 2) + "  <" + xs1 + ">"
+        Return "[" + CStr(elapsedMs) + "ms] " + Mid(xs, 1, j - 2) + "  <" + xs1 + ">"
     End Function
 
     Public Function Get_RecvBufXDebug() As String
@@ -229,7 +229,7 @@ L1:
         Dim i, j, n As Integer
         Dim xs As String
         Dim xs1 As String
-        Dim snr As Integer
+        Dim elapsedMs As Integer
         n = recvbufX(0)
         If n = 0 Then Return "<no data>"
         xs = StringS(".", n * 3)
@@ -249,9 +249,9 @@ L1:
             j = j + 3
             n = n + 1
         Next i
-        snr = Extract_DeviceSNr(251, recvbufX)
+        elapsedMs = Extract_DeviceSNr(251, recvbufX)
         Array.Clear(recvbufX, 0, recvbufX.Length)
-        Return "[" + CStr(snr) + "ms] " + Mid(xs, 1, j - 2) + "  <" + xs1 + ">"
+        Return "[" + CStr(elapsedMs) + "ms] " + Mid(xs, 1, j - 2) + "  <" + xs1 + ">"
     End Function
 
     ''' <summary>

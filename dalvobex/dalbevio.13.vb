@@ -318,7 +318,7 @@ lblContinue:
                                            ByVal bRecvBuf() As Byte,
                                            ByVal dataLen As Integer) As String
         Dim recvLen As Integer
-        Dim dSNr As Integer
+        Dim elapsedMs As Integer
         Dim scmd As String
         Dim rstr As String
         Dim i As Integer
@@ -348,9 +348,9 @@ lblContinue:
         ' copied, and bytes 1..6 are filled with &HFF.
         recvbuf(0) = ((10 + dataLen) And 255)
 
-        dSNr = StopTimer1(2)
-        Insert_DeviceSNr(dSNr, 251, recvbuf)
-        Insert_DeviceSNr(dSNr, 251, recvbufX)
+        elapsedMs = StopTimer1(2)
+        Insert_DeviceSNr(elapsedMs, 251, recvbuf)
+        Insert_DeviceSNr(elapsedMs, 251, recvbufX)
 
         IsProDevice = True
         scmd = Chr(bCmd)

@@ -772,7 +772,7 @@ Partial Public Class dalbevio
         Dim crc As Short = 0
         Dim hexstr As String
         Dim LowByte, HighByte As Byte
-        Dim rxSeqSoll As Integer
+        Dim aesMode As Integer
 
         'building the data to be encrypted in buf()
 
@@ -812,26 +812,26 @@ Partial Public Class dalbevio
             Case Else
                 ' Encrypt each 16 byte block 
 
-                rxSeqSoll = 2  '# low-level-ack to be expected in response
+                aesMode = 2  '# low-level-ack to be expected in response
                 If (IsTCP = True) Then
-                    rxSeqSoll = 10  '# final-ack to be expected in response
+                    aesMode = 10  '# final-ack to be expected in response
                 End If
                 ' A buffer of up to 16 bytes (pTx 0-15) is encrypted in one call.
                 If pTx < 16 Then
 
-                    AES.Encrypt4(buf, ProtectorAESKey, rxSeqSoll)
+                    AES.Encrypt4(buf, ProtectorAESKey, aesMode)
                 Else
                     ' Each pass copies 16 bytes starting at i, so the buffer length must be a
                     ' multiple of 16. pTx is the last index, not the count: 32 bytes give pTx = 31
                     ' and chunks at 0 and 16. Every chunk is encrypted on its own with the same
-                    ' key and rxSeqSoll.
+                    ' key and aesMode.
                     For i As Integer = 0 To pTx Step 16
                         Dim TempBuf(15) As Byte
                         For g As Integer = 0 To 15
                             TempBuf(g) = buf(i + g)
                         Next
 
-                        AES.Encrypt4(TempBuf, ProtectorAESKey, rxSeqSoll)
+                        AES.Encrypt4(TempBuf, ProtectorAESKey, aesMode)
 
                         For g As Integer = 0 To 15
                             buf(i + g) = TempBuf(g)
