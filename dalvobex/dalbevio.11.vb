@@ -42,8 +42,8 @@ Partial Public Class dalbevio
         ' The address in sendbuf(0) is 1-based and split into two letters counted from "a":
         ' address 1 gives "a","a" and address 18 gives "b","b". Each letter is sent twice in the
         ' poll frame.
-        D1 = CStr(Chr(((sendbuf(0) - 1) \ 16) + Asc("a")))
-        D2 = CStr(Chr(((sendbuf(0) - 1) Mod 16) + Asc("a")))
+        D1 = Chr(((sendbuf(0) - 1) \ 16) + Asc("a"))
+        D2 = Chr(((sendbuf(0) - 1) Mod 16) + Asc("a"))
 
         sendstr = Chr(4) & D1 & D1 & D2 & D2 & Chr(5)
         i = 1
@@ -55,9 +55,9 @@ Partial Public Class dalbevio
             If sendbuf(i) = 0 Then
                 NewCmd = False
             Else
-                rechbuf = hex0(CInt(sendbuf(i)), 2)
+                rechbuf = hex0(sendbuf(i), 2)
                 For n = i + 1 To i + sendbuf(i)
-                    rechbuf = rechbuf & CStr(Chr(sendbuf(n)))
+                    rechbuf = rechbuf & Chr(sendbuf(n))
                 Next n
                 ' Here n is one past the record, which is the next length byte.
                 i = n
@@ -71,7 +71,7 @@ Partial Public Class dalbevio
                 ' Example "01A": 48+49+65 = 162, 162 And 63 = 34, plus 32 = 66 ("B").
                 checksum = (((checksum Mod 256) And &H3F) + &H20) ' 3F & in vB
                 'send command
-                send2str = Chr(1) & rechbuf & CStr(Chr(checksum)) & Chr(3)
+                send2str = Chr(1) & rechbuf & Chr(checksum) & Chr(3)
                 AckCount = 0
 
 START:
@@ -163,7 +163,7 @@ START:
                 End If
                 recvbuf(0) = CByte(DataByteCount)
                 For n = 1 To DataByteCount
-                    recvbuf(n) = CByte(Asc(CStr(Mid(recv, n, 1))))
+                    recvbuf(n) = CByte(Asc(Mid(recv, n, 1)))
                 Next n
                 ' The poll must be answered with DLE "0" and the command with DLE "1" (&H31); any
                 ' other two-byte reply ends with -8.
@@ -236,7 +236,7 @@ START:
                 ' copy Received
                 recvbuf(0) = CByte(DataByteCount)
                 For n = 1 To DataByteCount
-                    recvbuf(n) = CByte(Asc(CStr(Mid(recv, n, 1))))
+                    recvbuf(n) = CByte(Asc(Mid(recv, n, 1)))
                 Next n
                 NewCmd = recvbuf(1) = 16
                 If NewCmd Then
@@ -288,8 +288,8 @@ START:
 
         ' Same address split as the low command but counted from "A" (&H41), so address 18 polls
         ' as EOT "BBBB" ENQ.
-        D1 = CStr(Chr(((PtgAddr - 1) \ 16) + BI_CMD_TESTMODE_STG_OFF))
-        D2 = CStr(Chr(((PtgAddr - 1) Mod 16) + BI_CMD_TESTMODE_STG_OFF))
+        D1 = Chr(((PtgAddr - 1) \ 16) + BI_CMD_TESTMODE_STG_OFF)
+        D2 = Chr(((PtgAddr - 1) Mod 16) + BI_CMD_TESTMODE_STG_OFF)
 
         sendstr = Chr(4) & D1 & D1 & D2 & D2 & Chr(5)
 
@@ -378,7 +378,7 @@ START:
         ' TIMEOUT
         recvbuf(0) = CByte(Len_recv)
         For i = 1 To Len_recv
-            recvbuf(i) = CByte(Asc(CStr(Mid(RecvString, i, 1))))
+            recvbuf(i) = CByte(Asc(Mid(RecvString, i, 1)))
         Next i
 
         ' The frame must end with ETX or ETB. The checksum covers only the hex count and data,
@@ -454,7 +454,7 @@ START:
 
         recvbuf(0) = CByte(Len_recv)
         For i = 1 To Len_recv
-            recvbuf(i) = CByte(Asc(CStr(Mid(AckRecvString, i, 1))))
+            recvbuf(i) = CByte(Asc(Mid(AckRecvString, i, 1)))
         Next i
 
         isFrame = (recvbuf(1) = 4)
@@ -550,14 +550,14 @@ START:
             End If
             y = 1
             For TempIndex2 = 0 To 14
-                KeyBuf(y) = CByte(Asc(CStr(Mid(sData, TempIndex + TempIndex2, 1))))
+                KeyBuf(y) = CByte(Asc(Mid(sData, TempIndex + TempIndex2, 1)))
                 y = y + 1
             Next TempIndex2
             ' Encrypt
             AES.Encrypt4(KeyBuf, AESKey, 10)
             ' copy enc Data
             For TempIndex2 = 0 To 15
-                sOut = sOut & CStr(Chr(KeyBuf(TempIndex2)))
+                sOut = sOut & Chr(KeyBuf(TempIndex2))
             Next TempIndex2
         Next TempIndex
         Return sOut
@@ -594,7 +594,7 @@ START:
             For TempIndex = 1 To rLen Step 16
                 j = 0
                 While j <= 15
-                    KeyBuf(j) = CByte(Asc(CStr(Mid(rData, TempIndex + j, 1))))
+                    KeyBuf(j) = CByte(Asc(Mid(rData, TempIndex + j, 1)))
                     j = j + 1
                 End While
                 ' decrypt
@@ -622,7 +622,7 @@ START:
                     BlockLen = &HF
                 End If
                 For i = 1 To BlockLen
-                    rOut = rOut & CStr(Chr(KeyBuf(i)))
+                    rOut = rOut & Chr(KeyBuf(i))
                 Next i
             Next TempIndex
             Return rOut
