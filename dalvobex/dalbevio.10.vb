@@ -402,19 +402,15 @@ Partial Public Class dalbevio
 			End If
 		End If
 
-		Dim ixretinfo As String
-
 		Select Case cmd1
 
 			Case "Q" : retinfo = ".........."
 			Case "R"
-				ixretinfo = retinfo
-				retinfo = TranslatePtgEvent(currentidx, ixretinfo)
+				retinfo = TranslatePtgEvent(currentidx, retinfo)
 				eventbuf(currentidx) = retinfo
 				retinfo = hex0(pstatbuf(currentidx), 2) & "80"
 			Case "V"
-				ixretinfo = retinfo
-				retinfo = TranslatePtgEvent(currentidx, ixretinfo)
+				retinfo = TranslatePtgEvent(currentidx, retinfo)
 			Case Else
 				' Low commands other than Q need no further handling of the reply once sent.
 				retcode = 0

@@ -21,8 +21,7 @@ Partial Public Class dalbevio
                     ' Linger on with a zero timeout makes closing the port abort the connection
                     ' with a TCP reset instead of a normal shutdown. This is the "[RST]" reported
                     ' below.
-                    Dim Newlinger As New LingerOption(True, 0)
-                    Me.TcpObject.LingerState = Newlinger
+                    Me.TcpObject.LingerState = New LingerOption(True, 0)
                     Me.TcpObject.PortOpen = False
                     retinfo = "[RST] OK"
                     retcode = 0

@@ -320,7 +320,6 @@ lblContinue:
         Dim recvLen As Integer
         Dim elapsedMs As Integer
         Dim scmd As String
-        Dim rstr As String
         Dim i As Integer
 
         ' An empty or missing reply returns "" after raising error 100.
@@ -354,8 +353,7 @@ lblContinue:
 
         IsProDevice = True
         scmd = Chr(bCmd)
-        rstr = Build_PRO_ReturnData(scmd, dataLen)
-        Return rstr
+        Return Build_PRO_ReturnData(scmd, dataLen)
     End Function
 #End Region
 

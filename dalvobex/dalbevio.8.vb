@@ -278,11 +278,11 @@ NoCommand:
 	''' "007" and str0(1234, 3) = "234".
 	''' </summary>
 	Private Function str0(ByVal x As Integer, ByVal stellen As Integer) As String
-		str0 = Right(StringS("0", stellen) & CStr(x), stellen)
+		str0 = Right(StringS("0", stellen) & x, stellen)
 	End Function
 	
 	Private Function strS(ByVal x As Integer, ByVal stellen As Integer) As String
-		strS = Right(StringS(" ", stellen) & CStr(x), stellen)
+		strS = Right(StringS(" ", stellen) & x, stellen)
 	End Function
 	
 	
@@ -366,7 +366,6 @@ NoCommand:
 		Dim key As Integer
 		Dim pkey As Integer
 		Dim hipart As String
-		Dim erg As Integer
 		
 		' The first seven hex digits are XORed with the 28-bit constant, so the result still fits
 		' seven digits. They are then rotated left by the last digit mod 7, the last digit is
@@ -389,8 +388,7 @@ NoCommand:
 		hipart = Mid(fcr, 7, 2) & Mid(fcr, 5, 2) & Mid(fcr, 3, 2) & Mid(fcr, 1, 2)
 		fcr = hipart
 		
-		erg = valHexStrI(fcr)
-		BI_EncodeSerialNr = erg
+		BI_EncodeSerialNr = valHexStrI(fcr)
 	End Function
 	
 	
@@ -493,14 +491,12 @@ NoCommand:
 	
 	Private Function Card4ToHex(ByVal cardL As Integer) As String '!!!!
 		Dim s1 As String
-		Dim s As String
 		
 		s1 = hex0(cardL, 4)
 		
 		' "1234" becomes "003412".
-		s = "00" & Mid(s1, 3, 2) & Mid(s1, 1, 2)
+		Card4ToHex = "00" & Mid(s1, 3, 2) & Mid(s1, 1, 2)
 		' Return Reversed 4-b
-		Card4ToHex = s
 	End Function
 	
 	
