@@ -85,7 +85,7 @@ START:
                 Comm_Output = rechbuf
                 Application.DoEvents()
                 ' Teil-Timeout
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
                 StartAckTimeout = True '     ' Ack/TimeOut
                 recv = ""
                 RecvStringEnc = ""
@@ -146,11 +146,11 @@ START:
                         End If
                         ' The timer is set again after each received chunk, so xwait limits the
                         ' gap between chunks.
-                        xTimer(xwait, 1)
+                        xTimer(xwait, TIMER_START)
                     Else ' no RecvData
                         Application.DoEvents()
                     End If
-                    If xTimer(0, 2) Then
+                    If xTimer(0, TIMER_DONE) Then
                         Exit Do
                     End If
                 Loop ' receive data
@@ -184,7 +184,7 @@ START:
                 ' Kommando senden
                 Application.DoEvents()
                 ' Teil-Timeout
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
                 StartAckTimeout = True '     ' Ack/TimeOut
                 recv = ""
                 RecvStringEnc = ""
@@ -218,11 +218,11 @@ START:
                                 Exit Do
                             End If
                         End If
-                        xTimer(xwait, 1)
+                        xTimer(xwait, TIMER_START)
                     Else ' no RecvData
                         Application.DoEvents()
                     End If
-                    If xTimer(0, 2) Then
+                    If xTimer(0, TIMER_DONE) Then
                         Exit Do
                     End If
                 Loop ' receive data
@@ -299,7 +299,7 @@ START:
         End If
         Comm_Output = sendstr
         Application.DoEvents()
-        xTimer(xwait, 1)
+        xTimer(xwait, TIMER_START)
         NoTimeout = True
         RecvString = ""
         Len_recv = 0
@@ -362,11 +362,11 @@ START:
                         Exit Do
                     End If
                 End If
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
             Else
                 Application.DoEvents()
             End If
-            If xTimer(0, 2) Then
+            If xTimer(0, TIMER_DONE) Then
                 Exit Do
             End If
         Loop '                                   ' Repeat until NoTimeout = FALSE
@@ -408,7 +408,7 @@ START:
         End If
         Comm_Output = sendstr '   ' SEND ACK
         Application.DoEvents()
-        xTimer(xwait, 1)
+        xTimer(xwait, TIMER_START)
         NoTimeout = True
         rebuffer = ""
         AckRecvString = ""
@@ -441,7 +441,7 @@ START:
             Else
                 Application.DoEvents()
             End If
-            If xTimer(0, 2) Then
+            If xTimer(0, TIMER_DONE) Then
                 Exit Do
             End If
         Loop '                 ' Repeat until NoTimeout = FALSE

@@ -75,7 +75,7 @@ Partial Public Class dalbevio
         If TheklaAESIndex > 0 Then sendstr = THK_Encode_1_15(sendstr)
         Comm_Output = sendstr
         Application.DoEvents()
-        xTimer(xwait, 1)
+        xTimer(xwait, TIMER_START)
         Do
             If TheklaAESIndex > 0 Then
                 k = Get_CommData(rebuffer)
@@ -93,11 +93,11 @@ Partial Public Class dalbevio
                     complete = rexdata.EndsWith(vbCr)
                 End If
                 If complete Then Exit Do
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
             Else
                 Application.DoEvents()
             End If
-            If xTimer(0, 2) Then Exit Do
+            If xTimer(0, TIMER_DONE) Then Exit Do
         Loop
         If Not complete Then
             retinfo = HexAsciiStr(rexdata)

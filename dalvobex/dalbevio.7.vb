@@ -350,7 +350,7 @@ ProModule:
             Comm_Output = CommBuf
             StopTimer1(1)
             Application.DoEvents()
-            xTimer(xwait, 1)
+            xTimer(xwait, TIMER_START)
             ProtSent = True
             ReplyLen = -1
             ComReadBuf = ""
@@ -398,11 +398,11 @@ ProModule:
                             End If
                         End If
                     End If
-                    xTimer(xwait, 1)
+                    xTimer(xwait, TIMER_START)
                 Else
                     Application.DoEvents()
                 End If
-                If xTimer(0, 2) Then Exit Do
+                If xTimer(0, TIMER_DONE) Then Exit Do
             Loop
             GoTo endloop1
 
@@ -433,7 +433,7 @@ ProModule:
         End If
         StopTimer1(1)
         Application.DoEvents()
-        xTimer(xwait, 1)
+        xTimer(xwait, TIMER_START)
         ProtSent = True
         ReplyLen = -1
         CommBuf = ""
@@ -513,12 +513,12 @@ ProModule:
                 End If
                 ' The timer is re-armed after every chunk, so xwait limits the gap between chunks,
                 ' not the total time.
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
             Else
                 Application.DoEvents()
             End If
 
-            If xTimer(0, 2) Then Exit Do
+            If xTimer(0, TIMER_DONE) Then Exit Do
         Loop
 
 endloop1:

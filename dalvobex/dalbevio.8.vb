@@ -92,7 +92,7 @@ Partial Public Class dalbevio
 					Exit Function
 				End If
 				
-				Call xTimer(xwait, 1) 'paßt das? siehe USB
+				Call xTimer(xwait, TIMER_START) 'paßt das? siehe USB
 				
 				ok = True
 				encbuffer = ""
@@ -143,12 +143,12 @@ Partial Public Class dalbevio
 						
 						' Each received chunk restarts the timeout, so xwait limits the silence
 						' between chunks rather than the whole exchange.
-						Call xTimer(xwait, 1) 'paßt das? siehe USB
+						Call xTimer(xwait, TIMER_START) 'paßt das? siehe USB
 					Else
 						System.Windows.Forms.Application.DoEvents()
 					End If
 					
-					If xTimer(0, 2) Then Exit Do
+					If xTimer(0, TIMER_DONE) Then Exit Do
 				Loop 
 				
 				GoTo EvalResponse
@@ -163,11 +163,11 @@ Partial Public Class dalbevio
 			Exit Function
 		End If
 		
-		Call xTimer(xwait, 1) 'paßt das? siehe USB
+		Call xTimer(xwait, TIMER_START) 'paßt das? siehe USB
 		ok = True
 		'Loop repeatedly until a complete message is received or timed out
 		encbuffer = ""
-		Do While Not xTimer(0, 2)
+		Do While Not xTimer(0, TIMER_DONE)
 			Check = Get_CommData(encbuffer)
 			If Check < 0 Then
 				retinfo = encbuffer
@@ -291,13 +291,13 @@ NoCommand:
 		Dim akttick As Integer
 		
 		Select Case mode
-			Case 1
+			Case TIMER_START
 				n = Get_TickCount()
 				h = msec
-			Case 2
+			Case TIMER_DONE
 				akttick = Get_TickCount()
 				' If the tick count went backwards since the start, the timer counts as expired.
-				' Expiry also clears the duration, so later checks stay True until mode 1 restarts
+				' Expiry also clears the duration, so later checks stay True until TIMER_START restarts
 				' it.
 				If n <= akttick Then
 					If akttick - n < h Then
@@ -315,10 +315,10 @@ NoCommand:
 		Dim akttick As Integer
 		
 		Select Case mode
-			Case 1
+			Case TIMER_START
 				q = Get_TickCount()
 				j = msec
-			Case 2
+			Case TIMER_DONE
 				akttick = Get_TickCount()
 				If q <= akttick Then
 					If akttick - q < j Then
@@ -335,10 +335,10 @@ NoCommand:
 		Dim akttick As Integer
 		
 		Select Case mode
-			Case 1
+			Case TIMER_START
 				r = Get_TickCount()
 				l = msec
-			Case 2
+			Case TIMER_DONE
 				akttick = Get_TickCount()
 				If r <= akttick Then
 					If akttick - r < l Then
