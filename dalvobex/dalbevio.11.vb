@@ -158,7 +158,7 @@ START:
                 ' SYNs or a reply of any other length all end here as -5.
                 If StartAckTimeout Then
                     retinfo = HexAsciiStr(recv)
-                    retcode = -5 'TIMEOUT ACK
+                    retcode = ERR_WRONG_LENGTH 'TIMEOUT ACK
                     Exit Function
                 End If
                 recvbuf(0) = CByte(DataByteCount)
@@ -173,7 +173,7 @@ START:
                 End If
                 If Not (NewCmd) Then
                     retinfo = HexAsciiStr(recv)
-                    retcode = -8 ' WRONG RECEIVE DATA
+                    retcode = ERR_WRONG_CRC ' WRONG RECEIVE DATA
                     Exit Function
                 End If
 
@@ -230,7 +230,7 @@ START:
                 ' Wait for ACK
                 If StartAckTimeout Then
                     retinfo = HexAsciiStr(recv)
-                    retcode = -5 'TIMEOUT ACK
+                    retcode = ERR_WRONG_LENGTH 'TIMEOUT ACK
                     Exit Function
                 End If
                 ' copy Received
@@ -244,7 +244,7 @@ START:
                 End If
                 If Not (NewCmd) Then
                     retinfo = HexAsciiStr(recv)
-                    retcode = -8 ' WRONG RECEIVE DATA
+                    retcode = ERR_WRONG_CRC ' WRONG RECEIVE DATA
                     Exit Function
                 End If
             End If
@@ -334,7 +334,7 @@ START:
                                     retcode = -4
                                 Else
                                     retinfo = HexAsciiStr(RecvString)
-                                    retcode = -8 ' WRONG RECEIVE DATA
+                                    retcode = ERR_WRONG_CRC ' WRONG RECEIVE DATA
                                 End If
                                 Exit Function
 
@@ -372,7 +372,7 @@ START:
         Loop '                                   ' Repeat until NoTimeout = FALSE
         If NoTimeout Then
             retinfo = HexAsciiStr(RecvString)
-            retcode = -5 ' TIMEOUT MESSAGE
+            retcode = ERR_WRONG_LENGTH ' TIMEOUT MESSAGE
             Exit Function
         End If
         ' TIMEOUT
@@ -397,7 +397,7 @@ START:
         End If
         If Not (isFrame) Then
             retinfo = HexAsciiStr(RecvString)
-            retcode = -8 ' WRONG RECEIVE DATA
+            retcode = ERR_WRONG_CRC ' WRONG RECEIVE DATA
             Exit Function
         End If
 
@@ -447,7 +447,7 @@ START:
         Loop '                 ' Repeat until NoTimeout = FALSE
         If NoTimeout Then
             retinfo = HexAsciiStr(RecvString + AckRecvString)
-            retcode = -5 ' TIMEOUT ACK
+            retcode = ERR_WRONG_LENGTH ' TIMEOUT ACK
             Exit Function
         End If
         ' TIMEOUT
@@ -460,7 +460,7 @@ START:
         isFrame = (recvbuf(1) = 4)
         If Not (isFrame) Then
             retinfo = HexAsciiStr(RecvString + AckRecvString)
-            retcode = -8 ' WRONG RECEIVE DATA
+            retcode = ERR_WRONG_CRC ' WRONG RECEIVE DATA
             Exit Function
         End If
         ' Only the data is returned, from character 4 for DataByteCount characters.

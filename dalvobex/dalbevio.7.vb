@@ -154,7 +154,7 @@ Partial Public Class dalbevio
                     If Not Send_BI_Command(cmd1, xwait, retcode, retinfoST, retinfo) Then
 
                         If tout_flag _
-                            AndAlso (retcode = -8 OrElse retcode = -5 OrElse retcode = 2) Then
+                            AndAlso (retcode = ERR_WRONG_CRC OrElse retcode = ERR_WRONG_LENGTH OrElse retcode = ERR_WRONG_DATA) Then
 
                             tout_flag = False
 
@@ -182,7 +182,7 @@ Partial Public Class dalbevio
                             ' Code 20 is answered by sending set_cmod with all zeros and then
                             ' set_crdr. The function returns False with -4 for "0" and 20
                             ' otherwise. If set_crdr fails, its own retcode is returned.
-                            If retcode = 20 Then
+                            If retcode = ERR_PC_ERROR Then
 
                                 sendbuf(1) = 21     ' set_cmod
                                 sendbuf(2) = 0      ' con
@@ -213,7 +213,7 @@ Partial Public Class dalbevio
                                 If cmd1 = "0" Then
                                     retcode = -4
                                 Else
-                                    retcode = 20
+                                    retcode = ERR_PC_ERROR
                                 End If
 
                                 DoWait(100) : Application.DoEvents()
@@ -229,7 +229,7 @@ Partial Public Class dalbevio
                 Select Case BIcode
                     Case 20, 21
                         DoWait(100) : Application.DoEvents()
-                    Case 66, 67
+                    Case BI_CMD_TESTMODE_RDR_ON, BI_CMD_TESTMODE_RDR_OFF
                         DoWait(100) : Application.DoEvents()
                     Case BI_CMD_READ_OBJECT_ID
                         ' An empty object-ID answer ends the reads early. The answers gathered so
@@ -313,7 +313,7 @@ Partial Public Class dalbevio
                 ' 0xD1 returns data only when Eprom_dLen is 0. Otherwise it gives -4.
                 Case Chr(&HD1) : If Eprom_dLen = 0 Then retinfo = retinfoAll Else retcode = -4 : GoTo tryen_ende
 
-                Case Else : retcode = -1 : GoTo tryen_ende
+                Case Else : retcode = ERR_NA : GoTo tryen_ende
 
             End Select
 
@@ -553,7 +553,7 @@ endloop1:
             retinfo = HexAsciiStr(CommBuf)
 
             If IsProDevice OrElse IsAcmDevice OrElse IsOemDevice Then
-                retcode = -5
+                retcode = ERR_WRONG_LENGTH
             Else
                 retcode = -2
             End If
@@ -766,7 +766,7 @@ endloop1:
                 retinfo = HexAsciiStr(CommBuf)
 
                 If IsProDevice OrElse IsAcmDevice OrElse IsOemDevice Then
-                    retcode = -8
+                    retcode = ERR_WRONG_CRC
                 Else
                     retcode = -3
                 End If
@@ -859,7 +859,7 @@ endloop1:
                         Case Chr(&HD6) : retinfo = Build_HexBufData(recvbuf)
                         Case Chr(&HD9) : retinfo = Build_HexBufData(recvbuf)
                         Case Else
-                            retcode = -1
+                            retcode = ERR_NA
                             GoTo tryen_ende
                     End Select
                     Send_Data_Request = True

@@ -201,7 +201,7 @@ EvalResponse:
 			End If
 			
 			retinfo = HexAsciiStr(encbuffer)
-			retcode = -5 'encbuffer enthält antwort
+			retcode = ERR_WRONG_LENGTH 'encbuffer enthält antwort
 			
 		Else
 			recCount = Len(encbuffer)
@@ -257,7 +257,7 @@ NoCommand:
 					encbuffer = encbuffer & Chr(recvbuf(k))
 				Next k
 				retinfo = HexAsciiStr(encbuffer)
-				retcode = -8
+				retcode = ERR_WRONG_CRC
 				' Door-key commands report a bad reply as 8 on non-handheld links; everything else
 				' gets -8.
 				If Not IsHandheld Then
