@@ -18,7 +18,7 @@ Friend Class events1F
     ''' Holds the "TT.NNNNNNNN" key of the device on screen. The initial text matches no key, so the
     ''' next show_Evts always decodes.
     ''' </summary>
-    Private lastDeviceName As String = "dfgfdgdfgd"
+    Private lastDeviceKey As String = "dfgfdgdfgd"
 
     Private EVT_CURRENT_DEVICE_NUMBER As Integer
     Private EVT_CURRENT_DEVICE_TYPE As Byte
@@ -85,7 +85,7 @@ Friend Class events1F
     ''' </summary>
     Private Sub btnBack_Click(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles btnBack.Click
         TXT_DeviceName.Text = ""
-        lastDeviceName = "dfgfdgdfgd"
+        lastDeviceKey = "dfgfdgdfgd"
         lvEventList.Items.Clear()
         tvDevices.SelectedNode = Nothing
         tvDevices.Nodes.Clear()
@@ -108,13 +108,13 @@ Friend Class events1F
 
 		'=========================================================
 		Dim up_to_date As Boolean
-        Dim LoginMode As String = "ELS Pro"
-		Dim xDevNumStr As String
+        Dim DeviceDesc As String = "ELS Pro"
+		Dim xDevTypStr As String
 		Dim evtBlockNo As Integer
 		Dim BlockNoByte As Byte
 		Dim DevIndex As Integer
 		Dim TimeOut As Boolean
-		Dim Tmp As String
+		Dim xDevSnrStr As String
 		Dim devType As Byte
 		Dim DevNum As Integer
 		Dim NoEvts As Integer
@@ -143,18 +143,18 @@ Friend Class events1F
 		
         ' The first two characters of the type/serial field are the type and the rest is the
         ' number, both as hex text.
-        xDevNumStr = Mid$(xBroadcastData._02_DEVICE_TYP_SNR, 1, 2)
-        Tmp = Mid$(xBroadcastData._02_DEVICE_TYP_SNR, 3)
+        xDevTypStr = Mid$(xBroadcastData._02_DEVICE_TYP_SNR, 1, 2)
+        xDevSnrStr = Mid$(xBroadcastData._02_DEVICE_TYP_SNR, 3)
 
-        If ELSPro_Login(xDevNumStr, Tmp, LoginMode, TimeOut) = False Then
+        If ELSPro_Login(xDevTypStr, xDevSnrStr, DeviceDesc, TimeOut) = False Then
 
-            If TimeOut = True Then TimeoutMessage(xDevNumStr, Tmp, LoginMode)
+            If TimeOut = True Then TimeoutMessage(xDevTypStr, xDevSnrStr, DeviceDesc)
 			GoTo CleanUp
 			
         End If
 
-        EVT_CURRENT_DEVICE_TYPE = valHexStrB(xDevNumStr)
-		EVT_CURRENT_DEVICE_NUMBER = valHexStrI(Tmp)
+        EVT_CURRENT_DEVICE_TYPE = valHexStrB(xDevTypStr)
+		EVT_CURRENT_DEVICE_NUMBER = valHexStrI(xDevSnrStr)
 
 
         'Get Battery info and update ELS DB:
@@ -169,7 +169,7 @@ Friend Class events1F
                 s = "S8°"
                 dalvobex.Set_EpromAddr(0, -1)
 
-                If Send_DomCom(xDevNumStr, Tmp, LoginMode, s, 1, AllEvents) = False Then
+                If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s, 1, AllEvents) = False Then
                     DisplayDebug("Command: S8 (GetBatteryData) failed.!", True)
                     GoTo CleanUp
                 End If
@@ -248,7 +248,7 @@ Friend Class events1F
         ' The old value must be read before the new one is written, because up_to_date compares
         ' the two. Only the first 16 characters count.
         dalvobex.Set_EpromAddr(0, -1)
-        If Send_DomCom(xDevNumStr, Tmp, LoginMode, s1, -1, AllEvents) = False Then
+        If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s1, -1, AllEvents) = False Then
             DisplayDebug("Command: 78 (GetTimeZoneInfo) failed.!", True)
             GoTo CleanUp
         End If
@@ -258,7 +258,7 @@ Friend Class events1F
         s1 = "68"
         dalvobex.Set_EpromAddr(&H20, -1)
         dalvobex.Set_EpromHexBuf(UTC_newVal)
-        If Send_DomCom(xDevNumStr, Tmp, LoginMode, s1, -1, AllEvents) = False Then
+        If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s1, -1, AllEvents) = False Then
             DisplayDebug("Command: 68 (SetTimeZoneInfo) failed.!", True)
             GoTo CleanUp
         End If
@@ -268,7 +268,7 @@ Friend Class events1F
         s1 = "D"
         dalvobex.FTagCount = 2
         dalvobex.Set_EpromAddr(0, -1)
-        If Send_DomCom(xDevNumStr, Tmp, LoginMode, s1, -1, AllEvents) = False Then
+        If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s1, -1, AllEvents) = False Then
             DisplayDebug("Command: D (SetDateTime) failed.!", True)
             GoTo CleanUp
         End If
@@ -311,7 +311,7 @@ Friend Class events1F
 		Do While True
             ' A failed block is retried with the same block number unless the return code is -999
             ' or the user declines. There is no retry limit.
-            If Send_DomCom(xDevNumStr, Tmp, LoginMode, "K8", evtBlockNo, AllEvents) = True Then
+            If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, "K8", evtBlockNo, AllEvents) = True Then
                 Pause(20)
             Else
                 Dim tz0 As String
@@ -387,7 +387,7 @@ Friend Class events1F
 			' record count passed to events2F.
 			max_cnt = rCount \ 14
 			events2F.Tag = CStr(max_cnt)
-			events2F.lv1.Tag = xDevNumStr
+			events2F.lv1.Tag = xDevTypStr
 			events2F.Show()
 
         End If
@@ -397,7 +397,7 @@ Friend Class events1F
         ' EVT_NeedsUpdate must be set before LoadEventFiles, which otherwise returns at once and
         ' leaves the old tree.
         TXT_DeviceName.Text = ""
-        lastDeviceName = "dfgfdgdfgd"
+        lastDeviceKey = "dfgfdgdfgd"
 		lvEventList.Visible = False
 		lvEventList.Items.Clear()
 
@@ -463,14 +463,14 @@ CleanUp:
         Dim tmp1 As String
         Dim HEXStr As String
 
-        Dim Proactor_Available As Boolean
+        Dim OtherExists As Boolean
         Dim btrLvl As Byte
 		
         Dim btr_lvl As Byte
-        Dim btr_I As Byte
-        Dim btr_V As Byte
-        Dim PRT_mean As Byte
-        Dim PRT_dev As Byte
+        Dim btr_M1 As Byte
+        Dim btr_Cap As Byte
+        Dim btr_M2 As Byte
+        Dim btr_Load As Byte
         Dim bKeine_Events As Boolean
 
 
@@ -486,20 +486,20 @@ CleanUp:
         End If
 
 		Dim ELSPro_avail As Boolean
-		ELSPro_avail = ELSPro_Exists(Proactor_Available)
+		ELSPro_avail = ELSPro_Exists(OtherExists)
 		
 		' Without an ELS Pro the user is always asked. With one, the question is skipped and the
-		' ELS Pro path is taken, unless a Proactor is also present or Shift is held. Yes takes the
+		' ELS Pro path is taken, unless another device is also stored or Shift is held. Yes takes the
 		' ELS Pro path, No falls through to the direct read below, and Cancel stops.
-		Dim Debug_Mode As Boolean = True
+		Dim AskUser As Boolean = True
 		If ELSPro_avail = True Then
-			If Proactor_Available = True Then
+			If OtherExists = True Then
 			ElseIf ShiftPressed() = False Then 
-				Debug_Mode = False
+				AskUser = False
 			End If
 		End If
 
-		If Debug_Mode = True Then
+		If AskUser = True Then
 			Dim x1 As String
 			x1 = t(130) & vbNewLine
 			x1 = x1 & t(127)
@@ -571,7 +571,7 @@ CleanUp:
                 If DevIndex < 200 Then
                     tmp1 = New String(dllChr(0), 41)
                     HEXStr = New String(dllChr(0), 21)
-                    If ELS_DBgetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr) = 1 AndAlso PROTECTOR_getBattery(btr_lvl, btr_V, PRT_dev, btr_I, PRT_mean) > 0 Then
+                    If ELS_DBgetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr) = 1 AndAlso PROTECTOR_getBattery(btr_lvl, btr_Cap, btr_Load, btr_M1, btr_M2) > 0 Then
                         Select Case btr_lvl
                             Case 1
                                 btrLvl = 5
@@ -581,11 +581,11 @@ CleanUp:
                                 btrLvl = 7
 
                             Case Else
-                                If btr_V >= 75 Then
+                                If btr_Cap >= 75 Then
                                     btrLvl = 1
-                                ElseIf btr_V >= 50 Then
+                                ElseIf btr_Cap >= 50 Then
                                     btrLvl = 2
-                                ElseIf btr_V >= 25 Then
+                                ElseIf btr_Cap >= 25 Then
                                     btrLvl = 3
                                 Else
                                     btrLvl = 4
@@ -630,7 +630,7 @@ CleanUp:
                 If DevIndex < 200 Then
                     tmp1 = New String(dllChr(0), 41)
                     HEXStr = New String(dllChr(0), 21)
-                    If ELS_DBgetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr) = 1 AndAlso PROTECTOR_getBattery(btr_lvl, btr_V, PRT_dev, btr_I, PRT_mean) > 0 Then
+                    If ELS_DBgetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr) = 1 AndAlso PROTECTOR_getBattery(btr_lvl, btr_Cap, btr_Load, btr_M1, btr_M2) > 0 Then
                         Select Case btr_lvl
                             Case 1
                                 btrLvl = 5
@@ -640,11 +640,11 @@ CleanUp:
                                 btrLvl = 7
 
                             Case Else
-                                If btr_V >= 75 Then
+                                If btr_Cap >= 75 Then
                                     btrLvl = 1
-                                ElseIf btr_V >= 50 Then
+                                ElseIf btr_Cap >= 50 Then
                                     btrLvl = 2
-                                ElseIf btr_V >= 25 Then
+                                ElseIf btr_Cap >= 25 Then
                                     btrLvl = 3
                                 Else
                                     btrLvl = 4
@@ -691,7 +691,7 @@ CleanUp:
 
 
         TXT_DeviceName.Text = ""
-        lastDeviceName = "dfgfdgdfgd"
+        lastDeviceKey = "dfgfdgdfgd"
         lvEventList.Visible = False
         lvEventList.Items.Clear()
 
@@ -877,7 +877,7 @@ CleanUp:
 
         Dim NNN As String
         Dim EventCode As Byte
-        Dim DeviceCode As Byte
+        Dim EvtDay As Byte
         Dim Month, Year, Hour, Minutes, Seconds As Byte
         Dim EvtPtr As Integer
         Dim trx As Byte
@@ -897,7 +897,7 @@ CleanUp:
         '------------------------------------
 
         decodinginprogress = True
-        lastDeviceName = hex0(devType, 2) & "." & hex0(DevNum, 8)
+        lastDeviceKey = hex0(devType, 2) & "." & hex0(DevNum, 8)
 
         ' decodinginprogress, set above, holds back queued menu actions. Hiding the read button
         ' stops a read from starting while the list is half built.
@@ -966,11 +966,11 @@ CleanUp:
                     For ii = 0 To NoEvents - 1
                         EventStrX = Mid$(NNN, ii * 10 + 1, 10)
                         DNP = ""
-                        ELS_P_decodeEvent(EventStrX, EventCode, DeviceCode, Month, Year, Hour, Minutes, Seconds, trx, uid)
+                        ELS_P_decodeEvent(EventStrX, EventCode, EvtDay, Month, Year, Hour, Minutes, Seconds, trx, uid)
                         NoEvt = NoEvt + 1
                         lvItem = New System.Windows.Forms.ListViewItem(str0(NoEvt, 4, False))
                         With lvItem.SubItems
-                            .Add(str0(DeviceCode, 2, False) & "." & str0(Month, 2, False) & ".20" & str0(Year, 2, False) & "   " & str0(Hour, 2, False) & ":" & str0(Minutes, 2, False) & ":" & str0(Seconds, 2, False))
+                            .Add(str0(EvtDay, 2, False) & "." & str0(Month, 2, False) & ".20" & str0(Year, 2, False) & "   " & str0(Hour, 2, False) & ":" & str0(Minutes, 2, False) & ":" & str0(Seconds, 2, False))
                         End With
 
 
@@ -1105,12 +1105,12 @@ EVTTXT:
                     For ii = 0 To NoEvents - 1
                         EventStrX = Mid$(NNN, ii * 10 + 1, 10)
                         DNP = ""
-                        ELS_P_decodeEvent(EventStrX, EventCode, DeviceCode, Month, Year, Hour, Minutes, Seconds, trx, uid)
+                        ELS_P_decodeEvent(EventStrX, EventCode, EvtDay, Month, Year, Hour, Minutes, Seconds, trx, uid)
 
                         NoEvt = NoEvt + 1
                         lvItem = New System.Windows.Forms.ListViewItem(str0(NoEvt, 4, False))
                         With lvItem.SubItems
-                            .Add(str0(DeviceCode, 2, False) & "." & str0(Month, 2, False) & ".20" & str0(Year, 2, False) & "   " & str0(Hour, 2, False) & ":" & str0(Minutes, 2, False) & ":" & str0(Seconds, 2, False))
+                            .Add(str0(EvtDay, 2, False) & "." & str0(Month, 2, False) & ".20" & str0(Year, 2, False) & "   " & str0(Hour, 2, False) & ":" & str0(Minutes, 2, False) & ":" & str0(Seconds, 2, False))
                         End With
 
                         Select Case EventCode
@@ -1216,13 +1216,13 @@ EVTTXT:
                     For ii = 0 To NoEvents - 1
                         EventStrX = Mid$(NNN, ii * 10 + 1, 10)
                         DNP = ""
-                        ELS_P_decodeEvent(EventStrX, EventCode, DeviceCode, Month, Year, Hour, Minutes, Seconds, trx, uid)
+                        ELS_P_decodeEvent(EventStrX, EventCode, EvtDay, Month, Year, Hour, Minutes, Seconds, trx, uid)
 
-                        ' DeviceCode is used as the day of the month. The other groups print it
+                        ' EvtDay is the day of the month. The other groups print it
                         ' the same way, with "20" before the two-digit year.
                         x_Year = Year + 2000
                         x_Month = Month
-                        x_Day = DeviceCode
+                        x_Day = EvtDay
                         x_Hour = Hour
                         x_Min = Minutes
                         x_Sec = Seconds
@@ -1522,7 +1522,7 @@ EVTTXT:
 		Call ELS_delEvents(TrCode, TrNum)
         EVT_NeedsUpdate = True
         TXT_DeviceName.Text = ""
-        lastDeviceName = "dfgfdgdfgd"
+        lastDeviceKey = "dfgfdgdfgd"
 
         Call LoadEventFiles()
 
@@ -1616,10 +1616,10 @@ EVTTXT:
         v1 = hex0(dllMID(DeviceStr, ii + 1), 2) & hex0(dllMID(DeviceStr, ii + 2), 2) & hex0(dllMID(DeviceStr, ii + 3), 2) & hex0(dllMID(DeviceStr, ii + 4), 2)
 
         ' The key has the form "TT.NNNNNNNN". When it matches the device already shown, nothing is
-        ' decoded again. Code that clears the list must also reset lastDeviceName, or a later
+        ' decoded again. Code that clears the list must also reset lastDeviceKey, or a later
         ' click on the same device shows nothing.
-        If v2 & "." & v1 = lastDeviceName Then Exit Sub
-        lastDeviceName = v2 & "." & v1
+        If v2 & "." & v1 = lastDeviceKey Then Exit Sub
+        lastDeviceKey = v2 & "." & v1
         
         TrCode = HStr2Byte(v2)
         TrNum = HStr2Int(v1)
@@ -1650,7 +1650,7 @@ EVTTXT:
         Dim zaehl As Integer
         Dim j As Integer
 
-        Dim eventBuf As String
+        Dim nodeKey As String
 
         Dim foundNodes() As System.Windows.Forms.TreeNode
         Dim deviceString As String
@@ -1667,7 +1667,7 @@ EVTTXT:
         MousePointer = 11
 
         TXT_DeviceName.Text = ""
-        lastDeviceName = "dfgfdgdfgd"
+        lastDeviceKey = "dfgfdgdfgd"
         lvEventList.Items.Clear()
 
         tvDevices.SelectedNode = Nothing
@@ -1746,7 +1746,7 @@ EVTTXT:
                 typeKey = "TYP_" & selectedDevice
                 ' zaehl numbers the child nodes across all lists. show_Evts and del_Evts split
                 ' this number into list (\ 10) and position (Mod 10).
-                eventBuf = "IDX_" & str0(zaehl, 3, False)
+                nodeKey = "IDX_" & str0(zaehl, 3, False)
 
                 If Me.tvDevices.Nodes.ContainsKey(typeKey) = False Then
                     Me.tvDevices.Nodes.Add(typeKey, selectedDevice & " - " & devtypstr, imageIndex)
@@ -1759,20 +1759,20 @@ EVTTXT:
                     devHex = New String(dllChr(0), 21)
                     If ELS_DBgetELSdevice(index, devtyp, DevNum, devName, devHex) > 0 Then
 
-                        Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(eventBuf, RTrim$(Mid$(devName, 1, 40)), imageIndex)
+                        Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(nodeKey, RTrim$(Mid$(devName, 1, 40)), imageIndex)
 
                     Else
-                        Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(eventBuf, selectedDevice & "." & HexStr, imageIndex)
+                        Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(nodeKey, selectedDevice & "." & HexStr, imageIndex)
 
 
                     End If
                 Else
-                    Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(eventBuf, selectedDevice & "." & HexStr, imageIndex)
+                    Me.tvDevices.Nodes.Find(typeKey, False)(0).Nodes.Add(nodeKey, selectedDevice & "." & HexStr, imageIndex)
 
                 End If
-                ' The tag holds the "TT.NNNNNNNN" key, the same form as lastDeviceName and wkName
+                ' The tag holds the "TT.NNNNNNNN" key, the same form as lastDeviceKey and wkName
                 ' below.
-                Me.tvDevices.Nodes(typeKey).Nodes.Item(eventBuf).Tag = selectedDevice & "." & HexStr
+                Me.tvDevices.Nodes(typeKey).Nodes.Item(nodeKey).Tag = selectedDevice & "." & HexStr
 
                 zaehl = zaehl + 1
             Next j
@@ -2143,7 +2143,7 @@ EVTTXT:
             FileOpen(ff, FNAME, OpenMode.Output)
 
             PrintLine(ff, TXT_DeviceName.Text)
-            PrintLine(ff, t(12) & ": " & lastDeviceName)
+            PrintLine(ff, t(12) & ": " & lastDeviceKey)
             PrintLine(ff, "")
 
             ColCnt = lvEventList.Columns.Count
