@@ -12,7 +12,7 @@ Public Class events2F
     ''' Ereignis&gt;". Only event 157 reads buf.
     ''' </summary>
     Private Function ErText(ByVal EreignisNr As Integer, ByVal buf() As Byte) As String
-        Dim jj As Integer, tt As Integer, mm As Integer, hh As Integer, mi As Integer, ss As Integer
+        Dim xtag As Integer, xjahr As Integer, mm As Integer, hh As Integer, mi As Integer, ss As Integer
         Dim d3 As String
         Select Case EreignisNr
             Case 100 : ErText = "Service-Info"
@@ -54,11 +54,10 @@ Public Class events2F
             Case 155 : ErText = "<RF Online Card> angelegt"
             Case 156 : ErText = "<RF Online Card> gelöscht"
             Case 157
-                ' The first out value gets the day and the third the year, the same order as in
-                ' the load. So despite the names, this prints day.month.year from the record's
-                ' serial-number bytes.
-                Convert_OEM_ACM_PRO_DateTime(buf, 7, jj, mm, tt, hh, mi, ss)
-                d3 = "Gültig bis = " & str0(jj, 2) & "." & str0(mm, 2) & "." & str0(tt, 4) & " " & str0(hh, 2) & ":" & str0(mi, 2)
+                ' The out values are day, month, year, hour, minute, second, the same order as in
+                ' the load. This prints day.month.year from the record's serial-number bytes.
+                Convert_OEM_ACM_PRO_DateTime(buf, 7, xtag, mm, xjahr, hh, mi, ss)
+                d3 = "Gültig bis = " & str0(xtag, 2) & "." & str0(mm, 2) & "." & str0(xjahr, 4) & " " & str0(hh, 2) & ":" & str0(mi, 2)
                 ErText = Format2("Daten auf Transponder geschrieben", d3)
             Case 160 : ErText = "Bedienfehler mit Anlagenkarte"
             Case 161 : ErText = "Bedienfehler mit Programmierkarte"
@@ -140,7 +139,7 @@ Public Class events2F
     Private Sub eventsF_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer, j As Integer
         Dim ereignis(14) As Byte
-        Dim device_typ As Integer
+        Dim rec_len As Integer
         Dim devc As String
 
         ' A second Load on the same form returns at once. The flag is cleared only in Disposed.
@@ -148,7 +147,7 @@ Public Class events2F
         devc = CStr(lv1.Tag)
         ' A device string starting with "4" adds a ninth column and decodes bytes 11..14.
         IsProDevice = Microsoft.VisualBasic.Left(devc, 1) = "4"  'mobile ?
-        device_typ = 14
+        rec_len = 14
         ' Settings are restored before the columns are added. FormClosing saves them again.
         LoadFormSettings(Me)
         Me.Text = "Ereignisse ..."
@@ -167,13 +166,13 @@ Public Class events2F
         lv1.FitColumnWidth0(7, 200)
 
         Dim lfd_nr As Integer
-        Dim tr_no_str As String, TIDtyp As Integer
+        Dim tr_typ_str As String, TIDtyp As Integer
         Dim ID_Id As Integer, txt_str As String, lfd_str As String
         Dim txt_str2 As String, txt_str3 As String
         Dim p As Integer, ero As Integer, er As Integer
         ' The form Tag holds the number of records to decode.
         p = valI(CStr(Me.Tag)) 'Anzahl Ereignisse
-        Dim Y As Integer, M As Integer, T As Integer, I1 As Integer, M1 As Integer, S1 As Integer
+        Dim Y As Integer, M As Integer, T As Integer, H1 As Integer, M1 As Integer, S1 As Integer
         Dim c As Integer, k As Integer
         c = -1
         Dim ReverseFlag As Integer
@@ -181,21 +180,21 @@ Public Class events2F
         ' runs on across records, so record i reads evt(i*14) to evt(i*14+13), e.g. record 2 reads
         ' evt(28) to evt(41). evt must hold at least p*14 bytes.
         For i = 0 To p - 1 'ereignis-No(1er)
-            For j = 1 To device_typ
+            For j = 1 To rec_len
                 c = c + 1
                 ereignis(j) = evt(c)
             Next j
             ero = ereignis(1)
-            Convert_OEM_ACM_PRO_DateTime(ereignis, 2, T, M, Y, I1, M1, S1)
+            Convert_OEM_ACM_PRO_DateTime(ereignis, 2, T, M, Y, H1, M1, S1)
             txt_str = str0(T, 2) & "." & str0(M, 2) & "." & Y
-            txt_str2 = str0(I1, 2) & ":" & str0(M1, 2) & ":" & str0(S1, 2)
-            tr_no_str = hex0(ereignis(6), 2)
+            txt_str2 = str0(H1, 2) & ":" & str0(M1, 2) & ":" & str0(S1, 2)
+            tr_typ_str = hex0(ereignis(6), 2)
             ReverseFlag = 0
             ' FF is shown as it stands, and ReverseFlag stays 0.
-            If tr_no_str <> "FF" Then
+            If tr_typ_str <> "FF" Then
                 ' Bits 5..0 give the type and bits 7..6 give the flag (0..3), e.g. &HC5 gives type
                 ' "05" and flag 3.
-                tr_no_str = hex0(ereignis(6) And &H3F, 2) 'bits 5..0
+                tr_typ_str = hex0(ereignis(6) And &H3F, 2) 'bits 5..0
                 ReverseFlag = ereignis(6) \ &H40 'bits 7,6
             End If
             txt_str3 = ""
@@ -216,7 +215,7 @@ Public Class events2F
             lv1.xSubItems(i, 1) = txt_str
             lv1.xSubItems(i, 2) = txt_str2
             lv1.xSubItems(i, 3) = CStr(ReverseFlag)
-            lv1.xSubItems(i, 4) = tr_no_str
+            lv1.xSubItems(i, 4) = tr_typ_str
             lv1.xSubItems(i, 5) = txt_str3
             lv1.xSubItems(i, 6) = CStr(ero)
             lv1.xSubItems(i, 7) = ErText(ero, ereignis)
