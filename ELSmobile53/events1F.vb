@@ -350,8 +350,7 @@ Friend Class events1F
                 Mid$(x1, ii, 10) = Mid$(AllEvents, cnt, 10)
                 ii = ii + 10
             Next cnt
-            Dim bp14 As Byte() = StringToByteArray(x1)
-            x1 = ByteArrayToUnicodeString(bp14)
+            x1 = ByteArrayToUnicodeString(StringToByteArray(x1))
 
             ELS_DBwriteProtectorEvents(EVT_CURRENT_DEVICE_TYPE, EVT_CURRENT_DEVICE_NUMBER, BlockNoByte, x1, EvtRecNum)
             If evtBlockNo > 0 Then
@@ -408,9 +407,7 @@ Friend Class events1F
         lvEventList.Items.Clear()
 		lvEventList.Visible = True
 
-        Dim n As MsgBoxResult
-        n = MsgBox1(t(58), MsgBoxStyle.YesNo, "[?]")
-        If n = vbYes Then
+        If MsgBox1(t(58), MsgBoxStyle.YesNo, "[?]") = vbYes Then
             Call DoEvents()
             Call show_Evt(EVT_CURRENT_DEVICE_TYPE, EVT_CURRENT_DEVICE_NUMBER, "")
         Else
@@ -703,9 +700,7 @@ CleanUp:
         lvEventList.Visible = True
 
         If bKeine_Events = True Then
-            Dim n As MsgBoxResult
-            n = MsgBox1(t(58), MsgBoxStyle.YesNo, "[?]")
-            If n = vbYes Then
+            If MsgBox1(t(58), MsgBoxStyle.YesNo, "[?]") = vbYes Then
                 Call DoEvents()
                 Call show_Evt(EVT_CURRENT_DEVICE_TYPE, EVT_CURRENT_DEVICE_NUMBER, "")
             Else
@@ -842,12 +837,10 @@ CleanUp:
     ''' bar's Maximum are dropped.
     ''' </summary>
     Public Overloads Sub StatusBar(ByRef pcnt As Single)
-        Dim x2 As Integer
         Dim v As Integer
         Dim xx As String
 
-        x2 = 100 * pcnt
-        v = CInt(CDbl(x2))
+        v = 100 * pcnt
         xx = CStr(v) & "%"
         If (pcnt = 0) Then last_v = -1
         If v <= pbStatus.Maximum Then

@@ -140,13 +140,11 @@ Public Class events2F
         Dim i As Integer, j As Integer
         Dim ereignis(14) As Byte
         Dim rec_len As Integer
-        Dim devc As String
 
         ' A second Load on the same form returns at once. The flag is cleared only in Disposed.
         If events2F_loaded Then Exit Sub
-        devc = CStr(lv1.Tag)
         ' A device string starting with "4" adds a ninth column and decodes bytes 11..14.
-        IsProDevice = Microsoft.VisualBasic.Left(devc, 1) = "4"  'mobile ?
+        IsProDevice = Microsoft.VisualBasic.Left(CStr(lv1.Tag), 1) = "4"  'mobile ?
         rec_len = 14
         ' Settings are restored before the columns are added. FormClosing saves them again.
         LoadFormSettings(Me)
