@@ -166,7 +166,7 @@ Friend Class events1F
             tmp1 = New String(dllChr(0), 41)
             HEXStr = New String(dllChr(0), 21)
             If ELS_DBgetELSdevice(DevIndex, devType, DevNum, tmp1, HEXStr) = 1 Then
-                s = "S8°"
+                s = DC_CMD_PRO_GETBATTERYDATA
                 dalvobex.Set_EpromAddr(0, -1)
 
                 If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s, 1, AllEvents) = False Then
@@ -244,7 +244,7 @@ Friend Class events1F
 
         'Alten Wert aus dem ELS-P lesen:
         '-------------------------------
-        s1 = "78"
+        s1 = DC_CMD_PRO_GETTZI
         ' The old value must be read before the new one is written, because up_to_date compares
         ' the two. Only the first 16 characters count.
         dalvobex.Set_EpromAddr(0, -1)
@@ -255,7 +255,7 @@ Friend Class events1F
         up_to_date = (Mid(AllEvents, 1, 16) = Mid(UTC_newVal, 1, 16))
         'Neuen Wert schreiben:
         '---------------------
-        s1 = "68"
+        s1 = DC_CMD_PRO_SETTZI
         dalvobex.Set_EpromAddr(&H20, -1)
         dalvobex.Set_EpromHexBuf(UTC_newVal)
         If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s1, -1, AllEvents) = False Then
@@ -265,7 +265,7 @@ Friend Class events1F
 
         'Date/Time mit Sommer/Winterzeit-Kennbit (SZ/WZ) aktualisieren:
         '--------------------------------------------------------------
-        s1 = "D"
+        s1 = DC_CMD_SETDATETIME
         dalvobex.FTagCount = 2
         dalvobex.Set_EpromAddr(0, -1)
         If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, s1, -1, AllEvents) = False Then
@@ -311,7 +311,7 @@ Friend Class events1F
 		Do While True
             ' A failed block is retried with the same block number unless the return code is -999
             ' or the user declines. There is no retry limit.
-            If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, "K8", evtBlockNo, AllEvents) = True Then
+            If Send_DomCom(xDevTypStr, xDevSnrStr, DeviceDesc, DC_CMD_PRO_GETEVENTBLOCK, evtBlockNo, AllEvents) = True Then
                 Pause(20)
             Else
                 Dim tz0 As String
