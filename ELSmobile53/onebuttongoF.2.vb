@@ -14,25 +14,25 @@ Partial Friend Class onebuttongoF
         DoEvents()
         StatusBar(0.0#)
         Dim bEr As Boolean
-        Dim psueDO As Boolean
+        Dim AskUser As Boolean
 
-        Dim binbout As Boolean
-        ' The question is skipped only when ELSPro_Exists is True, binbout is False and Shift is
+        Dim OtherExists As Boolean
+        ' The question is skipped only when ELSPro_Exists is True, OtherExists is False and Shift is
         ' not held. In that case the ELSPro data is programmed directly.
-        If ELSPro_Exists(binbout) = True Then
-            If binbout = True Then
-                psueDO = True
+        If ELSPro_Exists(OtherExists) = True Then
+            If OtherExists = True Then
+                AskUser = True
             Else
                 If ShiftPressed() = True Then
-                    psueDO = True
+                    AskUser = True
                 Else
-                    psueDO = False
+                    AskUser = False
                 End If
             End If
         Else
-            psueDO = True
+            AskUser = True
         End If
-        If psueDO = True Then
+        If AskUser = True Then
 
             Dim question As String
             question = t(126) & vbNewLine
@@ -431,8 +431,8 @@ SHOW_RESULT:
 
         Dim d(32) As Byte
         Dim M(32) As Byte
-        Dim Y(32) As Byte
-        Dim telcod(32) As Byte
+        Dim jhdrt(32) As Byte
+        Dim jahr(32) As Byte
         Dim tmp As String
         Dim i As Byte
 
@@ -440,19 +440,19 @@ SHOW_RESULT:
         For i = 0 To 31
             ' Slot 0 is the read buffer, and matches are copied to slots 1 to found. At most 32
             ' entries arrive, which fits the bound of 32.
-            If ELS_DBreadHol(i, d(0), M(0), Y(0), telcod(0)) = 1 Then 'feiertag in datenbank gefunden
+            If ELS_DBreadHol(i, d(0), M(0), jhdrt(0), jahr(0)) = 1 Then 'feiertag in datenbank gefunden
                 found = found + 1
                 d(found) = d(0)
                 M(found) = M(0)
-                Y(found) = Y(0)
-                telcod(found) = telcod(0)
-                tmp = str0(Y(found), 2, False) & str0(telcod(found), 2, False) & str0(M(found), 2, False) & str0(d(found), 2, False)
+                jhdrt(found) = jhdrt(0)
+                jahr(found) = jahr(0)
+                tmp = str0(jhdrt(found), 2, False) & str0(jahr(found), 2, False) & str0(M(found), 2, False) & str0(d(found), 2, False)
             End If
         Next i
         d(0) = 0
         M(0) = 0
-        Y(0) = 0
-        telcod(0) = 0
+        jhdrt(0) = 0
+        jahr(0) = 0
 
 
 
@@ -464,7 +464,7 @@ SHOW_RESULT:
             dalvobex.FTagCount = found
         End If
         For i = 1 To found
-            dalvobex.Set_FTagBuf(i, d(i), M(i), Y(i), telcod(i))
+            dalvobex.Set_FTagBuf(i, d(i), M(i), jhdrt(i), jahr(i))
         Next i
 
         Return True
@@ -476,30 +476,30 @@ SHOW_RESULT:
     ''' </summary>
     Private Function Prepare_Ferien(ByRef found As Integer) As Boolean
 
-        Dim vacationStartDay(15, 2) As Byte
-        Dim vacationStartMonth(15, 2) As Byte
-        Dim vacationStartYear(15, 2) As Byte
-        Dim vacationTelcode(15, 2) As Byte
+        Dim vacationDay(15, 2) As Byte
+        Dim vacationMonth(15, 2) As Byte
+        Dim vacationCentury(15, 2) As Byte
+        Dim vacationYear(15, 2) As Byte
         Dim i As Byte
 
         Dim vacationString As String
         Dim ii As Integer
 
         For i = 0 To 14
-            If ELS_DBreadVac(i, vacationStartDay(0, 1), vacationStartMonth(0, 1), vacationStartYear(0, 1), vacationTelcode(0, 1), _
-                             vacationStartDay(0, 2), vacationStartMonth(0, 2), vacationStartYear(0, 2), vacationTelcode(0, 2)) = 1 Then
+            If ELS_DBreadVac(i, vacationDay(0, 1), vacationMonth(0, 1), vacationCentury(0, 1), vacationYear(0, 1), _
+                             vacationDay(0, 2), vacationMonth(0, 2), vacationCentury(0, 2), vacationYear(0, 2)) = 1 Then
 
                 found = found + 1
-                vacationStartDay(found, 1) = vacationStartDay(0, 1)
-                vacationStartMonth(found, 1) = vacationStartMonth(0, 1)
-                vacationStartYear(found, 1) = vacationStartYear(0, 1)
-                vacationTelcode(found, 1) = vacationTelcode(0, 1)
-                vacationStartDay(found, 2) = vacationStartDay(0, 2)
-                vacationStartMonth(found, 2) = vacationStartMonth(0, 2)
-                vacationStartYear(found, 2) = vacationStartYear(0, 2)
-                vacationTelcode(found, 2) = vacationTelcode(0, 2)
-                vacationString = str0(vacationStartYear(found, 1), 2, False) & str0(vacationTelcode(found, 1), 2, False) & str0(vacationStartMonth(found, 1), 2, False) & str0(vacationStartDay(found, 1), 2, False)
-                vacationString = str0(vacationStartYear(found, 2), 2, False) & str0(vacationTelcode(found, 2), 2, False) & str0(vacationStartMonth(found, 2), 2, False) & str0(vacationStartDay(found, 2), 2, False)
+                vacationDay(found, 1) = vacationDay(0, 1)
+                vacationMonth(found, 1) = vacationMonth(0, 1)
+                vacationCentury(found, 1) = vacationCentury(0, 1)
+                vacationYear(found, 1) = vacationYear(0, 1)
+                vacationDay(found, 2) = vacationDay(0, 2)
+                vacationMonth(found, 2) = vacationMonth(0, 2)
+                vacationCentury(found, 2) = vacationCentury(0, 2)
+                vacationYear(found, 2) = vacationYear(0, 2)
+                vacationString = str0(vacationCentury(found, 1), 2, False) & str0(vacationYear(found, 1), 2, False) & str0(vacationMonth(found, 1), 2, False) & str0(vacationDay(found, 1), 2, False)
+                vacationString = str0(vacationCentury(found, 2), 2, False) & str0(vacationYear(found, 2), 2, False) & str0(vacationMonth(found, 2), 2, False) & str0(vacationDay(found, 2), 2, False)
 
 
             End If
@@ -515,9 +515,9 @@ SHOW_RESULT:
         ii = 0
         For i = 1 To found
             ii = ii + 1
-            dalvobex.Set_FTagBuf(ii, vacationStartDay(i, 1), vacationStartMonth(i, 1), vacationStartYear(i, 1), vacationTelcode(i, 1))
+            dalvobex.Set_FTagBuf(ii, vacationDay(i, 1), vacationMonth(i, 1), vacationCentury(i, 1), vacationYear(i, 1))
             ii = ii + 1
-            dalvobex.Set_FTagBuf(ii, vacationStartDay(i, 2), vacationStartMonth(i, 2), vacationStartYear(i, 2), vacationTelcode(i, 2))
+            dalvobex.Set_FTagBuf(ii, vacationDay(i, 2), vacationMonth(i, 2), vacationCentury(i, 2), vacationYear(i, 2))
         Next i
 
         Return True
