@@ -18,12 +18,12 @@ Partial Friend Class onebuttongoF
         Dim BatUL As Double
         Dim BatM1 As Integer
         Dim BatM2 As Integer
-        Dim devAddr As Byte
+        Dim devTyp As Byte
         Dim devNr As Integer
         Dim ELS_Device As String
         Dim ELS_Info As String
         Dim ELS_devID8 As String
-        Dim devType As Byte
+        Dim devDbMode As Byte
         Dim dbMode As Byte
         Dim bCodeKey As Boolean
         Dim devID As Integer
@@ -31,13 +31,13 @@ Partial Friend Class onebuttongoF
         Dim nPortalID As Integer
         Dim n_FW_ID As Integer
         Dim clr As Boolean
-        Dim bSkipDataPurge As Boolean
+        Dim bModeWritten As Boolean
         Dim p1 As Integer
         Dim s1 As String
         Dim ELS_Vers As Byte
-        Dim ELS_Vers1 As Byte
+        Dim devLowPower As Byte
         Dim ELS_Vers2 As Byte
-        Dim ELS_Vers16 As String
+        Dim sDevPara As String
         Dim ELS_Name2() As Byte
         Dim nTimeType As Integer
         Dim bTzFlag As Boolean
@@ -53,7 +53,7 @@ Partial Friend Class onebuttongoF
         Dim EX_IP_Time_A As Byte
         Dim EX_IP_Time_AA As Byte
         Dim EX_IP_Time_B As Byte
-        Dim bPut As Boolean
+        Dim bSoftReset As Boolean
         Dim nEvtXMode As Byte
         Dim n0 As Integer
         Dim tmp As String
@@ -76,7 +76,7 @@ Partial Friend Class onebuttongoF
         ELS_Device = New String(dllChr(0), 41)
         ELS_Info = New String(dllChr(0), 21)
         AppendText(t(53) & ": ")
-        If ELS_DBgetELSdevice(devIdx, devAddr, devNr, ELS_Device, ELS_Info) = 1 Then
+        If ELS_DBgetELSdevice(devIdx, devTyp, devNr, ELS_Device, ELS_Info) = 1 Then
             AppendText(AddChr34(RTrim(Mid(ELS_Device, 1, 40))) & vbCrLf)
         Else
             AppendText(AddHdLR(t(98)) & vbCrLf)
@@ -158,17 +158,17 @@ Partial Friend Class onebuttongoF
         ' Byte 20 of the device record takes the battery code and is saved before any setting is
         ' changed, so it is stored even if a later step fails.
         dllSetMID(ELS_Info, 20, DisplayBatteryRequest)
-        ELS_DBsetELSdevice(devIdx, devAddr, devNr, ELS_Device, ELS_Info)
+        ELS_DBsetELSdevice(devIdx, devTyp, devNr, ELS_Device, ELS_Info)
         DoEvents()
         ' After each stage the go flag is checked; clearing it aborts with False and leaves
         ' whatever the device has already received.
         If (go = False) Then Return False
 
 
-        devType = dllMID(ELS_Info, 1)
-        ' Out-of-range mode values fall back to 0, so devType and dbMode are always 0, 1 or 2
+        devDbMode = dllMID(ELS_Info, 1)
+        ' Out-of-range mode values fall back to 0, so devDbMode and dbMode are always 0, 1 or 2
         ' below.
-        If (devType > 2) Then devType = 0
+        If (devDbMode > 2) Then devDbMode = 0
         dbMode = DB_GetDbMode()
         If (dbMode > 2) Then dbMode = 0
         bCodeKey = (dbMode = 2)
@@ -246,7 +246,7 @@ Partial Friend Class onebuttongoF
 
             ' Set only on this path, so the 300-key limit below applies only when dbMode is 1 or 2
             ' and clr is False; otherwise up to 3000 keys pass.
-            bSkipDataPurge = True
+            bModeWritten = True
 
         End If
         DoEvents()
@@ -262,7 +262,7 @@ Partial Friend Class onebuttongoF
         End Select
 
 
-        Select Case devType
+        Select Case devDbMode
             Case 1
                 sDevMode = t(527)
             Case 2
@@ -271,7 +271,7 @@ Partial Friend Class onebuttongoF
                 sDevMode = t(526)
         End Select
 
-        If devType <> dbMode Then
+        If devDbMode <> dbMode Then
             If clr = False Then
                 txt = using2S("Warning: Device DbMode (#) is different from System DbMode (#).!", sDevMode, sSysMode)
                 AppendText(txt & vbCrLf)
@@ -501,7 +501,7 @@ Partial Friend Class onebuttongoF
             End If
 
             EX_IP_Time_B = dllMID(ELS_Info, 19)
-            ' The value from byte 19 is replaced, so this parameter is always sent as 0; bPut then
+            ' The value from byte 19 is replaced, so this parameter is always sent as 0; bSoftReset then
             ' marks a device whose sixth parameter byte is not 0, and X is sent near the end.
             EX_IP_Time_B = 0
 
@@ -514,22 +514,22 @@ Partial Friend Class onebuttongoF
                 AppendText(t(45) & vbCrLf) ' DomProtokolError
                 Return False
             End If
-            ELS_Vers1 = valHexStrB(Mid(info, 11, 2))
-            If (ELS_Vers1 <> EX_IP_Time_B) Then
-                bPut = True
+            devLowPower = valHexStrB(Mid(info, 11, 2))
+            If (devLowPower <> EX_IP_Time_B) Then
+                bSoftReset = True
             End If
 
             ' Seven parameter bytes plus 10 F digits make 24 hex digits, the 12 bytes written from
             ' address 12; Q8 runs only when this text differs from the R8 reply character for
             ' character.
-            ELS_Vers16 = Hex0(EX_IP_Time_E, 2) & Hex0(EX_IP_Time_D, 2) & Hex0(SPS_Mode, 2)
-            ELS_Vers16 = ELS_Vers16 & Hex0(EX_IP_Time_A, 2) & Hex0(EX_IP_Time_AA, 2) & Hex0(EX_IP_Time_B, 2) & Hex0(ELS_Vers2, 2)
-            ELS_Vers16 = ELS_Vers16 & StringS("F", 10)
+            sDevPara = Hex0(EX_IP_Time_E, 2) & Hex0(EX_IP_Time_D, 2) & Hex0(SPS_Mode, 2)
+            sDevPara = sDevPara & Hex0(EX_IP_Time_A, 2) & Hex0(EX_IP_Time_AA, 2) & Hex0(EX_IP_Time_B, 2) & Hex0(ELS_Vers2, 2)
+            sDevPara = sDevPara & StringS("F", 10)
 
-            If ELS_Vers16 <> info Then
+            If sDevPara <> info Then
                 cmd = "Q8°"
                 dalvobex.Set_EpromAddr(12, -1)
-                dalvobex.Set_EpromHexBuf(ELS_Vers16)
+                dalvobex.Set_EpromHexBuf(sDevPara)
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                     DisplayDebug("Command: Q8 (SetDevicePara) failed.!", True)
                     AppendText(t(45) & vbCrLf) ' DomProtokolError
@@ -580,7 +580,7 @@ Partial Friend Class onebuttongoF
                 Dim tra_type As Byte
                 Dim tra_key As Integer
                 Dim user As Byte
-                Dim block, group, reader As Byte
+                Dim zzone, group, reader As Byte
                 Dim UserCode As Byte
                 Dim vFrom, vTo As Double
                 Dim blocked As Byte
@@ -610,7 +610,7 @@ Partial Friend Class onebuttongoF
                 ' transponder record and a location entry for this device.
                 For tra_id = 0 To 2999
 
-                    If (ELS_DBgetTransponder(tra_id, tra_type, tra_key, sAvalue, stemp, ELS_Info) = 1 AndAlso ELS_DBreadLOC(devIdx, tra_id, block, group, reader, user) = 1) Then
+                    If (ELS_DBgetTransponder(tra_id, tra_type, tra_key, sAvalue, stemp, ELS_Info) = 1 AndAlso ELS_DBreadLOC(devIdx, tra_id, zzone, group, reader, user) = 1) Then
                         sortTRD(n0) = Hex0(tra_type, 2) & Hex0(tra_key, 8)
                         sortID(n0) = tra_id
                         n0 = n0 + 1
@@ -620,8 +620,8 @@ Partial Friend Class onebuttongoF
                     End If
                 Next tra_id
 
-                ' This limit applies only when bSkipDataPurge is set.
-                If (bSkipDataPurge And (n0 > 300)) Then
+                ' This limit applies only when bModeWritten is set.
+                If (bModeWritten And (n0 > 300)) Then
                     AppendText(t(100) & " " & n0)
                     tmp = "OBG: too many transponders (" & n0 & ") for this device! [0057]"
                     PDA_log(tmp)
@@ -664,7 +664,7 @@ Partial Friend Class onebuttongoF
                 '================================================================
 
                 For tra_id = 0 To n0 - 1
-                    If (ELS_DBreadLOC(devIdx, sortID(tra_id), block, group, reader, user) = 1) Then
+                    If (ELS_DBreadLOC(devIdx, sortID(tra_id), zzone, group, reader, user) = 1) Then
                         ELS_DBgetTransponder(sortID(tra_id), tra_type, tra_key, sAvalue, stemp, ELS_Info)
 
                         UserCode = dllMID(ELS_Info, 12)
@@ -707,7 +707,7 @@ Partial Friend Class onebuttongoF
                             tra_nr = user
 
                             dalvobex.Set_KeyBuf_OEM(1, tra_id + 1, UserCode, vFrom, vTo, tra_nr, AntennaID)
-                            dalvobex.Set_KeyBuf(1, tra_id + 1, tra_type, tra_key, block)
+                            dalvobex.Set_KeyBuf(1, tra_id + 1, tra_type, tra_key, zzone)
 
                             nKeyCount = nKeyCount + 1
                             ' Five keys go in one F packet, so a packet is counted when the key
@@ -898,8 +898,8 @@ retry_V:
                 Dim ipx As Integer
                 Dim idxC As Byte
                 Dim nIdx As Integer
-                Dim szzE As String
-                Dim nProVerIdx As Byte
+                Dim sEvtBlock As String
+                Dim nEvtBytes As Byte
                 Dim vData() As Byte
 
                 info = ""
@@ -943,23 +943,23 @@ retry_V:
                     If (nLen = 0) Then Exit Do
 
                     ' Multiplication binds before And, so this is the record count times 10, which
-                    ' is the number of characters copied into szzE below; a full 140-character
+                    ' is the number of characters copied into sEvtBlock below; a full 140-character
                     ' reply gives 10 records and 100.
-                    nProVerIdx = (nLen \ 14) * 10 And &HFF
+                    nEvtBytes = (nLen \ 14) * 10 And &HFF
 
                     idxC = cnt And &HFF
-                    szzE = New String(dllChr(0), 100)
+                    sEvtBlock = New String(dllChr(0), 100)
                     nIdx = 1
                     ' Only the first 10 of each 14-character record go into the database string;
                     ' evt below still receives all 14 characters of every record.
                     For ipx = 1 To nLen - 1 Step 14
-                        Mid(szzE, nIdx, 10) = Mid(info, ipx, 10)
+                        Mid(sEvtBlock, nIdx, 10) = Mid(info, ipx, 10)
                         nIdx = nIdx + 10
                     Next ipx
-                    vData = StringToByteArray(szzE)
-                    szzE = ByteArrayToUnicodeString(vData)
+                    vData = StringToByteArray(sEvtBlock)
+                    sEvtBlock = ByteArrayToUnicodeString(vData)
 
-                    ELS_DBwriteProtectorEvents(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, idxC, szzE, nProVerIdx)
+                    ELS_DBwriteProtectorEvents(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, idxC, sEvtBlock, nEvtBytes)
 
                     ' Progress advances 0.005 per block, so 200 blocks reach 1.
                     If cnt > 0 AndAlso (cnt Mod 20 = 0) Then StatusBar(cnt * 0.005F)
@@ -1010,7 +1010,7 @@ retry_V:
             End If
             DoEvents()
 
-            If (bPut = True) Then
+            If (bSoftReset = True) Then
                 cmd = "X"
                 dalvobex.Set_EpromAddr(0, -1)
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
@@ -1048,13 +1048,13 @@ retry_V:
                 Dim myZone As TimeZone = TimeZone.CurrentTimeZone
                 Dim DTS As String = myZone.DaylightName
                 Dim UTC As TimeSpan = myZone.GetUtcOffset(DateTime.Now)
-                Dim sTimeZone As Integer = UTC.Hours
+                Dim nUtcHours As Integer = UTC.Hours
 
                 ' Hours drops the minutes, so a +5:30 offset shows 5 and a +0:30 offset shows no
                 ' message at all.
-                If (sTimeZone <> 0) Then
+                If (nUtcHours <> 0) Then
                     txt = using1S(t(626) & ": " & t(627), DTS) & vbCrLf & vbCrLf
-                    txt = txt & using1I(t(628), sTimeZone)
+                    txt = txt & using1I(t(628), nUtcHours)
 
                     MsgBox1(txt, MsgBoxStyle.Information, "")
 
