@@ -297,8 +297,7 @@ Partial Friend Class onebuttongoF
         s1 = Hex("&H" & CStr(p1))
         ELS_Vers = valHexStrI(s1) And &HFF
 
-        txt = info
-        AppendText(t(51) & ": " & AddChr34(txt) & vbCrLf)
+        AppendText(t(51) & ": " & AddChr34(info) & vbCrLf)
 
         ReDim ELS_Name2(9)
         ELS_DBgetELSdevice2(devIdx, ELS_Name2(0))
@@ -623,14 +622,12 @@ Partial Friend Class onebuttongoF
                 ' This limit applies only when bModeWritten is set.
                 If (bModeWritten And (n0 > 300)) Then
                     AppendText(t(100) & " " & n0)
-                    tmp = "OBG: too many transponders (" & n0 & ") for this device! [0057]"
-                    PDA_log(tmp)
+                    PDA_log("OBG: too many transponders (" & n0 & ") for this device! [0057]")
                     Return False
                 End If
                 If (n0 > 3000) Then
                     AppendText(t(99) & " " & n0)
-                    tmp = "OBG: too many transponders (" & n0 & ") for this device! [0057]"
-                    PDA_log(tmp)
+                    PDA_log("OBG: too many transponders (" & n0 & ") for this device! [0057]")
                     Return False
                 End If
 
@@ -900,7 +897,6 @@ retry_V:
                 Dim nIdx As Integer
                 Dim sEvtBlock As String
                 Dim nEvtBytes As Byte
-                Dim vData() As Byte
 
                 info = ""
 
@@ -956,8 +952,7 @@ retry_V:
                         Mid(sEvtBlock, nIdx, 10) = Mid(info, ipx, 10)
                         nIdx = nIdx + 10
                     Next ipx
-                    vData = StringToByteArray(sEvtBlock)
-                    sEvtBlock = ByteArrayToUnicodeString(vData)
+                    sEvtBlock = ByteArrayToUnicodeString(StringToByteArray(sEvtBlock))
 
                     ELS_DBwriteProtectorEvents(CURRENT_DEVICE_TYPE, CURRENT_DEVICE_NUMBER, idxC, sEvtBlock, nEvtBytes)
 
