@@ -85,7 +85,7 @@ Partial Friend Class onebuttongoF
 
         info = ""
 
-        cmd = "S8°"
+        cmd = DC_CMD_PRO_GETBATTERYDATA
         dalvobex.Set_EpromAddr(0, -1)
         nBlock = 1
         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, nBlock, info) = 0) Then
@@ -194,7 +194,7 @@ Partial Friend Class onebuttongoF
             ' 12.
             ELS_devID8 = Hex0(devID, 6) & Hex0(nAntennaID, 6) & Hex0(nPortalID, 4) & Hex0(n_FW_ID, 8)
 
-            cmd = "H8°"
+            cmd = DC_CMD_PRO_SETTRSPMODE
             dalvobex.Set_EpromAddr(1, -1)
             ' The mode byte at address 1 is written as 0 here even when dbMode is 1 or 2 and only
             ' clr led into this branch.
@@ -206,7 +206,7 @@ Partial Friend Class onebuttongoF
             End If
 
             AppendText(t(525) & ": " & t(526) & "... ") ' Change DbMode to transponder mode
-            cmd = "U8°"
+            cmd = DC_CMD_PRO_SETIDDATA
             dalvobex.Set_EpromAddr(12, -1)
             dalvobex.Set_EpromHexBuf(ELS_devID8)
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
@@ -220,7 +220,7 @@ Partial Friend Class onebuttongoF
 
             ELS_devID8 = Hex0(devID, 6) & Hex0(nAntennaID, 6) & Hex0(nPortalID, 4) & Hex0(n_FW_ID, 8)
 
-            cmd = "H8°"
+            cmd = DC_CMD_PRO_SETTRSPMODE
             dalvobex.Set_EpromAddr(1, -1)
             dalvobex.Set_EpromHexBuf(Hex0(dbMode, 2))
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
@@ -234,7 +234,7 @@ Partial Friend Class onebuttongoF
             ElseIf (dbMode = 2) Then
                 AppendText(t(525) & ": " & t(528) & "... ")
             End If
-            cmd = "U8°"
+            cmd = DC_CMD_PRO_SETIDDATA
             dalvobex.Set_EpromAddr(12, -1)
             dalvobex.Set_EpromHexBuf(ELS_devID8)
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
@@ -282,7 +282,7 @@ Partial Friend Class onebuttongoF
         ' GET VERSION
 
         info = ""
-        cmd = "Q"
+        cmd = DC_CMD_GETVERSION
         dalvobex.Set_EpromAddr(0, -1)
         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
             DisplayDebug("Command: Q (GetVersion) failed.!", True)
@@ -312,7 +312,7 @@ Partial Friend Class onebuttongoF
         If (go = False) Then Return False
 
         ' GET TIME
-        cmd = "E"
+        cmd = DC_CMD_GETDATETIME
         dalvobex.Set_EpromAddr(0, -1)
         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
             DisplayDebug("Command: E (GetDateTime) failed.!", True)
@@ -335,7 +335,7 @@ Partial Friend Class onebuttongoF
         sUTC = Get_UTC_TimezoneInfo(bTzFlag)
 
         ' GET TIMEZONEINFO
-        cmd = "78"
+        cmd = DC_CMD_PRO_GETTZI
         dalvobex.Set_EpromAddr(0, -1)
         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
             DisplayDebug("Command: 78 (GetTimeZoneInfo) failed.!", True)
@@ -351,7 +351,7 @@ Partial Friend Class onebuttongoF
 
         ' The zone goes in first, then D sets the clock, then E reads it back for the ">>" line.
         If (PROGRAM_TIMEANDDATE = True) OrElse ((bTzEqual = False)) Then
-            cmd = "68"
+            cmd = DC_CMD_PRO_SETTZI
             dalvobex.Set_EpromAddr(32, -1)
             dalvobex.Set_EpromHexBuf(sUTC)
 
@@ -361,7 +361,7 @@ Partial Friend Class onebuttongoF
                 Return False
             End If
 
-            cmd = "D"
+            cmd = DC_CMD_SETDATETIME
             dalvobex.FTagCount = 2
             dalvobex.Set_EpromAddr(0, -1)
 
@@ -371,7 +371,7 @@ Partial Friend Class onebuttongoF
                 Return False
             End If
 
-            cmd = "E"
+            cmd = DC_CMD_GETDATETIME
             dalvobex.Set_EpromAddr(0, -1)
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                 DisplayDebug("Command: E (GetDateTime) failed.!", True)
@@ -400,7 +400,7 @@ Partial Friend Class onebuttongoF
             ' blocks.
             Dim tzUsed(31) As Boolean
             Prepare_Timezones(tzUsed)
-            cmd = "L"
+            cmd = DC_CMD_SETZEITZONEN
             For nBlock = 1 To 31
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, nBlock, info) = 0) Then
                     DisplayDebug("Command: L (SetTimezones) failed.!", True)
@@ -420,7 +420,7 @@ Partial Friend Class onebuttongoF
             AppendText(t(9) & "... ")
             DoEvents()
             Prepare_Feiertage(nHolidays)
-            cmd = "K"
+            cmd = DC_CMD_SETFEIERTAGE
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                 DisplayDebug("Command: K (SetHolidays) failed.!", True)
                 AppendText(vbCrLf & t(85) & " " & t(9) & vbCrLf)
@@ -436,7 +436,7 @@ Partial Friend Class onebuttongoF
             AppendText(t(8) & "... ")
             DoEvents()
             Prepare_Ferien(nVacations)
-            cmd = "P8"
+            cmd = DC_CMD_SETFERIEN
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                 DisplayDebug("Command: P8 (SetVacations) failed.!", True)
                 AppendText(vbCrLf & t(85) & " " & t(8) & vbCrLf)
@@ -506,7 +506,7 @@ Partial Friend Class onebuttongoF
 
             ELS_Vers2 = ELS_Name2(2)
 
-            cmd = "R8°"
+            cmd = DC_CMD_PRO_GETDEVICEPARA
             dalvobex.Set_EpromAddr(0, -1)
             If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                 DisplayDebug("Command: R8 (GetDevicePara) failed.!", True)
@@ -526,7 +526,7 @@ Partial Friend Class onebuttongoF
             sDevPara = sDevPara & StringS("F", 10)
 
             If sDevPara <> info Then
-                cmd = "Q8°"
+                cmd = DC_CMD_PRO_SETDEVICEPARA
                 dalvobex.Set_EpromAddr(12, -1)
                 dalvobex.Set_EpromHexBuf(sDevPara)
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
@@ -544,7 +544,7 @@ Partial Friend Class onebuttongoF
 
         ' A failure here does not return at once, but everything up to the final Return True sits
         ' in the Else branch, so all later steps are skipped and the function ends with False.
-        cmd = "4³"
+        cmd = DC_CMD_PRO_ACM3_EVTXMODE
         dalvobex.Set_EpromAddr(0, -1)
         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
             DisplayDebug("Command: 4 (GetEvtXMode) failed.!", True)
@@ -593,7 +593,7 @@ Partial Friend Class onebuttongoF
 
                 ' Every key on the device is deleted before the upload; if a later step aborts,
                 ' the device keeps only the packets already sent.
-                cmd = "H"
+                cmd = DC_CMD_DELETEALLKEYS
                 dalvobex.Set_EpromAddr(0, -1)
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                     DisplayDebug("Command: H (DeleteAllKeys) failed.!", True)
@@ -731,7 +731,7 @@ Partial Friend Class onebuttongoF
 
                 For nBlock = 1 To nPackets
 retry_F:
-                    If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, "F", nBlock, info) = 0) Then
+                    If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, DC_CMD_SETTRANSPONDER, nBlock, info) = 0) Then
                         txt = t(625)
                         ' Return code -999 ends the upload without asking; otherwise the same
                         ' packet is resent for as long as the technician answers Yes.
@@ -773,7 +773,7 @@ retry_F:
 
                         AppendText(t(534) & " ")
 
-                        cmd = "W°"
+                        cmd = DC_CMD_PRO_DELBLACKLIST_ALL
                         dalvobex.Set_EpromAddr(0, -1)
                         If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                             DisplayDebug("Command: W (DelBlackListAll) failed.!", True)
@@ -844,7 +844,7 @@ retry_F:
                                     Next
                                 Next nBlock
 
-                                cmd = "V°"
+                                cmd = DC_CMD_PRO_SETBLACKLIST
                                 dalvobex.KeyDevice = 1
                                 ' Blacklist packets are sent numbered from 1, although they were
                                 ' read with 0-based pack numbers.
@@ -911,7 +911,7 @@ retry_V:
                 dalvobex.Set_EpromAddr(0, -1)
                 cnt = 0
                 Do
-                    If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, "K8", cnt, info) = 0) Then
+                    If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, DC_CMD_PRO_GETEVENTBLOCK, cnt, info) = 0) Then
                         txt = t(625)
 
                         If (LastDCReturnCode = -999) OrElse (MsgBox1(txt, MsgBoxStyle.Question + MsgBoxStyle.YesNo, "") <> MsgBoxResult.Yes) Then
@@ -1006,7 +1006,7 @@ retry_V:
             DoEvents()
 
             If (bSoftReset = True) Then
-                cmd = "X"
+                cmd = DC_CMD_SOFTRESET
                 dalvobex.Set_EpromAddr(0, -1)
                 If (Send_DomCom(DeviceTyp, DeviceSNr, DeviceDesc, cmd, -1, info) = 0) Then
                     DisplayDebug("Command: H8 (SetTrspMode) failed.!", True)
