@@ -11,7 +11,7 @@ Partial Friend Class onebuttongoF
 	''' </summary>
 	Private Function GO_FOR_ELSP() As Boolean
 		
-		Dim lbVACATIONtype As Byte
+		Dim lbVACyearend As Byte
 		
 		Dim lbTIMEZONE As Byte
 		
@@ -23,24 +23,24 @@ Partial Friend Class onebuttongoF
 		
 		Dim lbYEARshort As Byte
 		
-		Dim lbWORKINGWEEK As Byte
+		Dim lbVACdayend As Byte
 		
-		Dim lbHOLIDAYweek As Byte
+		Dim lbHOLday As Byte
 		
-		Dim lbHOLIDAYday As Byte
-		Dim lbHOLIDAYmonth As Byte
-		Dim lbHOLIDAYtype As Byte
+		Dim lbHOLcentury As Byte
+		Dim lbHOLmonth As Byte
+		Dim lbHOLyear As Byte
 		
-		Dim lbVACATIONdayend As Byte
+		Dim lbVACcenturyend As Byte
 		
-		Dim lbVACATIONmonthend As Byte
+		Dim lbVACmonthend As Byte
 		
 		Dim lbSECONDS As Byte
 		
 		Dim lbHOURS As Byte
 		Dim lbMINUTES As Byte
 		
-		Dim lbYEAR As Byte
+		Dim lbCENTURY As Byte
 		
 		Dim lnENDLOC As Integer
 		
@@ -53,8 +53,8 @@ Partial Friend Class onebuttongoF
 		Dim lbFIRMWARE As Byte
 		Dim lsPDA As String
 
-		Dim lbSTATUS As Byte
-		Dim lnLASTACCESS As Integer
+		Dim lbDEVTYPE As Byte
+		Dim lnDEVNUM As Integer
 		Dim lbEEPROMtype As Byte
 		Dim IDsWritten As Boolean
 		Dim lbCHANNEL As Byte
@@ -89,9 +89,9 @@ Partial Friend Class onebuttongoF
 		AppendText(AddChr34(lsPDA) & vbNewLine & vbNewLine)
 
 		lsID = New String(dllChr(0), 41)
-		Dim OBG_res As String = New String(dllChr(0), 21)
+		Dim lsINFO As String = New String(dllChr(0), 21)
 		AppendText(t(53) & ": ")
-		If ELS_DBgetELSdevice(lnENDLOC, lbSTATUS, lnLASTACCESS, lsID, OBG_res) = 1 Then
+		If ELS_DBgetELSdevice(lnENDLOC, lbDEVTYPE, lnDEVNUM, lsID, lsINFO) = 1 Then
 			AppendText(AddChr34(RTrim(Mid(lsID, 1, 40))) & vbNewLine)
 		Else
 			AppendText(AddHdLR(t(98)) & vbNewLine)
@@ -103,10 +103,10 @@ Partial Friend Class onebuttongoF
 			Dim device_id As Integer
 			' Characters 16-18 form a 24-bit big-endian device ID, and characters 19-20 a 16-bit
 			' manufacturer. For example, bytes &H12 &H34 &H56 give &H123456.
-			device_id = dllMID(OBG_res, 16) * 65536 + dllMID(OBG_res, 17) * 256 + dllMID(OBG_res, 18)
+			device_id = dllMID(lsINFO, 16) * 65536 + dllMID(lsINFO, 17) * 256 + dllMID(lsINFO, 18)
 
 
-			Dim manufacturer As Integer = dllMID(OBG_res, 19) * 256 + dllMID(OBG_res, 20)
+			Dim manufacturer As Integer = dllMID(lsINFO, 19) * 256 + dllMID(lsINFO, 20)
 
 			' True only for stored device ID &HFFFF42 together with manufacturer 65535. When True,
 			' no blacklist blocks are uploaded later, even when lbSELECT is 2.
@@ -176,9 +176,9 @@ Partial Friend Class onebuttongoF
         ' character 1. Other types take 16 characters from character 2, and the first of these is
         ' the reader count read further down.
         If CURRENT_DEVICE_TYPE <> 54 Then
-            s1 = Mid(OBG_res, 2, 16)
+            s1 = Mid(lsINFO, 2, 16)
         Else
-            s1 = Mid(OBG_res, 1, 15)
+            s1 = Mid(lsINFO, 1, 15)
         End If
 
 
@@ -216,8 +216,8 @@ Partial Friend Class onebuttongoF
             If go = 0 Then GoTo CONNECT2ERROR
 
             If PROGRAM_TIMEANDDATE = True Then
-                PDA_getSystemDateTime(lbYEAR, lbDAY, lbMONTH, lbDAYOFWEEK, lbYEARshort, lbHOURS, lbMINUTES, lbSECONDS)
-                lbERRORc = ELS_P_PDAsetDateAndTime(lbDAY, lbMONTH, lbDAYOFWEEK, lbYEARshort, lbYEAR, lbHOURS, lbMINUTES, lbSECONDS)
+                PDA_getSystemDateTime(lbCENTURY, lbDAY, lbMONTH, lbDAYOFWEEK, lbYEARshort, lbHOURS, lbMINUTES, lbSECONDS)
+                lbERRORc = ELS_P_PDAsetDateAndTime(lbDAY, lbMONTH, lbDAYOFWEEK, lbYEARshort, lbCENTURY, lbHOURS, lbMINUTES, lbSECONDS)
 
 				If lbERRORc = 1 Then
 					AppendText(t(81) & ": " & str0(lbDAY, 2, False) & "." & str0(lbMONTH, 2, False) & ".20" & str0(lbYEARshort, 2, False) & vbNewLine)
@@ -315,8 +315,8 @@ Partial Friend Class onebuttongoF
                 ' The clear runs before the slots are set. Slots the database lacks are simply not
                 ' set, and only the final write's result is checked.
                 For lbHOLIDAYwrite As Byte = 0 To 31
-                    If (ELS_DBreadHol(lbHOLIDAYwrite, lbHOLIDAYweek, lbHOLIDAYmonth, lbHOLIDAYday, lbHOLIDAYtype) = 1) Then
-                        ELS_P_setHoliday(lbHOLIDAYwrite, lbHOLIDAYweek, lbHOLIDAYmonth, lbHOLIDAYday, lbHOLIDAYtype)
+                    If (ELS_DBreadHol(lbHOLIDAYwrite, lbHOLday, lbHOLmonth, lbHOLcentury, lbHOLyear) = 1) Then
+                        ELS_P_setHoliday(lbHOLIDAYwrite, lbHOLday, lbHOLmonth, lbHOLcentury, lbHOLyear)
                     End If
                 Next
                 If CURRENT_DEVICE_TYPE = 54 Then
@@ -349,11 +349,11 @@ Partial Friend Class onebuttongoF
                 'ELS-P: clear vacations
                 ELS_P_clearVacation()
 
-                ' Covers fifteen slots, 0-14. The lbHOLIDAY variables are reused here for the
+                ' Covers fifteen slots, 0-14. The lbHOL variables are reused here for the
                 ' vacation start fields.
                 For lbVACATIONwrite As Byte = 0 To 14
-                    If (ELS_DBreadVac(lbVACATIONwrite, lbHOLIDAYweek, lbHOLIDAYmonth, lbHOLIDAYday, lbHOLIDAYtype, lbWORKINGWEEK, lbVACATIONmonthend, lbVACATIONdayend, lbVACATIONtype) = 1) Then
-                        ELS_P_setVacation(lbVACATIONwrite, lbHOLIDAYweek, lbHOLIDAYmonth, lbHOLIDAYday, lbHOLIDAYtype, lbWORKINGWEEK, lbVACATIONmonthend, lbVACATIONdayend, lbVACATIONtype)
+                    If (ELS_DBreadVac(lbVACATIONwrite, lbHOLday, lbHOLmonth, lbHOLcentury, lbHOLyear, lbVACdayend, lbVACmonthend, lbVACcenturyend, lbVACyearend) = 1) Then
+                        ELS_P_setVacation(lbVACATIONwrite, lbHOLday, lbHOLmonth, lbHOLcentury, lbHOLyear, lbVACdayend, lbVACmonthend, lbVACcenturyend, lbVACyearend)
                     End If
                 Next
 
