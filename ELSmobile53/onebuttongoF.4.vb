@@ -582,7 +582,7 @@ Partial Friend Class onebuttongoF
                                 lbMAXlength = CByte(LESEN)
                             End If
 
-                            If (ELS_P_PDAwriteSPSdata(CShort(addr), SPSfile, CByte(lbMAXlength)) <> 1) Then
+                            If (ELS_P_PDAwriteSPSdata(CShort(addr), SPSfile, lbMAXlength) <> 1) Then
                                 AppendText(t(45) & vbNewLine)
                                 GoTo CONNECT2ERROR
                             End If
@@ -637,10 +637,9 @@ Partial Friend Class onebuttongoF
             If EVTXsupported Then
 
 
-                ' evtx_mode is the call status, and the mode itself comes back in lbEVTXmode.
+                ' The call returns its status, and the mode itself comes back in lbEVTXmode.
                 ' Values other than 1 and 2 show t(191).
-                Dim evtx_mode As Byte = AM3_ReadEVTXMODE(lbEVTXmode)
-                If evtx_mode <> 1 Then
+                If AM3_ReadEVTXMODE(lbEVTXmode) <> 1 Then
                     AppendText(t(45) & vbNewLine)
                     GoTo CONNECT2ERROR
                 End If
