@@ -327,8 +327,7 @@ IDS_DONE:
                 Exit Function
             End If
 
-            thing = String.Format("OBG: wrote time and date to {0} [0047]", strProtector)
-            PDA_log(thing)
+            PDA_log(String.Format("OBG: wrote time and date to {0} [0047]", strProtector))
         End If
 
         DoEvents()
@@ -367,8 +366,7 @@ IDS_DONE:
 
             AppendText(" " & t(84) & vbNewLine)
 
-            thing = String.Format("OBG: wrote timzones to {0} [0048]", strProtector)
-            PDA_log(thing)
+            PDA_log(String.Format("OBG: wrote timzones to {0} [0048]", strProtector))
         End If
 
         DoEvents()
@@ -400,8 +398,7 @@ IDS_DONE:
                 AppendText(t(84) & vbNewLine)
             End If
 
-            thing = "OBG: wrote holidays to ELS-P/AccessManager [0049]"
-            PDA_log(thing)
+            PDA_log("OBG: wrote holidays to ELS-P/AccessManager [0049]")
         End If
 
 
@@ -430,8 +427,7 @@ IDS_DONE:
                 AppendText(" " & t(84) & vbNewLine)
             End If
 
-            thing = String.Format("OBG: wrote vacations to {0} [0050]", strProtector)
-            PDA_log(thing)
+            PDA_log(String.Format("OBG: wrote vacations to {0} [0050]", strProtector))
         End If
 
         DoEvents()
@@ -657,22 +653,19 @@ IDS_DONE:
             ' case.
             If bModeWritten And trCount > 300 Then
                 AppendText(t(100) & " " & trCount)
-                thing = "OBG: too many transponders (" & trCount & ") for this device! [0057]"
-                PDA_log(thing)
+                PDA_log("OBG: too many transponders (" & trCount & ") for this device! [0057]")
                 Exit Function
             End If
 
             If devTyp = &H40 And trCount > 1000 Then
                 AppendText(t(101) & " " & trCount)
-                thing = "OBG: too many transponders (" & trCount & ") for this device! [0057]"
-                PDA_log(thing)
+                PDA_log("OBG: too many transponders (" & trCount & ") for this device! [0057]")
                 Exit Function
             End If
 
             If trCount > 3000 Then
                 AppendText(t(99) & " " & trCount)
-                thing = "OBG: too many transponders (" & trCount & ") for this device! [0057]"
-                PDA_log(thing)
+                PDA_log("OBG: too many transponders (" & trCount & ") for this device! [0057]")
                 Exit Function
             End If
 
@@ -740,23 +733,20 @@ IDS_DONE:
                 AppendText(t(88) & "." & vbNewLine)
                 AppendText(nKeyCount & " " & t(89) & vbNewLine)
 
-                thing = String.Format("OBG: wrote transponder rights to {0} [0059]", strProtector)
-                PDA_log(thing)
+                PDA_log(String.Format("OBG: wrote transponder rights to {0} [0059]", strProtector))
 
             End If
 
             If addResult = 2 Then
                 AppendText(t(86) & vbNewLine)
-                thing = String.Format("OBG: writing transponders: denied by {0} [0060]", strProtector)
-                PDA_log(thing)
+                PDA_log(String.Format("OBG: writing transponders: denied by {0} [0060]", strProtector))
                 AppendText(t(45) & vbNewLine)
                 Exit Function
             End If
 
             If addResult = 0 Then
                 AppendText(t(87) & vbNewLine)
-                thing = String.Format("OBG: writing transponders: connection problem to {0} [0061]", strProtector)
-                PDA_log(thing)
+                PDA_log(String.Format("OBG: writing transponders: connection problem to {0} [0061]", strProtector))
                 AppendText(t(45) & vbNewLine)
                 Exit Function
             End If
@@ -781,8 +771,7 @@ IDS_DONE:
                 If aqErr = 1 Then
 
                     AppendText(vbNewLine & t(91) & " " & a & vbNewLine)
-                    thing = "OBG: error reading block " & a & " of " & strProtector & " [0162]"
-                    PDA_log(thing)
+                    PDA_log("OBG: error reading block " & a & " of " & strProtector & " [0162]")
                     AppendText(t(45) & vbNewLine)
                     ELS_DBwriteProtectorEvents(0, 0, 0, 0, 0)
                     Exit Function
@@ -802,8 +791,7 @@ IDS_DONE:
 
             AppendText(t(88) & vbNewLine)
 
-            Thing = String.Format("OBG: finished reading events of {0} [0063]", strProtector)
-            PDA_log(thing)
+            PDA_log(String.Format("OBG: finished reading events of {0} [0063]", strProtector))
 
             ' The all-zero call closes the event write after the loop ends.
             ELS_DBwriteProtectorEvents(0, 0, 0, 0, 0)
@@ -822,8 +810,7 @@ IDS_DONE:
                 aqErr = PROTECTOR_delBlackList()
                 If aqErr <> 1 Then
                     AppendText(t(45) & vbNewLine)
-                    Thing = "OBG: error deleting BlackList"
-                    PDA_log(Thing)
+                    PDA_log("OBG: error deleting BlackList")
                     ELS_DBwriteEvents(0, 0, 0, 0, 0)
                     Exit Function
                 End If
@@ -834,8 +821,7 @@ IDS_DONE:
                     For a = 0 To 99
                         If PROTECTOR_writeBlackList(a) <> 1 Then
 
-                            Thing = String.Format("OBG: error writing BL block " & a & " of {0} [0199]", strProtector)
-                            PDA_log(Thing)
+                            PDA_log(String.Format("OBG: error writing BL block " & a & " of {0} [0199]", strProtector))
                             AppendText(t(45) & vbNewLine)
                             ELS_DBwriteEvents(0, 0, 0, 0, 0)
                             Exit Function
