@@ -40,7 +40,7 @@ Partial Friend Class onebuttongoF
 
             ' vbYes programs the ELSPro data. vbCancel ends without action. Any other answer goes
             ' to the device search.
-            Select Case MsgBox1(question, vbOKCancel + vbQuestion + vbAbortRetryIgnore, "")
+            Select Case MsgBox1(question, vbYesNoCancel + vbQuestion, "")
                 Case vbYes
                     PlaySoundFile(WorkingDir & "OBGstart.wav", True, True)
                     bEr = Not Prog_ELSPro_Data()
