@@ -31,7 +31,7 @@ Public Class AES128
         Return BitConverter.ToString(buf).Replace("-", "")
     End Function
 
-    ' PLACEHOLDER: the factory keys are not in the first commit; ProKey and ELS2Key give 16 zero
+    ' PLACEHOLDER: the factory keys are not included; ProKey and ELS2Key give 16 zero
     ' bytes until the real keys are supplied.
     Public Function ProKey(ByVal b As Boolean) As String
         Return New String(Chr(0), 16)
