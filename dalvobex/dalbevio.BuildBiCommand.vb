@@ -14,9 +14,9 @@ Partial Public Class dalbevio
         Dim sTime As String
         Dim loByte As Byte
         Dim tagByte As Byte
-        Dim c15min As Byte
+        Dim monatByte As Byte
         Dim k As Integer
-        Dim Month_Nr As Byte
+        Dim hiByte As Byte
         Dim Year As Byte
         Dim idglow As Byte
         Dim idghigh As Byte
@@ -27,6 +27,7 @@ Partial Public Class dalbevio
         Dim iv As Integer
         Dim maxCnt As Integer
         Dim tagCnt As Integer
+        Dim max_Datensaetze_pro_block As Integer
         Dim id2low As Byte
         Dim id2high As Byte
         Dim sumbyte As Integer
@@ -130,11 +131,10 @@ Partial Public Class dalbevio
             Case "B"
                 ' Ausgänge setzen (AC PUR BR). 3*4(n*xbyte)
                 BI_Cmd = 9
-                ' Insert_EpromAdr2 supplies the start address. Here Month_Nr holds its high byte,
-                ' not a month.
+                ' Insert_EpromAdr2 supplies the start address. hiByte holds its high byte.
                 Insert_EpromAdr2(1, sendbuf)
                 loByte = sendbuf(1)
-                Month_Nr = sendbuf(2)
+                hiByte = sendbuf(2)
                 Insert_BufArray(1, Eprom_dLen, Eprom_dBuf, sendbuf)
                 ' CByte throws an OverflowException once Eprom_dLen exceeds 63, because 64 * 4 =
                 ' 256.
@@ -142,13 +142,13 @@ Partial Public Class dalbevio
                 n = 1
                 For idx = 1 To sendbufXLen Step 4
                     sendbufX(idx + 0) = loByte
-                    sendbufX(idx + 1) = Month_Nr
+                    sendbufX(idx + 1) = hiByte
                     sendbufX(idx + 2) = sendbuf(n)
                     sendbufX(idx + 3) = 0
                     n = n + 1
                     ' The address pair moves on by one for each record, so byte n of the data goes
                     ' to start address + n - 1.
-                    IncrLoHi(loByte, Month_Nr, 1)
+                    IncrLoHi(loByte, hiByte, 1)
                 Next idx
 
             Case "C"
@@ -156,14 +156,14 @@ Partial Public Class dalbevio
                 BI_Cmd = 8
                 Insert_EpromAdr2(1, sendbuf)
                 loByte = sendbuf(1)
-                Month_Nr = sendbuf(2)
+                hiByte = sendbuf(2)
                 sendbufXLen = Eprom_dLen * 4
                 For idx = 1 To sendbufXLen Step 4
                     sendbufX(idx + 0) = loByte
-                    sendbufX(idx + 1) = Month_Nr
+                    sendbufX(idx + 1) = hiByte
                     sendbufX(idx + 2) = &H0
                     sendbufX(idx + 3) = &H0
-                    IncrLoHi(loByte, Month_Nr, 1)
+                    IncrLoHi(loByte, hiByte, 1)
                 Next idx
 
             Case "D"
@@ -227,16 +227,16 @@ Partial Public Class dalbevio
             Case "F", "G"
                 ' write alarm-keys GLOBAL.AC und CLASSIC.AC (ID0-Enable, LE KL, SN LSB, SN MSB)="xz" 4*x
                 BI_Cmd = 9
-                ' c15min is reused as the page size: 10 keys per frame. block is 1-based, so block
-                ' 2 covers keys 11 to 20.
-                c15min = 10
+                ' max_Datensaetze_pro_block is the page size: 10 keys per frame. block is 1-based,
+                ' so block 2 covers keys 11 to 20.
+                max_Datensaetze_pro_block = 10
                 ' This is the number of keys left on this page, capped at 10. It sets the frame
                 ' length to 4 bytes per key.
-                idx = xDevKeyCntBuf(xdev) - (block - 1) * c15min
-                If idx > c15min Then idx = c15min
+                idx = xDevKeyCntBuf(xdev) - (block - 1) * max_Datensaetze_pro_block
+                If idx > max_Datensaetze_pro_block Then idx = max_Datensaetze_pro_block
                 sendbufXLen = idx * 4
                 n = 1
-                For k = (block - 1) * c15min + 1 To (block - 1) * c15min + c15min
+                For k = (block - 1) * max_Datensaetze_pro_block + 1 To (block - 1) * max_Datensaetze_pro_block + max_Datensaetze_pro_block
                     If k <= xDevKeyCntBuf(xdev) Then
                         ' The key address is tNum + 768. For example, tNum 5 gives 773 = &H0305,
                         ' so the low byte is 5 and the high byte is 3.
@@ -245,7 +245,7 @@ Partial Public Class dalbevio
                         ' tNum is 31999.
                         If varTmp > 32767 Then RaiseError(100, "DALBEVIO.Build_BI_Command() - Overflow (0x" & Hex(varTmp) & ") in command: '" & cmd & "'")
                         varTmp2 = varTmp Mod 256 : loByte = varTmp2
-                        varTmp2 = varTmp \ 256 : Month_Nr = varTmp2
+                        varTmp2 = varTmp \ 256 : hiByte = varTmp2
                         ' "G" writes every key with a zero attribute byte. "F" packs the time zone
                         ' and the key type.
                         If cmd = "G" Then
@@ -271,7 +271,7 @@ Partial Public Class dalbevio
                             End If
                         End If
                         sendbufX(n) = loByte : n = n + 1
-                        sendbufX(n) = Month_Nr : n = n + 1
+                        sendbufX(n) = hiByte : n = n + 1
                         sendbufX(n) = sumbyte : n = n + 1
                         sendbufX(n) = 0 : n = n + 1
                     Else
@@ -357,12 +357,12 @@ Partial Public Class dalbevio
                         ' These strings are parsed as hex, so "25" is written as &H25, the BCD
                         ' form of 25.
                         tagByte = Val("&H" & xFTagBuf(idx).xtag) '31Tage*3 / 1.73
-                        c15min = Val("&H" & xFTagBuf(idx).monat) '12Monate*3 / 2.73
+                        monatByte = Val("&H" & xFTagBuf(idx).monat) '12Monate*3 / 2.73
                         Year = Val("&H" & xFTagBuf(idx).jahr) '50Jahre*3 / 1.73
                     Else
                         ' Unused entries are filled with &HFF in all three bytes.
                         tagByte = &HFF
-                        c15min = &HFF
+                        monatByte = &HFF
                         Year = &HFF
                     End If
                     ' 1*365erTag
@@ -374,7 +374,7 @@ Partial Public Class dalbevio
                     ' 1*365erMonat
                     sendbufX(n) = idglow : n = n + 1
                     sendbufX(n) = idghigh : n = n + 1
-                    sendbufX(n) = c15min : n = n + 1
+                    sendbufX(n) = monatByte : n = n + 1
                     sendbufX(n) = 0 : n = n + 1
                     IncrLoHi(idglow, idghigh, 1)
                     ' 1*365erJahr
@@ -649,11 +649,11 @@ Partial Public Class dalbevio
                 For idx = 1 To tagCnt
                     If idx <= xFTagCnt Then
                         tagByte = Val("&H" & xFTagBuf(idx).xtag) '31Tage*3 / 1.73
-                        c15min = Val("&H" & xFTagBuf(idx).monat) '12Monate*3 / 2.73
+                        monatByte = Val("&H" & xFTagBuf(idx).monat) '12Monate*3 / 2.73
                         Year = Val("&H" & xFTagBuf(idx).jahr) '50Jahre*3 / 1.73
                     Else
                         tagByte = &HFF
-                        c15min = &HFF
+                        monatByte = &HFF
                         Year = &HFF
                     End If
                     ' 1*365erTag
@@ -665,7 +665,7 @@ Partial Public Class dalbevio
                     ' 1*365erMonat
                     sendbufX(n) = idglow : n = n + 1
                     sendbufX(n) = idghigh : n = n + 1
-                    sendbufX(n) = c15min : n = n + 1
+                    sendbufX(n) = monatByte : n = n + 1
                     sendbufX(n) = 0 : n = n + 1
                     IncrLoHi(idglow, idghigh, 1)
                     ' 1*365erJahr
