@@ -26,10 +26,10 @@ Partial Public Class dalbevio
         '*---------------------------------------------------------------------------------------------*
         Dim i As Integer
         Dim isacm3c As Boolean
-        Dim snr As Integer
+        Dim pruefsumme As Integer
         Dim idx As Integer
-        Dim ram_adr As Integer
         Dim vanf As Integer, vend As Integer
+        Dim cryptOfs As Integer
         Dim index As Integer
         Dim bz1 As Byte
         Dim bz2 As Byte
@@ -56,8 +56,8 @@ Partial Public Class dalbevio
                 ' the previous frame.
                 Array.Clear(sendbufX, 0, sendbufX.Length)                               ' Sendbuffer löschen
                 ' Copies L + 1 bytes, from index 0 through L, unencrypted into sendbufX.
-                For ram_adr = 0 To sendbuf(0)                                           ' Paket für Datenblock senden
-                    sendbufX(ram_adr) = sendbuf(ram_adr)                                '
+                For i = 0 To sendbuf(0)                                                 ' Paket für Datenblock senden
+                    sendbufX(i) = sendbuf(i)                                            '
                 Next
                 ' Leaves before the checksum, CR, IR header and Crypto steps, so this is the only
                 ' command whose bytes are sent exactly as given.
@@ -1488,7 +1488,7 @@ Partial Public Class dalbevio
             ' data. A 10-byte frame becomes 15, with the checksum at 14.
             sendbuf(0) = sendbuf(0) + 5
             ' The start offset handed to Crypto moves by the same five bytes, from 6 to 11.
-            vanf = 11
+            cryptOfs = 11
         Else
             If IsHandheld Then
                 ' On the direct path, Chr(211) for a handheld also switches to the handheld key,
@@ -1496,21 +1496,21 @@ Partial Public Class dalbevio
                 If cmd = Chr(211) Then Crypto_Handheld = True
             End If
             ' Without the inserted header, the start offset handed to Crypto is 6.
-            vanf = 6
+            cryptOfs = 6
         End If
         '*-------------------------------------------------------------------------------*
         '*	Checksumme schreiben und zur Übertragung codieren				            *
         '*-------------------------------------------------------------------------------*
-        snr = 0
+        pruefsumme = 0
         ' Sums from the receiver type at byte 2 up to the last data byte at L-2. The length byte
         ' and the function code at byte 1 are not part of the sum. For a 10-byte frame this covers
         ' bytes 2 to 8; after the IR shift it covers bytes 2 to 13 of a 15-byte frame.
         For i = 2 To sendbuf(0) - 2
-            snr = snr + sendbuf(i)
+            pruefsumme = pruefsumme + sendbuf(i)
         Next
         ' Only the low eight bits are stored, so a sum of 700 writes 188. The Integer sum stays
         ' far from overflow, since even 255 bytes of 255 add up to only 65025.
-        sendbuf(sendbuf(0) - 1) = CByte(snr And 255)
+        sendbuf(sendbuf(0) - 1) = CByte(pruefsumme And 255)
         ' The CR at index L ends the frame, so the buffer holds L + 1 bytes counted from index 0.
         ' The checksum written just above must sit directly before it.
         sendbuf(sendbuf(0)) = &HD                                                       ' CR schreiben
@@ -1519,9 +1519,9 @@ Partial Public Class dalbevio
         ' Every other path only ever sets it True, so the value it had on entry carries through
         ' for commands that leave it alone.
         If Crypto_Handheld Then
-            Crypto(HandheldTyp, HandheldSNr, sendbuf, sendbufX, vanf)                    ' sende(2:Relais)Puffer codieren
+            Crypto(HandheldTyp, HandheldSNr, sendbuf, sendbufX, cryptOfs)                ' sende(2:Relais)Puffer codieren
         Else
-            Crypto(DeviceTyp, DeviceSNr, sendbuf, sendbufX, vanf)
+            Crypto(DeviceTyp, DeviceSNr, sendbuf, sendbufX, cryptOfs)
         End If
 
     End Sub
