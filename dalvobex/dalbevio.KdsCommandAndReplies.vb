@@ -290,13 +290,13 @@ Partial Public Class dalbevio
 	Private Function Build_DateTime(ByRef Buffer() As Byte) As String
 		
 		Dim cent, e_z As Boolean
-		Dim ix, iy, iz, ss, mm, hh, dy, mt, yr As String
+		Dim ix, iy, iz, mn, sc, hh, dy, mt, yr As String
 		Dim x As Integer
 		Dim weekday As String
 		
-		yr = str0(Buffer(11), 2)
+		dy = str0(Buffer(11), 2)
 		mt = str0(Buffer(12), 2)
-		dy = str0(Buffer(13), 2) & str0(Buffer(14), 2)
+		yr = str0(Buffer(13), 2) & str0(Buffer(14), 2)
 		Select Case Buffer(15)
 			Case 0, 1, 2, 3, 4, 5, 6
 				weekday = CStr(Buffer(15))
@@ -304,25 +304,25 @@ Partial Public Class dalbevio
 				weekday = "-"
 		End Select
 		hh = str0(Buffer(16), 2)
-		ss = str0(Buffer(17), 2)
-		mm = str0(Buffer(18), 2)
+		mn = str0(Buffer(17), 2)
+		sc = str0(Buffer(18), 2)
 		
-		Build_DateTime = weekday & " " & yr & "." & mt & "." & dy & " " & hh & ":" & ss & ":" & mm
+		Build_DateTime = weekday & " " & dy & "." & mt & "." & yr & " " & hh & ":" & mn & ":" & sc
 		
 		If IsOemDevice = True Or IsAcmDevice = True Or IsProDevice = True Then
 			Build_DateTime = Build_DateTime & " 00.00.0000 00.00.0000"
 			Exit Function
 		End If
 		
-		yr = strS(Buffer(19), 2)
+		dy = strS(Buffer(19), 2)
 		mt = str0(Buffer(20), 2)
-		dy = str0(Buffer(21), 2) & str0(Buffer(22), 2)
-		Build_DateTime = Build_DateTime & " " & yr & "." & mt & "." & dy
+		yr = str0(Buffer(21), 2) & str0(Buffer(22), 2)
+		Build_DateTime = Build_DateTime & " " & dy & "." & mt & "." & yr
 		
-		yr = strS(Buffer(23), 2)
+		dy = strS(Buffer(23), 2)
 		mt = str0(Buffer(24), 2)
-		dy = str0(Buffer(25), 2) & str0(Buffer(26), 2)
-		Build_DateTime = Build_DateTime & " " & yr & "." & mt & "." & dy
+		yr = str0(Buffer(25), 2) & str0(Buffer(26), 2)
+		Build_DateTime = Build_DateTime & " " & dy & "." & mt & "." & yr
 		
 	End Function
 	
@@ -399,7 +399,7 @@ Partial Public Class dalbevio
 		
 		Dim audio, m1, m2, n1, n2 As Integer
 		
-		Dim x1, y1, x2, y2, x3, y3, audioStr As String
+		Dim x1, y1, x2, y2, x3, y3, dayStr As String
 		Dim yy, mm, dd As String
 		
 		If Len(v) <> 6 Then Build_Version_BUT = "" : Exit Function
@@ -417,12 +417,12 @@ Partial Public Class dalbevio
         mm = str0(n1, 2)
         dd = str0(n2, 2)
 
-        audioStr = hexS(CInt(Asc(Mid(v, 4, 1))), 2)
+        dayStr = hexS(CInt(Asc(Mid(v, 4, 1))), 2)
         x2 = hexS(Asc(Mid(v, 5, 1)), 2)
 
         yy = hex0(Asc(Mid(v, 6, 1)), 2)
 		
-		Build_Version_BUT = "V" & x1 & "." & y1 & " - " & audioStr & "." & dd & "." & mm
+		Build_Version_BUT = "V" & x1 & "." & y1 & " - " & dayStr & "." & dd & "." & mm
 		
 	End Function
 	
@@ -430,10 +430,10 @@ Partial Public Class dalbevio
 		
 		Dim audio, m1, m2, n1, n2 As Integer
 		
-		Dim x1, y1, x2, x3, y3, audioStr As String
+		Dim x1, y1, x2, x3, y3, dayStr As String
 		Dim xx, yy, mm, dd As String
 		
-		audioStr = hexS(Buffer(11), 2)
+		dayStr = hexS(Buffer(11), 2)
 		
 		xx = hex0(Buffer(12), 2)
 		yy = hex0(Buffer(13), 2)
@@ -441,7 +441,7 @@ Partial Public Class dalbevio
 		x1 = Hex(Buffer(14) \ 16) 'version
 		y1 = Hex(Buffer(14) And &HFS) 'release
 		
-		Build_Version = "V" & x1 & "." & y1 & " - " & audioStr & "." & xx & "." & yy
+		Build_Version = "V" & x1 & "." & y1 & " - " & dayStr & "." & xx & "." & yy
 		
 	End Function
 	
