@@ -51,11 +51,11 @@ Partial Public Class dalbevio
 
     End Sub
 
-    Private Sub Insert_DeviceString(xxx As String, idx As Integer, ByRef Buffer() As Byte)
+    Private Sub Insert_DeviceString(sText As String, idx As Integer, ByRef Buffer() As Byte)
         Dim i As Integer
 
-        For i = 1 To Len(xxx)
-            Buffer(idx) = CByte(Asc(Mid(xxx, i, 1)))
+        For i = 1 To Len(sText)
+            Buffer(idx) = CByte(Asc(Mid(sText, i, 1)))
             idx = idx + 1
         Next i
     End Sub
@@ -331,7 +331,7 @@ eh:
         Dim iwork As Integer, rc As Integer, rcx As Integer, lNr As Integer
         Dim needInit As Boolean, doConnect As Boolean, doDisconnect As Boolean
         Dim ats As String
-        Dim oldComm As String
+        Dim newComm As String
 
         IsOemDevice = False
         IsButReader = False
@@ -492,28 +492,28 @@ SEND_CONTINUE:
 
         Else
             If (IsOemDevice) Then
-                oldComm = OEM_ComSettings
+                newComm = OEM_ComSettings
                 ' The port is reprogrammed only when the family needs different settings from the
                 ' current ones.
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsButDevice) Then
-                oldComm = BUT_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = BUT_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsKdsDevice) Then
-                oldComm = KDS_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = KDS_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsPtgDevice) Then
-                oldComm = PTG_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = PTG_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsAcmDevice) Then
-                oldComm = ACM_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = ACM_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsThekla) Then
-                oldComm = THK_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = THK_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             ElseIf (IsProDevice) Then
-                oldComm = PRO_ComSettings
-                If (Comm_Settings <> oldComm) Then Comm_Settings = oldComm
+                newComm = PRO_ComSettings
+                If (Comm_Settings <> newComm) Then Comm_Settings = newComm
             Else
                 If (Comm_Settings <> "9600,e,8,1") Then Comm_Settings = "9600,e,8,1"
             End If
