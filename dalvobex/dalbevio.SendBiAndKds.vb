@@ -33,30 +33,30 @@ Partial Public Class dalbevio
         Dim crcsum As Integer
         Dim rexdata As String
         Dim lenrexdata As Integer
-        Dim crcerror As Boolean
-        Dim sende_laenge As Boolean
+        Dim timeouterror As Boolean
+        Dim isReadEvent As Boolean
         Dim waitforbytes As Integer
 
-        Dim rexlen As Boolean
+        Dim rexok As Boolean
 
-        Dim returnstring As String
+        Dim sendstring As String
 
         Dim message As String
-        Dim challenge As String
+        Dim cryptdata As String
 
         Dim status As Boolean
 
 
-        returnstring = ""
+        sendstring = ""
         rexdata = ""
         retcode = 0
         xdata = ""
 
         ' Command byte &HA expects a 12-byte reply and all others expect 6. Case 10 below reads
         ' bytes 4 to 11 of that reply.
-        sende_laenge = sendbuf(1) = &HA
+        isReadEvent = sendbuf(1) = &HA
 
-        If sende_laenge = True Then
+        If isReadEvent = True Then
             waitforbytes = 12
         Else : waitforbytes = 6
         End If
@@ -70,7 +70,7 @@ Partial Public Class dalbevio
             Else : sendbuf(k) = crcsum
             End If
 
-            returnstring = returnstring & Chr(sendbuf(k))
+            sendstring = sendstring & Chr(sendbuf(k))
 
         Next k
 
@@ -79,25 +79,25 @@ Partial Public Class dalbevio
         ' A positive TheklaAESIndex routes the frame through THK_Encode_1_15 and decodes the
         ' replies.
         If TheklaAESIndex > 0 Then
-            returnstring = THK_Encode_1_15(returnstring)
+            sendstring = THK_Encode_1_15(sendstring)
 
-            Comm_Output = returnstring
+            Comm_Output = sendstring
 
             xTimer(xwait, 1)
 
-            crcerror = True
+            timeouterror = True
 
             Application.DoEvents()
 
-            challenge = ""
+            cryptdata = ""
             rexdata = ""
 
             While (1)
 
-                k = Get_CommData(challenge)
+                k = Get_CommData(cryptdata)
 
                 If k < 0 Then
-                    retinfo = challenge
+                    retinfo = cryptdata
                     retcode = k
                     Exit Function
 
@@ -106,21 +106,21 @@ Partial Public Class dalbevio
                     ' Overlong input, or an empty decode below, leaves a three-character marker
                     ' such as "LEN". The marker fails the length test later and comes back as
                     ' ERR_WRONG_CRC, with the marker in hex in retinfo.
-                    i = Len(challenge)
+                    i = Len(cryptdata)
 
                     If i > 240 Then
                         rexdata = "LEN"
                         lenrexdata = Len(rexdata)
-                        crcerror = False
+                        timeouterror = False
                         Exit While
 
                     ElseIf i Mod 16 = 0 And 1 = 1 Then
-                        message = THK_Decode_1_15(challenge, status)
+                        message = THK_Decode_1_15(cryptdata, status)
 
                         If message = "" Then
                             rexdata = "AES"
                             lenrexdata = Len(rexdata)
-                            crcerror = False
+                            timeouterror = False
                             Exit While
 
                         Else
@@ -129,7 +129,7 @@ Partial Public Class dalbevio
 
                             lenrexdata = Len(rexdata)
 
-                            challenge = ""
+                            cryptdata = ""
 
                             ' The reply is complete only when the decoder reports status True and
                             ' the decoded text has reached the expected length.
@@ -137,7 +137,7 @@ Partial Public Class dalbevio
 
                                 If lenrexdata >= waitforbytes Then
 
-                                    crcerror = False
+                                    timeouterror = False
 
                                     Exit While
                                 End If
@@ -165,16 +165,16 @@ Partial Public Class dalbevio
             ' These events fire only on the unencrypted path and never for encrypted exchanges.
             If _ProgReaderActive Then
 
-                RaiseEvent BI_BeforeSendData(returnstring)
+                RaiseEvent BI_BeforeSendData(sendstring)
 
             End If
 
-            Comm_Output = returnstring
+            Comm_Output = sendstring
 
             Application.DoEvents()
             xTimer(xwait, 1)
 
-            crcerror = True
+            timeouterror = True
 
             rexdata = ""
 
@@ -192,7 +192,7 @@ Partial Public Class dalbevio
                     lenrexdata = Len(rexdata)
 
                     If lenrexdata >= waitforbytes Then
-                        crcerror = False
+                        timeouterror = False
                         Exit While
                     End If
                     xTimer(xwait, 1)
@@ -215,7 +215,7 @@ Partial Public Class dalbevio
 
         End If
 
-        If crcerror = True Then
+        If timeouterror = True Then
 
             ' A 6-byte reply to a 12-byte command that starts with &H85 maps to ERR_PC_ERROR
             ' instead of a length error.
@@ -243,14 +243,14 @@ Partial Public Class dalbevio
 
             ' A reply is accepted only at the exact expected length with byte 1 echoing the
             ' command byte. Otherwise byte 1 is read as a device error code.
-            rexlen = lenrexdata = waitforbytes
+            rexok = lenrexdata = waitforbytes
 
-            If rexlen = True Then
-                rexlen = recvbuf(1) = sendbuf(1)
+            If rexok = True Then
+                rexok = recvbuf(1) = sendbuf(1)
 
             End If
 
-            If rexlen = False Then
+            If rexok = False Then
 
                 ' &H81, &H84 and unlisted codes set no retcode here and end as ERR_WRONG_CRC
                 ' below.
@@ -284,7 +284,7 @@ Partial Public Class dalbevio
 
             End If
 
-            If rexlen = True Then
+            If rexok = True Then
                 If cmd1 = "9" Then                                  'BSL_CMD_READ_VERSION
                 Else
                     Select Case sendbuf(1)
@@ -293,9 +293,9 @@ Partial Public Class dalbevio
 
                         Case &H55 'BI_CMD_TEST_MODE
 
-                            rexlen = recvbuf(2) = BI_CMD_TESTMODE_RDR_ON
+                            rexok = recvbuf(2) = BI_CMD_TESTMODE_RDR_ON
 
-                            If rexlen = False Then
+                            If rexok = False Then
                                 retcode = ERR_WRONG_DATA
                                 Exit Function
                             End If
@@ -312,18 +312,18 @@ Partial Public Class dalbevio
 
                             ' When sendbuf(2) is 0 the expected value is -1, which no byte
                             ' matches, so the reply is always rejected.
-                            rexlen = recvbuf(2) = sendbuf(2) - 1
+                            rexok = recvbuf(2) = sendbuf(2) - 1
 
-                            If rexlen = False Then
+                            If rexok = False Then
                                 retcode = ERR_WRONG_DATA
                                 Exit Function
                             End If
 
                         Case &H50
 
-                            rexlen = recvbuf(2) = sendbuf(2)
+                            rexok = recvbuf(2) = sendbuf(2)
 
-                            If rexlen = False Then
+                            If rexok = False Then
                                 retcode = ERR_WRONG_DATA
                                 Exit Function
                             End If
@@ -335,8 +335,8 @@ Partial Public Class dalbevio
                         Case Else
 
                             ' Commands not listed above must echo bytes 2 and 3.
-                            rexlen = recvbuf(2) = sendbuf(2)
-                            If rexlen = True Then rexlen = recvbuf(3) = sendbuf(3)
+                            rexok = recvbuf(2) = sendbuf(2)
+                            If rexok = True Then rexok = recvbuf(3) = sendbuf(3)
 
                     End Select
 
@@ -344,7 +344,7 @@ Partial Public Class dalbevio
 
             End If
 
-            If rexlen = True Then
+            If rexok = True Then
 
                 ' This uses the same XOR scheme as the request. For a 6-byte reply, byte 6 must
                 ' equal bytes 1 to 5 XORed together.
@@ -354,13 +354,13 @@ Partial Public Class dalbevio
                     crcsum = crcsum Xor recvbuf(k)
                 Next k
 
-                rexlen = recvbuf(lenrexdata) = crcsum
+                rexok = recvbuf(lenrexdata) = crcsum
 
             End If
 
             ' Length, echo and checksum failures all report ERR_WRONG_CRC, with the reply
             ' (possibly truncated) in hex.
-            If rexlen = False Then
+            If rexok = False Then
 
                 rexdata = ""
 
@@ -457,8 +457,8 @@ Partial Public Class dalbevio
 
                             ' Byte 2 must echo the selector sent. Selector 1 returns three bytes,
                             ' selector 2 returns two, and any other selector gives ERR_WRONG_DATA.
-                            rexlen = recvbuf(2) = sendbuf(2)
-                            If rexlen = True Then
+                            rexok = recvbuf(2) = sendbuf(2)
+                            If rexok = True Then
                                 If recvbuf(2) = 1 Then
 
                                     xdata = Chr(recvbuf(3)) & Chr(recvbuf(4)) & Chr(recvbuf(5))
@@ -481,9 +481,9 @@ Partial Public Class dalbevio
 
                         Case BI_CMD_READ_OBJECT_ID
 
-                            rexlen = recvbuf(2) = sendbuf(2) - 1
+                            rexok = recvbuf(2) = sendbuf(2) - 1
 
-                            If rexlen = True Then
+                            If rexok = True Then
 
                                 ' An all-&HFF object ID still succeeds, with empty xdata.
                                 If recvbuf(3) = &HFF And recvbuf(4) = &HFF And recvbuf(5) = &HFF Then
@@ -503,8 +503,8 @@ Partial Public Class dalbevio
 
                         Case BI_CMD_READ_IDG_ID
 
-                            rexlen = recvbuf(2) = sendbuf(2) - 1
-                            If rexlen = True Then
+                            rexok = recvbuf(2) = sendbuf(2) - 1
+                            If rexok = True Then
                                 xdata = Chr(recvbuf(3)) & Chr(recvbuf(4))
                             Else
                                 retcode = ERR_WRONG_DATA
@@ -541,12 +541,12 @@ Partial Public Class dalbevio
         Dim crcsum As Integer
         Dim rexdata As String
         Dim lenrexdata As Integer
-        Dim errorflag As Boolean
-        Dim crcerror As Boolean
+        Dim replyok As Boolean
+        Dim timeouterror As Boolean
 
-        Dim returnstring As String
+        Dim sendstring As String
 
-        returnstring = ""
+        sendstring = ""
         rexdata = ""
         retcode = 0
         xdata = ""
@@ -556,16 +556,16 @@ Partial Public Class dalbevio
 
         ' No checksum is added here; the frame is sent exactly as Build_KDS_Command left it.
         For k = 1 To sendbuf(0)
-            returnstring = returnstring & Chr(sendbuf(k))
+            sendstring = sendstring & Chr(sendbuf(k))
         Next k
 
-        Comm_Output = returnstring
+        Comm_Output = sendstring
 
         Application.DoEvents()
 
         xTimer(xwait, 1)
 
-        crcerror = True
+        timeouterror = True
 
         rexdata = ""
 
@@ -585,7 +585,7 @@ Partial Public Class dalbevio
                 ' Reading stops once more than 10 characters have arrived, but only exactly 11
                 ' pass the checks below.
                 If lenrexdata > 10 Then
-                    crcerror = False
+                    timeouterror = False
                     Exit While
 
                 End If
@@ -601,7 +601,7 @@ Partial Public Class dalbevio
 
         End While
 
-        If crcerror = True Then
+        If timeouterror = True Then
 
             retinfo = HexAsciiStr(rexdata)
             retcode = ERR_WRONG_LENGTH
@@ -618,22 +618,22 @@ Partial Public Class dalbevio
             recvbuf(k) = Asc(Mid(rexdata, k, 1))
         Next k
 
-        errorflag = lenrexdata = 11
+        replyok = lenrexdata = 11
 
         ' The reply must start with "m" and echo request bytes 2 to 6.
-        If errorflag = True Then errorflag = recvbuf(1) = Asc("m")
+        If replyok = True Then replyok = recvbuf(1) = Asc("m")
 
-        If errorflag = True Then errorflag = recvbuf(2) = sendbuf(2)
+        If replyok = True Then replyok = recvbuf(2) = sendbuf(2)
 
-        If errorflag = True Then errorflag = recvbuf(3) = sendbuf(3)
+        If replyok = True Then replyok = recvbuf(3) = sendbuf(3)
 
-        If errorflag = True Then errorflag = recvbuf(4) = sendbuf(4)
+        If replyok = True Then replyok = recvbuf(4) = sendbuf(4)
 
-        If errorflag = True Then errorflag = recvbuf(5) = sendbuf(5)
+        If replyok = True Then replyok = recvbuf(5) = sendbuf(5)
 
-        If errorflag = True Then errorflag = recvbuf(6) = sendbuf(6)
+        If replyok = True Then replyok = recvbuf(6) = sendbuf(6)
 
-        If errorflag = True Then
+        If replyok = True Then
             ' This checksum is an additive sum mod 256 of bytes 2 to 9, held in byte 10. Example:
             ' a sum of &H1A3 gives &HA3.
             crcsum = 0
@@ -642,13 +642,13 @@ Partial Public Class dalbevio
             Next k
             crcsum = crcsum And &HFF
 
-            errorflag = recvbuf(lenrexdata - 1) = crcsum
+            replyok = recvbuf(lenrexdata - 1) = crcsum
         End If
 
         ' The last reply byte must match sendbuf(11), so the request needs at least 11 bytes.
-        If errorflag = True Then errorflag = recvbuf(lenrexdata) = sendbuf(11)
+        If replyok = True Then replyok = recvbuf(lenrexdata) = sendbuf(11)
 
-        If errorflag = False Then
+        If replyok = False Then
 
             rexdata = ""
 
@@ -737,7 +737,7 @@ Partial Public Class dalbevio
 
         Dim k, anzb As Integer
         Dim st As String
-        Dim retval As Boolean
+        Dim wronglength As Boolean
 
         anzb = 1
 
@@ -750,8 +750,8 @@ Partial Public Class dalbevio
         ' This timer is never restarted, so 400 bounds the whole wait.
         xTimer(400, 1)
 
-        ' retval True means no one-character reply has been seen yet.
-        retval = True
+        ' wronglength True means no one-character reply has been seen yet.
+        wronglength = True
 
         st = ""
         While xTimer(0, 2) = False
@@ -765,16 +765,16 @@ Partial Public Class dalbevio
 
             ElseIf k > 0 Then
 
-                retval = Len(st) <> anzb
+                wronglength = Len(st) <> anzb
 
-                If retval = False Then Exit While
+                If wronglength = False Then Exit While
             Else
                 Application.DoEvents()
             End If
 
         End While
 
-        If retval = True Then
+        If wronglength = True Then
             retinfo = HexAsciiStr(st)
             retcode = ERR_WRONG_LENGTH
             Send_ShortAck1_Request = False
