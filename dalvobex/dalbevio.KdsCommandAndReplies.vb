@@ -417,7 +417,7 @@ Partial Public Class dalbevio
         mm = str0(n1, 2)
         dd = str0(n2, 2)
 
-        dayStr = hexS(CInt(Asc(Mid(v, 4, 1))), 2)
+        dayStr = hexS(Asc(Mid(v, 4, 1)), 2)
         x2 = hexS(Asc(Mid(v, 5, 1)), 2)
 
         yy = hex0(Asc(Mid(v, 6, 1)), 2)

@@ -12,12 +12,9 @@ Partial Public Class dalbevio
 
     ' CF_Funcs
     Private Sub Insert_PTG_LesNr(DeviceSNr As Integer, idx As Integer, ByRef Buffer() As Byte)
-        Dim lesNr As Integer
-
         ' Only the low byte is sent, so 1234 gives 210. Mod keeps the sign, and a negative number
         ' yields a value CByte cannot hold.
-        lesNr = DeviceSNr Mod 256
-        Buffer(idx) = CByte(lesNr)
+        Buffer(idx) = CByte(DeviceSNr Mod 256)
     End Sub
 
     Private Sub Insert_PTG_CustomNr(DeviceSNr As Integer, idx As Integer, ByRef Buffer() As Byte)
@@ -158,7 +155,6 @@ Partial Public Class dalbevio
     Private Function Modem_Send(send As String, recv As String, xwait As Integer, ByRef retinfo As String) As Boolean
         Dim sLen As Integer, data As String, chkstr As String, chklen As Integer
         Dim ok As Boolean
-        Dim ie As Integer, em As String
 
         retinfo = ""
         If (CancelRequest) Then Exit Function
@@ -249,9 +245,7 @@ Partial Public Class dalbevio
         Exit Function
 
 eh:
-        ie = Err.Number
-        em = Err.Description
-        retinfo = ie & ": " & em
+        retinfo = Err.Number & ": " & Err.Description
         Modem_Send = False
         Exit Function
     End Function
@@ -330,7 +324,6 @@ eh:
     Public Function Send_Command(DeviceTyp As Byte, DeviceSNr As Integer, cmd1 As String, xblock As Integer, timeout1 As Integer, timeout2 As Integer, waitdata As Integer, ShortAck As Boolean, IncludeDataRequest As Boolean, IsHandheld As Boolean, SendViaTCP As Boolean, UseIRDongle As Boolean, ByRef retinfo As String) As Integer
         Dim iwork As Integer, rc As Integer, rcx As Integer, lNr As Integer
         Dim needInit As Boolean, doConnect As Boolean, doDisconnect As Boolean
-        Dim ats As String
         Dim newComm As String
 
         IsOemDevice = False
@@ -419,13 +412,12 @@ SEND_CONTINUE:
             End If
         End If
 
-        ats = cmd1
         ' "&" and "%" are modem dial and hang-up commands. IsModem is cleared first and set again
         ' only by a successful connect.
-        If (ats = "&") Then
+        If (cmd1 = "&") Then
             doConnect = True
             IsModem = False
-        ElseIf (ats = "%") Then
+        ElseIf (cmd1 = "%") Then
             doDisconnect = True
             IsModem = False
         End If

@@ -121,14 +121,12 @@ Partial Public Class dalbevio
     End Property
 
     Private Function StringC(ByVal c As Char, ByVal count As Integer) As String
-        Dim t As String = New String(c, count)
-        Return t
+        Return New String(c, count)
     End Function
 
     Private Function StringS(ByVal s As String, ByVal count As Integer) As String
         ' Only the first character of s is repeated.
-        Dim t As String = New String(CChar(s), count)
-        Return t
+        Return New String(CChar(s), count)
     End Function
 
     Private Property Comm_Settings() As String
@@ -489,7 +487,6 @@ Partial Public Class dalbevio
 
     Public Sub THK_SetAESKeyBuf32(ByVal AESKey32 As String, Optional ByVal DecryptWithELS2Key As Boolean = False)
         Dim AESKey16 As VB6.FixedLengthString
-        Dim b As Byte
         Dim keyBuf(15) As Byte
         AESKey16 = New VB6.FixedLengthString(16)
         Dim i, k As Integer
@@ -497,8 +494,7 @@ Partial Public Class dalbevio
             k = 0
             ' AESKey32 is read as 32 hex digits, two per byte, giving 16 bytes; "0A" becomes 10.
             For i = 1 To 32 Step 2
-                b = CByte(Val("&H" & Mid(AESKey32, i, 2)))
-                keyBuf(k) = b
+                keyBuf(k) = CByte(Val("&H" & Mid(AESKey32, i, 2)))
                 k = k + 1
             Next i
             ' The stored key is built from keyBuf after this call, so the result depends on what
@@ -517,8 +513,7 @@ Partial Public Class dalbevio
         Else
             k = 1
             For i = 1 To 32 Step 2
-                b = CByte(Val("&H" & Mid(AESKey32, i, 2)))
-                Mid(AESKey16.Value, k, 1) = Chr(b)
+                Mid(AESKey16.Value, k, 1) = Chr(CByte(Val("&H" & Mid(AESKey32, i, 2))))
                 k = k + 1
             Next i
             TheklaAESKey16Buf(TheklaAESIndex) = AESKey16.Value
