@@ -83,7 +83,7 @@ Partial Public Class dalbevio
 
             Comm_Output = sendstring
 
-            xTimer(xwait, 1)
+            xTimer(xwait, TIMER_START)
 
             timeouterror = True
 
@@ -149,14 +149,14 @@ Partial Public Class dalbevio
 
                     ' Each received chunk restarts the timer, so xwait limits the silence between
                     ' chunks rather than the whole exchange.
-                    xTimer(xwait, 1)
+                    xTimer(xwait, TIMER_START)
 
                 Else
                     Application.DoEvents()
 
                 End If
 
-                If xTimer(0, 2) Then Exit While
+                If xTimer(0, TIMER_DONE) Then Exit While
 
             End While
 
@@ -172,7 +172,7 @@ Partial Public Class dalbevio
             Comm_Output = sendstring
 
             Application.DoEvents()
-            xTimer(xwait, 1)
+            xTimer(xwait, TIMER_START)
 
             timeouterror = True
 
@@ -195,14 +195,14 @@ Partial Public Class dalbevio
                         timeouterror = False
                         Exit While
                     End If
-                    xTimer(xwait, 1)
+                    xTimer(xwait, TIMER_START)
 
                 Else
                     Application.DoEvents()
 
                 End If
 
-                If xTimer(0, 2) Then Exit While
+                If xTimer(0, TIMER_DONE) Then Exit While
 
             End While
 
@@ -393,7 +393,7 @@ Partial Public Class dalbevio
 
                             ' Command 24 returns no data and blocks, pumping messages, until the
                             ' last armed timer runs out.
-                            While xTimer(0, 2) = False
+                            While xTimer(0, TIMER_DONE) = False
                                 DoWait(100)
                                 Application.DoEvents()
                             End While
@@ -563,7 +563,7 @@ Partial Public Class dalbevio
 
         Application.DoEvents()
 
-        xTimer(xwait, 1)
+        xTimer(xwait, TIMER_START)
 
         timeouterror = True
 
@@ -590,14 +590,14 @@ Partial Public Class dalbevio
 
                 End If
 
-                xTimer(xwait, 1)
+                xTimer(xwait, TIMER_START)
             Else
                 Application.DoEvents()
 
             End If
 
 
-            If xTimer(0, 2) Then Exit While
+            If xTimer(0, TIMER_DONE) Then Exit While
 
         End While
 
@@ -748,13 +748,13 @@ Partial Public Class dalbevio
         Application.DoEvents()
 
         ' This timer is never restarted, so 400 bounds the whole wait.
-        xTimer(400, 1)
+        xTimer(400, TIMER_START)
 
         ' wronglength True means no one-character reply has been seen yet.
         wronglength = True
 
         st = ""
-        While xTimer(0, 2) = False
+        While xTimer(0, TIMER_DONE) = False
 
             k = Get_CommData(st)
 

@@ -84,17 +84,17 @@ Partial Public Class dalbevio
     End Function
 
     Private Sub pause(msec As Integer)
-        pTimer(msec, 1)
+        pTimer(msec, TIMER_START)
         ' DoEvents keeps the message loop running while waiting. Unlike WaitCancel, this wait
         ' ignores CancelRequest.
-        Do Until pTimer(0, 2)
+        Do Until pTimer(0, TIMER_DONE)
             Application.DoEvents()
         Loop
     End Sub
 
     Public Sub WaitCancel(msec As Integer)
-        wTimer(msec, 1)
-        Do Until wTimer(0, 2)
+        wTimer(msec, TIMER_START)
+        Do Until wTimer(0, TIMER_DONE)
             If (CancelRequest) Then Exit Sub
             Application.DoEvents()
         Loop
@@ -183,7 +183,7 @@ Partial Public Class dalbevio
         chklen = Len(recv & vbCrLf)
 
         Do
-            xTimer(xwait, 1)
+            xTimer(xwait, TIMER_START)
             ok = True
 
             Application.DoEvents()
@@ -202,12 +202,12 @@ Partial Public Class dalbevio
                         ok = False
                         Exit Do
                     End If
-                    xTimer(400, 1)
+                    xTimer(400, TIMER_START)
                 Else
                     Application.DoEvents()
                 End If
 
-                If xTimer(0, 2) Then Exit Do
+                If xTimer(0, TIMER_DONE) Then Exit Do
                 If CancelRequest Then
                     Comm_Output = vbCrLf
                     retinfo = ""
