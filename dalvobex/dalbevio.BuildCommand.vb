@@ -675,7 +675,7 @@ Partial Public Class dalbevio
                 '-----------------------------------------------------------------------------------------------
                 Select Case DeviceTyp
                     '---Sender und Portiergerät
-                    Case 52, 54, 60, 62, 63
+                    Case TYP_STG_ACM2, TYP_STG_ACM3, TYP_PTG_ACM3C, TYP_ACM3_TERMINAL, 63
                         '---Block lesen
                         sendbuf(0) = 10 + Eprom_dLen                                    ' Eprom_dLen hier nur für BATRON/LOXAE
                         ' Device types 52, 54, 60, 62 and 63 get the caller's Eprom data, with L =

@@ -307,7 +307,7 @@ eh:
         For i = 1 To 3
             If (Modem_Send("+++", "OK", 4000, msg1)) Then
                 For j = 1 To 3
-                    If (Modem_Send("ATH", "OK", 4000, msg2)) Then
+                    If (Modem_Send("ATH", "OK", WAIT_HANGUP, msg2)) Then
                         retinfo = msg2
                         Modem_Disconnect = 0
                         Exit Function
@@ -363,7 +363,7 @@ eh:
         If (DeviceTyp = TYP_BUTLER_READER) Then
             ' The reader is handled as Butler type 22 from here on. DeviceTyp is ByVal, so the
             ' caller's value is unchanged.
-            DeviceTyp = 22
+            DeviceTyp = TYP_STG_BUT
             IsButReader = True
             IsButDevice = True
             GoTo SEND_CONTINUE
@@ -371,24 +371,24 @@ eh:
 
         ' Any type 64..79 counts as a Pro device before the Select below, which is skipped by the
         ' GoTo.
-        If (DeviceTyp >= 64 And DeviceTyp <= TYP_PRO_F) Then
+        If (DeviceTyp >= TYP_PRO_0 And DeviceTyp <= TYP_PRO_F) Then
             IsProDevice = True
             GoTo SEND_CONTINUE
         End If
 
         Select Case (DeviceTyp)
-            Case 21 : IsOemDevice = True
-            Case 22 : IsButDevice = True
-            Case 23 : IsKdsDevice = True
-            Case 24 : IsPtgDevice = True
-            Case 32, 33, 34
+            Case TYP_STG_OEM : IsOemDevice = True
+            Case TYP_STG_BUT : IsButDevice = True
+            Case TYP_STG_KDS : IsKdsDevice = True
+            Case TYP_PTG_RDR : IsPtgDevice = True
+            Case 32, TYP_BSL_PRO_21, TYP_BSL_PRO_22
                 IsProDevice = True
-            Case 49, 51 : IsAcmReader = True : IsAcmDevice = True
+            Case 49, TYP_ACM2_READER : IsAcmReader = True : IsAcmDevice = True
                 IsHandheld = False
-            Case 50, 52 : IsAcmDevice = True
-            Case 53, 59, 61 : IsAcmReader = True : IsAcmDevice = True : IsAcm3Reader = True : IsAcm3Device = True
+            Case 50, TYP_STG_ACM2 : IsAcmDevice = True
+            Case TYP_ACM3_READER_35, TYP_ACM3_READER_3B, TYP_ACM3_READER_3D : IsAcmReader = True : IsAcmDevice = True : IsAcm3Reader = True : IsAcm3Device = True
                 IsHandheld = False
-            Case 54, 60, 62, 63 : IsAcmDevice = True : IsAcm3Device = True
+            Case TYP_STG_ACM3, TYP_PTG_ACM3C, TYP_ACM3_TERMINAL, 63 : IsAcmDevice = True : IsAcm3Device = True
             Case Else
                 ' Thekla covers types &HC0..&HCF (192..207).
                 IsThekla = (DeviceTyp >= TYP_THEKLA_0 And DeviceTyp <= TYP_THEKLA_F)
