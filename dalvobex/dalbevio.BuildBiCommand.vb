@@ -64,8 +64,8 @@ Partial Public Class dalbevio
                 ' BI_Reader_Tests_on ####################################
                 sendbufXLen = 4
 
-                If block = 64 Then
-                    BI_Cmd = 64
+                If block = BI_CMD_TESTMODE_STG_ON Then
+                    BI_Cmd = BI_CMD_TESTMODE_STG_ON
                     sendbufX(1) = &HBA
                     sendbufX(2) = &H24
                     sendbufX(3) = &H4D
@@ -290,7 +290,7 @@ Partial Public Class dalbevio
 
             Case "I"
                 ' Read actual Event Cnt (2Byte)
-                BI_Cmd = 10
+                BI_Cmd = BI_CMD_READ_EVENT
                 Insert_BufArray(1, Eprom_dLen, Eprom_dBuf, sendbuf)
                 idglow = sendbuf(1)
                 idghigh = sendbuf(2)
@@ -550,7 +550,7 @@ Partial Public Class dalbevio
 
             Case "T"
                 ' Read actual Event Cnt (2Byte)
-                BI_Cmd = 10
+                BI_Cmd = BI_CMD_READ_EVENT
                 ' If the start address is already at or above &H8000, no frame is built.
                 varTmp = 768 + block * 80
                 varTmp2 = varTmp Mod 256 : id2low = varTmp2
@@ -598,7 +598,7 @@ Partial Public Class dalbevio
                 Next idx
 
             Case "W"
-                BI_Cmd = 10
+                BI_Cmd = BI_CMD_READ_EVENT
                 Insert_BufArray(1, Eprom_dLen, Eprom_dBuf, sendbuf)
                 idglow = sendbuf(1)
                 idghigh = sendbuf(2)

@@ -52,9 +52,9 @@ Partial Public Class dalbevio
         retcode = 0
         xdata = ""
 
-        ' Command byte &HA expects a 12-byte reply and all others expect 6. Case 10 below reads
-        ' bytes 4 to 11 of that reply.
-        isReadEvent = sendbuf(1) = &HA
+        ' BI_CMD_READ_EVENT (&HA) expects a 12-byte reply and all others expect 6. Its case below
+        ' reads bytes 4 to 11 of that reply.
+        isReadEvent = sendbuf(1) = BI_CMD_READ_EVENT
 
         If isReadEvent = True Then
             waitforbytes = 12
@@ -291,7 +291,7 @@ Partial Public Class dalbevio
 
                         Case BI_CMD_READ_STG_VERSION
 
-                        Case &H55 'BI_CMD_TEST_MODE
+                        Case BI_CMD_WRITE_IDG_TYP
 
                             rexok = recvbuf(2) = BI_CMD_TESTMODE_RDR_ON
 
@@ -304,11 +304,12 @@ Partial Public Class dalbevio
 
                         Case BI_CMD_READ_IDG_PRODDATA
 
-                        ' Visual Basic cases do not fall through, so &H5C is accepted with no
-                        ' check. Only &H5E requires byte 2 to be one less than the byte sent.
-                        Case &H5C
+                        ' Visual Basic cases do not fall through, so BI_CMD_WRITE_OBJECT_ID is
+                        ' accepted with no check. Only BI_CMD_WRITE_IDG_ID requires byte 2 to be
+                        ' one less than the byte sent.
+                        Case BI_CMD_WRITE_OBJECT_ID
 
-                        Case &H5E
+                        Case BI_CMD_WRITE_IDG_ID
 
                             ' When sendbuf(2) is 0 the expected value is -1, which no byte
                             ' matches, so the reply is always rejected.
@@ -319,7 +320,7 @@ Partial Public Class dalbevio
                                 Exit Function
                             End If
 
-                        Case &H50
+                        Case BI_CMD_WRITE_IDG_PRODDATA
 
                             rexok = recvbuf(2) = sendbuf(2)
 
@@ -384,7 +385,7 @@ Partial Public Class dalbevio
 
                             xdata = Chr(recvbuf(4))
 
-                        Case 10
+                        Case BI_CMD_READ_EVENT
 
                             xdata = Chr(recvbuf(4)) & Chr(recvbuf(5)) & Chr(recvbuf(6)) & Chr(recvbuf(7))
                             xdata = xdata & Chr(recvbuf(8)) & Chr(recvbuf(9)) & Chr(recvbuf(10)) & Chr(recvbuf(11))
