@@ -169,16 +169,14 @@ Partial Public Class dalbevio
             Case "D"
                 ' Reader cnts (3D)
                 BI_Cmd = 9
-                ' Seven consecutive addresses, starting at TYP_ACM3_READER_3D, each get one time
-                ' field.
-                n = TYP_ACM3_READER_3D '3D
+                ' Seven consecutive addresses, starting at &H3D, each get one time field.
+                n = &H3D '3D
                 sendbufXLen = 28
                 sDate = DateString
                 sTime = TimeString
 
                 ' The loop walks backwards from the last record. Seconds therefore land at
-                ' TYP_ACM3_READER_3D + 0 and the year at + 6, while the year sits first in the
-                ' buffer.
+                ' &H3D + 0 and the year at + 6, while the year sits first in the buffer.
                 For idx = sendbufXLen To 1 Step -4
                     sendbufX(idx - 3) = n
                     sendbufX(idx - 2) = &H0
@@ -214,7 +212,7 @@ Partial Public Class dalbevio
                 ' Reader cnts Clear (3D)
                 BI_Cmd = 8
                 ' This clears the same seven addresses that "D" writes.
-                n = TYP_ACM3_READER_3D '3D
+                n = &H3D '3D
                 sendbufXLen = 28
                 For idx = 1 To sendbufXLen Step 4
                     sendbufX(idx + 0) = n
@@ -417,7 +415,7 @@ Partial Public Class dalbevio
                         vonmin = &HFF
                         bisHH = &HFF
                         bismin = &HFF
-                    ElseIf (vonHH > 23 Or vonmin > TYP_ACM3_READER_3B Or bisHH > 23 Or bismin > TYP_ACM3_READER_3B) Then
+                    ElseIf (vonHH > 23 Or vonmin > 59 Or bisHH > 23 Or bismin > 59) Then
                         vonHH = &HFF
                         vonmin = &HFF
                         bisHH = &HFF
@@ -469,7 +467,7 @@ Partial Public Class dalbevio
                             vonmin = &HFF
                             bisHH = &HFF
                             bismin = &HFF
-                        ElseIf (vonHH > 23 Or vonmin > TYP_ACM3_READER_3B Or bisHH > 23 Or bismin > TYP_ACM3_READER_3B) Then
+                        ElseIf (vonHH > 23 Or vonmin > 59 Or bisHH > 23 Or bismin > 59) Then
                             vonHH = &HFF
                             vonmin = &HFF
                             bisHH = &HFF

@@ -748,8 +748,8 @@ Partial Public Class dalbevio
                     sendbuf(9) = CByte(block)
                 Else
                     ' 45 data bytes: device type at 9, serial at 10-13, Text1 from 14, Text2 from
-                    ' offset TYP_BSL_PRO_22, checksum at 54. xDescBuf is indexed by block as
-                    ' given, without the shift used in the ACM branch.
+                    ' 34, checksum at 54. xDescBuf is indexed by block as given, without the
+                    ' shift used in the ACM branch.
                     sendbuf(0) = 55                                                     ' Laenge schreiben
                     sendbuf(1) = BI_CMD_TESTMODE_STG_OFF                                ' Testmodus Trenner aus (Funktion 13)
                     sendbuf(2) = DeviceTyp                                              ' Empfänger: SendeEinheit bzw. Handhelt
@@ -759,13 +759,13 @@ Partial Public Class dalbevio
                     sendbuf(9) = xDescBuf(block).xTyp                                   ' Device-Typ
                     Insert_DeviceSNr(xDescBuf(block).xSNr, 10, sendbuf)                 ' Seriennummer
                     Insert_DeviceString(xDescBuf(block).Text1, 14, sendbuf)             ' Device-Text 1
-                    Insert_DeviceString(xDescBuf(block).Text2, TYP_BSL_PRO_22, sendbuf)    ' Device-Text 2
+                    Insert_DeviceString(xDescBuf(block).Text2, 34, sendbuf)             ' Device-Text 2
                     ' An OEM handheld gets 20 more data bytes for xdata1, which moves the checksum
                     ' to 74.
                     If IsOemDevice And IsHandheld Then
                         sendbuf(0) = 75
                         sendbuf(8) = 65
-                        Insert_DeviceString(xDescBuf(block).xdata1, TYP_STG_ACM3, sendbuf)
+                        Insert_DeviceString(xDescBuf(block).xdata1, 54, sendbuf)
                         ' Only when HandheldVer2 is 44 or more: xdata2 is added from 74, leaving
                         ' 74-83 before the checksum at 84.
                         If HandheldVer2 >= 44 Then

@@ -29,7 +29,7 @@ Partial Public Class dalbevio
 				sendbuf(0) = 11
 				sendbuf(1) = &H70
                 Insert_KDS_SNr(DeviceSNr, 2, sendbuf)
-				sendbuf(6) = TYP_PRO_F
+				sendbuf(6) = &H4F
 				sendbuf(7) = CByte(block)
 				sendbuf(8) = 0
 				sendbuf(9) = 0
