@@ -830,7 +830,7 @@ Error_Handler:
             .MaxDropDownItems = .ListCount
             .ListIndex = 0
         End With
-        chkE1Text = using1I(t(552), 2)
+        chkE1Text = using1I(t(552), 1)
         chkEingang1.Text = chkE1Text
         With lblSpecE1
             .Text = using1I(t(553), 1) & " :"
@@ -857,7 +857,7 @@ Error_Handler:
             .MaxDropDownItems = .ListCount
             .ListIndex = 0
         End With
-        chkE2Text = using1I(t(552), 1)
+        chkE2Text = using1I(t(552), 2)
         chkEingang2.Text = chkE2Text
         With lblSpecE2
             .Text = using1I(t(553), 2) & " :"
