@@ -475,8 +475,8 @@ L1:
 
     ' anderer Befehl zur Konvertation
     ' Long = binStr2Long(binStr) oder Long = binStr2long("C1D123")
-    Function binStr2Long(ByVal binStr As String) As Integer
-        Dim i As Integer, j As Integer
+    Function binStr2Long(ByVal binStr As String) As Long
+        Dim i As Long, j As Integer
         If Len(binStr) > 8 Then Exit Function
         i = 0
         For j = 1 To Len(binStr)

@@ -41,7 +41,8 @@ Public Class AppHelpersTests
     End Sub
 
     ' devicesF.Get_DOM_MFProdData: the R6 reply (56 hex digits) as text, cut into its fields; an
-    ' unprogrammed record (FF bytes) gives "." and counts as no data.
+    ' unprogrammed record (FF bytes) gives "." and counts as no data. binStr2Long reads such a byte
+    ' string back as one number.
     <Fact>
     Public Sub Hex2AsciiStr_ProductionDataAsDevicesFReadsIt()
         Dim prod As String = "0102" & "21" & "123" & "47" & "001" & "1" & "0" & "001" & "030" & "035" & "0" & "00"
@@ -53,6 +54,7 @@ Public Class AppHelpersTests
         Assert.Equal("21", Mid(s, 5, 2))       ' _03_ProdJahr
         Assert.Equal("030", Mid(s, 20, 3))     ' _10_ALen
         Assert.Contains(".", ELS_MOBILE.Hex2AsciiStr(New String("F"c, 56)))
+        Assert.Equal(&H433144313233L, FUNCTIONS1.binStr2Long("C1D123"))   ' the other way: six bytes into one number
     End Sub
 
     ' onebuttongoF.GO_FOR_ELS_PRO builds "20yy-mm-dd hh:mm" from a key's DB record and hands the
